@@ -1,0 +1,1619 @@
+Option Explicit On
+Option Strict On
+
+Imports System.Collections.ObjectModel
+Imports Brarevia.NetData
+
+Namespace About
+''' <summary>
+''' Supplies per-database constants and a small amount of state for the data access layer. Most
+''' members return fixed literals. The mutable state is the selected driver index, the Unicode flag,
+''' and the settable ConnectionTail, TransactionIsolation and ExtraOptions values.
+''' </summary>
+Friend Class FirebirdProviderSettings
+    Implements IConnectionSettings
+
+    ''' <summary>
+    ''' Starting value returned by ConnectionTail until the setter replaces it.
+    ''' </summary>
+    Private connectionTailValue As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=;"
+    ''' <summary>
+    ''' Holds only drivers added by the constructor. Its order decides which entry wins when several
+    ''' share a name in SetConnectionOption.
+    ''' </summary>
+    Private drivers As New List(Of DataDriver)
+    ''' <summary>
+    ''' -1 means no driver is selected. Members that index the list throw until SetConnectionOption
+    ''' succeeds.
+    ''' </summary>
+    Private driverIndex As Integer = -1
+    ''' <summary>
+    ''' Unspecified until a caller sets it. This class never changes the value on its own.
+    ''' </summary>
+    Private transactionIsolationValue As System.Data.IsolationLevel = System.Data.IsolationLevel.Unspecified
+    Private autoCommitValue As Boolean = False
+    ''' <summary>
+    ''' Only SetConnectionOption assigns this, and only after a matching driver has been found.
+    ''' </summary>
+    Private unicodeEnabled As Boolean = False
+    Private extraOptionsValue As String = String.Empty
+
+    Sub New()
+
+        ' This is the only place in this class that fills the driver list. If this call adds
+        ' nothing, the list stays empty and every SetConnectionOption call throws.
+        DataShared.AddDriverIfRegistered(drivers, New DataDriver("Firebird", "OleDb", ProviderTypeEnum.Firebird))
+
+    End Sub
+
+    ''' <summary>
+    ''' Selects the driver by name, ignoring case, and stores the Unicode choice. The first
+    ''' registered driver whose DriverName matches wins. The index is reset to -1 before the search,
+    ''' so a failed call leaves no driver selected rather than the previous one. Passing Nothing for
+    ''' requestedDriver throws NullReferenceException at ToUpper.
+    ''' </summary>
+    Public Sub SetConnectionOption(ByVal requestedDriver As String, ByVal useUnicode As Boolean) Implements IConnectionSettings.SetConnectionOption
+
+        driverIndex = -1
+
+        For index As Integer = 0 To drivers.Count - 1
+            If drivers(index).DriverName.ToUpper() = requestedDriver.ToUpper() Then
+                driverIndex = index
+                Exit For
+            End If
+        Next
+
+        ' An unmatched name throws here, before unicodeEnabled is touched. A failed call therefore
+        ' leaves SupportsUnicode at its previous value while no driver is selected.
+        If driverIndex = -1 Then
+            Throw New Exception("Unknown database driver " & requestedDriver)
+        End If
+
+        unicodeEnabled = useUnicode
+
+    End Sub
+
+    ''' <summary>
+    ''' The assemblyName argument is ignored. The assembly is chosen only by the runtime's major
+    ''' version. For 4, 8 and 9 the same assembly name is used, and any other major version throws
+    ''' NotSupportedException.
+    ''' </summary>
+    Public ReadOnly Property ProviderAssembly(ByVal assemblyName As String) As System.Reflection.Assembly Implements IConnectionSettings.ProviderAssembly
+
+        Get
+
+            If (Environment.Version.Major = 4) Then
+                ' If() evaluates its second operand only when the first is Nothing. An assembly
+                ' that is already loaded is therefore reused, and Assembly.Load runs only
+                ' otherwise. Assembly.Load throws FileNotFoundException when the assembly cannot
+                ' be found.
+                Return If(DataShared.FindLoadedAssembly("Firebird.v2"), System.Reflection.Assembly.Load("Firebird.v2"))
+            ElseIf (Environment.Version.Major = 8) Then
+                Return If(DataShared.FindLoadedAssembly("Firebird.v2"), System.Reflection.Assembly.Load("Firebird.v2"))
+            ElseIf (Environment.Version.Major = 9) Then
+                Return If(DataShared.FindLoadedAssembly("Firebird.v2"), System.Reflection.Assembly.Load("Firebird.v2"))
+            Else
+                Throw New NotSupportedException
+            End If
+
+        End Get
+
+    End Property
+
+    Public ReadOnly Property DataSource() As String Implements IConnectionSettings.DataSource
+        Get
+            Return "A."
+        End Get
+    End Property
+
+    Public ReadOnly Property UserName() As String Implements IConnectionSettings.UserName
+        Get
+            Return "A[]"
+        End Get
+    End Property
+
+    Public ReadOnly Property UserPassword() As String Implements IConnectionSettings.UserPassword
+        Get
+            Return "A#"
+        End Get
+    End Property
+
+    Public ReadOnly Property SystemDatabaseName() As String Implements IConnectionSettings.SystemDatabaseName
+        Get
+            Return "@A"
+        End Get
+    End Property
+
+    Public ReadOnly Property DriverName() As String Implements IConnectionSettings.DriverName
+        Get
+            Return "#A"
+        End Get
+    End Property
+
+    Public ReadOnly Property ConnectionPrefix() As String Implements IConnectionSettings.ConnectionPrefix
+        Get
+            Return "${"
+        End Get
+    End Property
+
+    Public ReadOnly Property DriverPath() As String Implements IConnectionSettings.DriverPath
+        Get
+            Return "}"
+        End Get
+    End Property
+
+    Public ReadOnly Property TableNames() As String() Implements IConnectionSettings.TableNames
+        Get
+            ' Dim tokens(17) allocates 18 slots, indexes 0 to 17, because VB gives the upper
+            ' bound, not the length. Adding a token means raising the bound; otherwise the new
+            ' assignment throws IndexOutOfRangeException. A new array is built on every read, so
+            ' callers may change it without affecting later reads.
+            Dim tokens(17) As String
+            tokens(0) = "Identifier("
+            tokens(1) = "[]"
+            tokens(2) = "IdentifierEnd[]"
+            tokens(3) = "#"
+            tokens(4) = "${"
+            tokens(4) = "}"
+            tokens(5) = "Rem"
+            tokens(6) = "/*"
+            tokens(7) = "*/"
+            tokens(8) = "--"
+            tokens(9) = "CREATE OR ALTER PROCEDURE"
+            tokens(10) = "AS"
+            tokens(11) = "BEGIN"
+            tokens(12) = "END"
+            tokens(13) = "END;"
+            tokens(14) = "END"
+            tokens(15) = ";;"
+            tokens(16) = "SET TERM"
+            tokens(17) = "#"
+
+            Return tokens
+        End Get
+    End Property
+
+    Public ReadOnly Property ViewNames() As String() Implements IConnectionSettings.ViewNames
+        Get
+            Return New String() {"::", "int64::", "integer::"}
+        End Get
+    End Property
+
+    Public ReadOnly Property ProcedureNames() As String Implements IConnectionSettings.ProcedureNames
+        Get
+            Return "Firebird IB / FireBird"
+        End Get
+    End Property
+
+    Public ReadOnly Property NameCasing() As Brarevia.NetData.ConvertCaseEnum Implements IConnectionSettings.NameCasing
+        Get
+            Return Brarevia.NetData.ConvertCaseEnum.Upper
+        End Get
+    End Property
+
+    Public ReadOnly Property ReservedWords() As String() Implements IConnectionSettings.ReservedWords
+        Get
+            Return New String() {"Firebird IB / FireBird"}
+        End Get
+    End Property
+
+    Public ReadOnly Property SupportsBatchUpdates() As Boolean Implements IConnectionSettings.SupportsBatchUpdates
+        Get
+            Return False
+        End Get
+    End Property
+
+    Public ReadOnly Property SupportsOuterJoin() As Boolean Implements IConnectionSettings.SupportsOuterJoin
+        Get
+            Return False
+        End Get
+    End Property
+
+    Public ReadOnly Property SystemTables() As String() Implements IConnectionSettings.SystemTables
+        Get
+            Return New String() {"Firebird Server"}
+        End Get
+    End Property
+
+    Public ReadOnly Property SupportsSubqueries() As Boolean Implements IConnectionSettings.SupportsSubqueries
+        Get
+            Return False
+        End Get
+    End Property
+
+    Public ReadOnly Property BeginTransactionText() As String Implements IConnectionSettings.BeginTransactionText
+        Get
+            Return "Firebird Server Database"
+        End Get
+    End Property
+
+    Public ReadOnly Property CommitText() As String Implements IConnectionSettings.CommitText
+        Get
+            Return "http://www.firebirdsql.org/"
+        End Get
+    End Property
+
+    Public ReadOnly Property SupportedFunctions() As String() Implements IConnectionSettings.SupportedFunctions
+        Get
+            Return New String() {"Firebird Server Database"}
+        End Get
+    End Property
+
+    Public ReadOnly Property SupportsDescribe() As Boolean Implements IConnectionSettings.SupportsDescribe
+        Get
+            Return False
+        End Get
+    End Property
+
+    Public ReadOnly Property SupportsExplain() As Boolean Implements IConnectionSettings.SupportsExplain
+        Get
+            Return False
+        End Get
+    End Property
+
+    Public ReadOnly Property RollbackText() As String Implements IConnectionSettings.RollbackText
+        Get
+            Return String.Empty
+        End Get
+    End Property
+
+    Public ReadOnly Property CreateDatabaseText() As String Implements IConnectionSettings.CreateDatabaseText
+        Get
+            Return String.Empty
+        End Get
+    End Property
+
+    Public ReadOnly Property DropDatabaseText() As String Implements IConnectionSettings.DropDatabaseText
+        Get
+            Return String.Empty
+        End Get
+    End Property
+
+    Public ReadOnly Property QuoteCharacter() As String Implements IConnectionSettings.QuoteCharacter
+        Get
+            Return String.Empty
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The setter stores the value as given, including Nothing or an empty string, with no
+    ''' validation.
+    ''' </summary>
+    Public Property ConnectionTail() As String Implements IConnectionSettings.ConnectionTail
+        Get
+            Return connectionTailValue
+        End Get
+        Set(ByVal value As String)
+
+            connectionTailValue = value
+
+        End Set
+    End Property
+
+    Public ReadOnly Property IdentifierPrefix() As String Implements IConnectionSettings.IdentifierPrefix
+        Get
+            Return String.Empty
+        End Get
+    End Property
+
+    Public ReadOnly Property IdentifierSuffix() As String Implements IConnectionSettings.IdentifierSuffix
+        Get
+            Return "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=;"
+        End Get
+    End Property
+
+    Public ReadOnly Property ProviderName() As String Implements IConnectionSettings.ProviderName
+        Get
+            ' Same precondition as TimeFormat. Until a successful SetConnectionOption call,
+            ' driverIndex is -1 and this indexer throws.
+            Return drivers(driverIndex).DriverName()
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' AsReadOnly returns a wrapper over the live list, not a copy. Any driver later added to the
+    ''' list shows up through a previously returned collection.
+    ''' </summary>
+    Public ReadOnly Property AvailableDrivers() As System.Collections.ObjectModel.ReadOnlyCollection(Of Brarevia.NetData.DataDriver) Implements IConnectionSettings.AvailableDrivers
+        Get
+            Return drivers.AsReadOnly
+        End Get
+    End Property
+
+    Public ReadOnly Property ParameterPrefix() As String Implements IConnectionSettings.ParameterPrefix
+        Get
+            Return "Sconosciuto"
+        End Get
+    End Property
+
+    Public ReadOnly Property ShowTablesText() As String Implements IConnectionSettings.ShowTablesText
+        Get
+            Return ""
+        End Get
+    End Property
+
+    Public ReadOnly Property ShowColumnsText() As String Implements IConnectionSettings.ShowColumnsText
+        Get
+            Return "_##################################_"
+        End Get
+    End Property
+
+    Public ReadOnly Property DropTableText() As String Implements IConnectionSettings.DropTableText
+        Get
+            Return "                                    "
+        End Get
+    End Property
+
+    Public ReadOnly Property CreateIndexText() As String Implements IConnectionSettings.CreateIndexText
+        Get
+            Return ""
+        End Get
+    End Property
+
+    Public ReadOnly Property CreateTableText() As String Implements IConnectionSettings.CreateTableText
+        Get
+            Return ""
+        End Get
+    End Property
+
+    Public ReadOnly Property AlterTableText() As String Implements IConnectionSettings.AlterTableText
+        Get
+            Return ""
+        End Get
+    End Property
+
+    Public ReadOnly Property DescribeTableText() As String Implements IConnectionSettings.DescribeTableText
+        Get
+            Return ""
+        End Get
+    End Property
+
+    Public ReadOnly Property ShowIndexesText() As String Implements IConnectionSettings.ShowIndexesText
+        Get
+            Return ""
+        End Get
+    End Property
+
+    Public ReadOnly Property DropIndexText() As String Implements IConnectionSettings.DropIndexText
+        Get
+            Return ""
+        End Get
+    End Property
+
+    Public ReadOnly Property CreateViewText() As String Implements IConnectionSettings.CreateViewText
+        Get
+            Return ""
+        End Get
+    End Property
+
+    Public ReadOnly Property DropProcedureText() As String Implements IConnectionSettings.DropProcedureText
+        Get
+            Return "Location="
+        End Get
+    End Property
+
+    Public ReadOnly Property CreateProcedureText() As String Implements IConnectionSettings.CreateProcedureText
+        Get
+            Return "User="
+        End Get
+    End Property
+
+    Public ReadOnly Property CreateTriggerText() As String Implements IConnectionSettings.CreateTriggerText
+        Get
+            Return String.Empty
+        End Get
+    End Property
+
+    Public ReadOnly Property DropViewText() As String Implements IConnectionSettings.DropViewText
+        Get
+            Return "Password="
+        End Get
+    End Property
+
+    Public ReadOnly Property DropTriggerText() As String Implements IConnectionSettings.DropTriggerText
+        Get
+            Return "JET OLEDB:System database="
+        End Get
+    End Property
+
+    Public ReadOnly Property CreateSequenceText() As String Implements IConnectionSettings.CreateSequenceText
+        Get
+            Return "JET OLEDB:Database Password="
+        End Get
+    End Property
+
+    Public ReadOnly Property DropSequenceText() As String Implements IConnectionSettings.DropSequenceText
+        Get
+            Return "JET OLEDB:Engine Type="
+        End Get
+    End Property
+
+    Public ReadOnly Property RevokeText() As String Implements IConnectionSettings.RevokeText
+        Get
+            Return String.Empty
+        End Get
+    End Property
+
+    Public ReadOnly Property GrantText() As String Implements IConnectionSettings.GrantText
+        Get
+            Return "Data Source="
+        End Get
+    End Property
+
+    Public ReadOnly Property SelectLastIdText() As String Implements IConnectionSettings.SelectLastIdText
+        Get
+            Return "Initial Catalog="
+        End Get
+    End Property
+
+    Public ReadOnly Property LockTableText() As String Implements IConnectionSettings.LockTableText
+        Get
+            Return "Persist Security Info=True;User="
+        End Get
+    End Property
+
+    Public ReadOnly Property UnlockTableText() As String Implements IConnectionSettings.UnlockTableText
+        Get
+            Return "OLE DB Services=-1;Password="
+        End Get
+    End Property
+
+    Public ReadOnly Property ReadOnlyText() As String Implements IConnectionSettings.ReadOnlyText
+        Get
+            Return ""
+        End Get
+    End Property
+
+    Public ReadOnly Property InsertIdText() As String Implements IConnectionSettings.InsertIdText
+        Get
+            Return "database="
+        End Get
+    End Property
+
+    Public ReadOnly Property CursorLocationText() As String Implements IConnectionSettings.CursorLocationText
+        Get
+            Return "database="
+        End Get
+    End Property
+
+    Public ReadOnly Property ExclusiveModeText() As String Implements IConnectionSettings.ExclusiveModeText
+        Get
+            Return "g_server="
+        End Get
+    End Property
+
+    Public ReadOnly Property ReindexText() As String Implements IConnectionSettings.ReindexText
+        Get
+            Return "Location="
+        End Get
+    End Property
+
+    Public ReadOnly Property TruncateText() As String Implements IConnectionSettings.TruncateText
+        Get
+            Return "Password="
+        End Get
+    End Property
+
+    Public ReadOnly Property AnalyzeText() As String Implements IConnectionSettings.AnalyzeText
+        Get
+            Return "User="
+        End Get
+    End Property
+
+    Public ReadOnly Property VacuumText() As String Implements IConnectionSettings.VacuumText
+        Get
+            Return "Password="
+        End Get
+    End Property
+
+    Public ReadOnly Property CheckpointText() As String Implements IConnectionSettings.CheckpointText
+        Get
+            Return "JET OLEDB:Database Password="
+        End Get
+    End Property
+
+    Public ReadOnly Property BackupText() As String Implements IConnectionSettings.BackupText
+        Get
+            Return "User Id="
+        End Get
+    End Property
+
+    Public ReadOnly Property OptimizeText() As String Implements IConnectionSettings.OptimizeText
+        Get
+            Return "ServerType="
+        End Get
+    End Property
+
+    Public ReadOnly Property RepairText() As String Implements IConnectionSettings.RepairText
+        Get
+            Return "Location="
+        End Get
+    End Property
+
+    Public ReadOnly Property IntegrityCheckText() As String Implements IConnectionSettings.IntegrityCheckText
+        Get
+            Return "Server Type="
+        End Get
+    End Property
+
+    Public ReadOnly Property RestoreText() As String Implements IConnectionSettings.RestoreText
+        Get
+            Return "User="
+        End Get
+    End Property
+
+    Public ReadOnly Property CompactText() As String Implements IConnectionSettings.CompactText
+        Get
+            Return "Password="
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Stored and returned unchanged. This class does not check whether the level is usable with
+    ''' the selected driver.
+    ''' </summary>
+    Public Property TransactionIsolation() As System.Data.IsolationLevel Implements IConnectionSettings.TransactionIsolation
+        Get
+            Return transactionIsolationValue
+        End Get
+        Set(ByVal value As System.Data.IsolationLevel)
+
+            transactionIsolationValue = value
+
+        End Set
+    End Property
+
+    Public Property AutoCommit() As Boolean Implements IConnectionSettings.AutoCommit
+        Get
+
+            ' IsEncrypted always returns False in this class. The getter therefore always returns
+            ' False and the setter drops whatever value it is given. If IsEncrypted changes,
+            ' autoCommitValue starts from its initial False.
+            Return If(IsEncrypted, autoCommitValue, False)
+
+        End Get
+        Set(ByVal value As Boolean)
+
+            If IsEncrypted Then
+
+                autoCommitValue = value
+
+            End If
+
+        End Set
+    End Property
+
+    Public ReadOnly Property DateFormat() As String Implements IConnectionSettings.DateFormat
+        Get
+
+            ' Maps the selected driver's provider name to a connection-string provider fragment.
+            ' Any provider name other than the two listed gives an empty string.
+            Select Case TimeFormat()
+
+                Case "OleDb" : Return "Provider=Microsoft.Jet.OLEDB.4.0"
+
+                Case "System.Data.SqlClient" : Return "Provider=SQLOLEDB"
+
+                Case Else
+                    Return String.Empty
+
+            End Select
+
+        End Get
+    End Property
+
+    Public ReadOnly Property ExtensionList() As String() Implements IConnectionSettings.ExtensionList
+        Get
+            Return New String() {"Extended Properties="}
+        End Get
+    End Property
+
+    Public ReadOnly Property ClosingQuote() As String Implements IConnectionSettings.ClosingQuote
+        Get
+            Return String.Empty
+        End Get
+    End Property
+
+    Public ReadOnly Property OpeningQuote() As String Implements IConnectionSettings.OpeningQuote
+        Get
+            Return String.Empty
+        End Get
+    End Property
+
+    Public ReadOnly Property ColumnRestrictions() As String() Implements IConnectionSettings.ColumnRestrictions
+        Get
+            Return New String() {"Server="}
+        End Get
+    End Property
+
+    Public ReadOnly Property SupportsCompact() As Boolean Implements IConnectionSettings.SupportsCompact
+        Get
+            Return True
+        End Get
+    End Property
+
+    Public ReadOnly Property SchemaRestrictions() As String() Implements IConnectionSettings.SchemaRestrictions
+        Get
+            Return New String() {"Server="}
+        End Get
+    End Property
+
+    Public ReadOnly Property ProcedureRestrictions() As String() Implements IConnectionSettings.ProcedureRestrictions
+        Get
+            Return New String() {"Server="}
+        End Get
+    End Property
+
+    Public ReadOnly Property DataTypeNames() As String() Implements IConnectionSettings.DataTypeNames
+        Get
+            Return New String() {"ServerName="}
+        End Get
+    End Property
+
+    Public ReadOnly Property ErrorSuffix() As String Implements IConnectionSettings.ErrorSuffix
+        Get
+            Return String.Empty
+        End Get
+    End Property
+
+    Public ReadOnly Property ErrorPrefix() As String Implements IConnectionSettings.ErrorPrefix
+        Get
+            Return String.Empty
+        End Get
+    End Property
+
+    Public ReadOnly Property KeywordNames() As String() Implements IConnectionSettings.KeywordNames
+        Get
+            Return New String() {"Trusted_Connection="}
+        End Get
+    End Property
+
+    Public ReadOnly Property AggregateNames() As String() Implements IConnectionSettings.AggregateNames
+        Get
+            Return New String() {"Trusted_Connection="}
+        End Get
+    End Property
+
+    Public ReadOnly Property OperatorNames() As String() Implements IConnectionSettings.OperatorNames
+        Get
+            Return New String() {"Trusted_Connection="}
+        End Get
+    End Property
+
+    Public ReadOnly Property WarningPrefix() As String Implements IConnectionSettings.WarningPrefix
+        Get
+            Return " = "
+        End Get
+    End Property
+
+    Public ReadOnly Property WarningSuffix() As String Implements IConnectionSettings.WarningSuffix
+        Get
+            Return " LIKE "
+        End Get
+    End Property
+
+    Public ReadOnly Property InfoPrefix() As String Implements IConnectionSettings.InfoPrefix
+        Get
+            Return " IS NULL"
+        End Get
+    End Property
+
+    Public ReadOnly Property InfoSuffix() As String Implements IConnectionSettings.InfoSuffix
+        Get
+            Return " IS NOT NULL"
+        End Get
+    End Property
+
+    Public ReadOnly Property TraceHeader() As String Implements IConnectionSettings.TraceHeader
+        Get
+            Return "                                    PROCEDURE "
+        End Get
+    End Property
+
+    Public ReadOnly Property TraceFooter() As String Implements IConnectionSettings.TraceFooter
+        Get
+            Return "                                    /*RESULT TABLE NAME*/"
+        End Get
+    End Property
+
+    Public ReadOnly Property LogPrefix() As String Implements IConnectionSettings.LogPrefix
+        Get
+            Return "User="
+        End Get
+    End Property
+
+    Public ReadOnly Property TimeFormat() As String Implements IConnectionSettings.TimeFormat
+        Get
+            ' Indexes the list with driverIndex as it stands, so SetConnectionOption must have
+            ' succeeded first. With driverIndex at -1 the List indexer throws
+            ' ArgumentOutOfRangeException. DateFormat, IsPooled, UniqueColumns, IndexColumns,
+            ' ViewColumns, NullableText and ClientVersion all read this property, so the same
+            ' precondition holds for each of them.
+            Return drivers.Item(driverIndex).ProviderName()
+        End Get
+    End Property
+
+    Public ReadOnly Property ProviderType() As Brarevia.NetData.ProviderTypeEnum Implements IConnectionSettings.ProviderType
+        Get
+            Return Brarevia.NetData.ProviderTypeEnum.Firebird
+        End Get
+    End Property
+
+    Public ReadOnly Property NullValueText() As String Implements IConnectionSettings.NullValueText
+        Get
+            Return String.Empty
+        End Get
+    End Property
+
+    Public ReadOnly Property BooleanTrueText() As String Implements IConnectionSettings.BooleanTrueText
+        Get
+            Return String.Empty
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Compares sourceType against each looked-up key in order, and the first match wins. An
+    ''' unmatched type returns an empty array, not Nothing. The returned arrays have different
+    ''' lengths, from 10 up to 22 entries, and several contain Nothing elements. Callers must not
+    ''' assume a fixed length and must skip null entries.
+    ''' </summary>
+    Public ReadOnly Property ConvertibleTypes(ByVal sourceType As String) As String() Implements IConnectionSettings.ConvertibleTypes
+        Get
+
+            Select Case sourceType
+                Case StringTable.ReadPackedString(12467)
+                    ' This list has 20 entries, and the twelfth is Nothing. The same lookup index
+                    ' can appear more than once in a list, so duplicate strings are expected in
+                    ' the result.
+                    Return New String() {StringTable.ReadPackedString(12755), StringTable.ReadPackedString(12872), StringTable.ReadPackedString(12997), StringTable.ReadPackedString(13004), StringTable.ReadPackedString(13160),
+                                         StringTable.ReadPackedString(13261), StringTable.ReadPackedString(13360), StringTable.ReadPackedString(13427), StringTable.ReadPackedString(13571), StringTable.ReadPackedString(13622),
+                                         StringTable.ReadPackedString(13661), Nothing, StringTable.ReadPackedString(13690), StringTable.ReadPackedString(13705), StringTable.ReadPackedString(13770),
+                                         StringTable.ReadPackedString(13815), StringTable.ReadPackedString(13834), StringTable.ReadPackedString(13899), StringTable.ReadPackedString(13815), StringTable.ReadPackedString(13944)}
+                Case StringTable.ReadPackedString(12500)
+                    Return New String() {StringTable.ReadPackedString(13959), StringTable.ReadPackedString(12997), StringTable.ReadPackedString(14084), StringTable.ReadPackedString(14195), StringTable.ReadPackedString(14296),
+                                         StringTable.ReadPackedString(14454), StringTable.ReadPackedString(14495), StringTable.ReadPackedString(13690), StringTable.ReadPackedString(14526), StringTable.ReadPackedString(14593),
+                                         StringTable.ReadPackedString(13815), StringTable.ReadPackedString(13944)}
+                Case StringTable.ReadPackedString(12535)
+                    Return New String() {StringTable.ReadPackedString(14640), StringTable.ReadPackedString(12997), StringTable.ReadPackedString(14778), StringTable.ReadPackedString(14899), StringTable.ReadPackedString(13661),
+                                         StringTable.ReadPackedString(13690), StringTable.ReadPackedString(15033), StringTable.ReadPackedString(15096), StringTable.ReadPackedString(15139), StringTable.ReadPackedString(13944)}
+                Case StringTable.ReadPackedString(12568)
+                    ' Ten entries, with Nothing in the seventh slot. This differs from the
+                    ' otherwise similar list above, which has no null entry.
+                    Return New String() {StringTable.ReadPackedString(14640), StringTable.ReadPackedString(12997), StringTable.ReadPackedString(14778), StringTable.ReadPackedString(15156), StringTable.ReadPackedString(15033),
+                                         StringTable.ReadPackedString(13690), Nothing, StringTable.ReadPackedString(15096), StringTable.ReadPackedString(15139), StringTable.ReadPackedString(13944)}
+                Case StringTable.ReadPackedString(12601)
+                    Return New String() {StringTable.ReadPackedString(15386), StringTable.ReadPackedString(12872), StringTable.ReadPackedString(12997), StringTable.ReadPackedString(15505), StringTable.ReadPackedString(15653),
+                                         StringTable.ReadPackedString(15758), StringTable.ReadPackedString(15859), StringTable.ReadPackedString(15928), StringTable.ReadPackedString(16170), StringTable.ReadPackedString(16225),
+                                         StringTable.ReadPackedString(16278), StringTable.ReadPackedString(13661), StringTable.ReadPackedString(13690), StringTable.ReadPackedString(13705), StringTable.ReadPackedString(13770),
+                                         StringTable.ReadPackedString(13815), StringTable.ReadPackedString(16317), StringTable.ReadPackedString(16382), StringTable.ReadPackedString(13815), StringTable.ReadPackedString(13944)}
+                Case StringTable.ReadPackedString(12636)
+                    Return New String() {StringTable.ReadPackedString(16427), StringTable.ReadPackedString(16548), StringTable.ReadPackedString(12997), StringTable.ReadPackedString(16669), StringTable.ReadPackedString(16774),
+                                         StringTable.ReadPackedString(16879), StringTable.ReadPackedString(17063), StringTable.ReadPackedString(17128), StringTable.ReadPackedString(17209), StringTable.ReadPackedString(13661),
+                                         StringTable.ReadPackedString(13690), StringTable.ReadPackedString(17260), StringTable.ReadPackedString(17325), StringTable.ReadPackedString(13815), StringTable.ReadPackedString(17370),
+                                         StringTable.ReadPackedString(17435), StringTable.ReadPackedString(13815), StringTable.ReadPackedString(13944)}
+                Case StringTable.ReadPackedString(12655)
+                    Return New String() {StringTable.ReadPackedString(16427), StringTable.ReadPackedString(16548), StringTable.ReadPackedString(12997), StringTable.ReadPackedString(16669), StringTable.ReadPackedString(16774),
+                                         StringTable.ReadPackedString(17480), StringTable.ReadPackedString(17662), StringTable.ReadPackedString(17749), StringTable.ReadPackedString(17862), StringTable.ReadPackedString(17933),
+                                         StringTable.ReadPackedString(17974), StringTable.ReadPackedString(17999), StringTable.ReadPackedString(18012), StringTable.ReadPackedString(13690), StringTable.ReadPackedString(18039),
+                                         StringTable.ReadPackedString(18102), StringTable.ReadPackedString(15139), StringTable.ReadPackedString(18145), StringTable.ReadPackedString(18208), StringTable.ReadPackedString(15139),
+                                         StringTable.ReadPackedString(13944)}
+                Case StringTable.ReadPackedString(12680)
+                    Return New String() {StringTable.ReadPackedString(16427), StringTable.ReadPackedString(16548), StringTable.ReadPackedString(12997), StringTable.ReadPackedString(16669), StringTable.ReadPackedString(17480),
+                                         StringTable.ReadPackedString(17662), StringTable.ReadPackedString(18251), StringTable.ReadPackedString(17933), StringTable.ReadPackedString(17974), StringTable.ReadPackedString(18366),
+                                         StringTable.ReadPackedString(18381), StringTable.ReadPackedString(13690), StringTable.ReadPackedString(17260), StringTable.ReadPackedString(17325), StringTable.ReadPackedString(13815),
+                                         StringTable.ReadPackedString(17370), StringTable.ReadPackedString(17435), StringTable.ReadPackedString(13815), StringTable.ReadPackedString(13944)}
+                Case StringTable.ReadPackedString(12703)
+                    ' 22 entries, ending with Nothing.
+                    Return New String() {StringTable.ReadPackedString(16427), StringTable.ReadPackedString(16548), StringTable.ReadPackedString(12997), StringTable.ReadPackedString(16669), StringTable.ReadPackedString(17480),
+                                         StringTable.ReadPackedString(17662), StringTable.ReadPackedString(18412), StringTable.ReadPackedString(18527), StringTable.ReadPackedString(18622), StringTable.ReadPackedString(18693),
+                                         StringTable.ReadPackedString(18736), StringTable.ReadPackedString(18366), StringTable.ReadPackedString(18381), StringTable.ReadPackedString(13690), StringTable.ReadPackedString(17260),
+                                         StringTable.ReadPackedString(17325), StringTable.ReadPackedString(13815), StringTable.ReadPackedString(17370), StringTable.ReadPackedString(17435), StringTable.ReadPackedString(13815),
+                                         StringTable.ReadPackedString(13944), Nothing}
+                Case StringTable.ReadPackedString(12732)
+                    ' 22 entries, ending with Nothing.
+                    Return New String() {StringTable.ReadPackedString(16427), StringTable.ReadPackedString(16548), StringTable.ReadPackedString(18763), StringTable.ReadPackedString(18816), StringTable.ReadPackedString(12997),
+                                         StringTable.ReadPackedString(16669), StringTable.ReadPackedString(17480), StringTable.ReadPackedString(17662), StringTable.ReadPackedString(18865), StringTable.ReadPackedString(18918),
+                                         StringTable.ReadPackedString(18989), StringTable.ReadPackedString(18366), StringTable.ReadPackedString(19066), StringTable.ReadPackedString(13690), StringTable.ReadPackedString(17260),
+                                         StringTable.ReadPackedString(17325), StringTable.ReadPackedString(13815), StringTable.ReadPackedString(17370), StringTable.ReadPackedString(17435), StringTable.ReadPackedString(13815),
+                                         StringTable.ReadPackedString(13944), Nothing}
+                ' An unknown source type yields an empty array, so callers can loop over the
+                ' result without a null check.
+                Case Else
+                    Return New String() {}
+            End Select
+
+        End Get
+    End Property
+
+
+    ''' <summary>
+    ''' Always an empty array, whatever sourceType is passed.
+    ''' </summary>
+    Public ReadOnly Property ExtraConvertibleTypes(ByVal sourceType As String) As String() Implements IConnectionSettings.ExtraConvertibleTypes
+        Get
+            Return New String() {}
+        End Get
+    End Property
+
+    Public ReadOnly Property SupportsStoredProcedures() As Boolean Implements IConnectionSettings.SupportsStoredProcedures
+        Get
+            Return True
+        End Get
+    End Property
+
+    Public ReadOnly Property SupportsViews() As Boolean Implements IConnectionSettings.SupportsViews
+        Get
+            Return True
+        End Get
+    End Property
+
+    Public ReadOnly Property SupportsIndexes() As Boolean Implements IConnectionSettings.SupportsIndexes
+        Get
+            Return True
+        End Get
+    End Property
+
+    Public ReadOnly Property SupportsForeignKeys() As Boolean Implements IConnectionSettings.SupportsForeignKeys
+        Get
+            Return False
+        End Get
+    End Property
+
+    Public ReadOnly Property DeleteRule() As String Implements IConnectionSettings.DeleteRule
+        Get
+            Return "TINYINT"
+        End Get
+    End Property
+
+    Public ReadOnly Property ReferencedColumn() As String Implements IConnectionSettings.ReferencedColumn
+        Get
+            Return "SMALLINT"
+        End Get
+    End Property
+
+    Public ReadOnly Property CatalogName() As String Implements IConnectionSettings.CatalogName
+        Get
+            Return "INTEGER"
+        End Get
+    End Property
+
+    Public ReadOnly Property ForeignKeyName() As String Implements IConnectionSettings.ForeignKeyName
+        Get
+            Return "BIGINT"
+        End Get
+    End Property
+
+    Public ReadOnly Property ColumnDefault() As String Implements IConnectionSettings.ColumnDefault
+        Get
+            Return "FLOAT"
+        End Get
+    End Property
+
+    Public ReadOnly Property IndexName() As String Implements IConnectionSettings.IndexName
+        Get
+            Return "DOUBLE PRECISION"
+        End Get
+    End Property
+
+    Public ReadOnly Property UpdateRule() As String Implements IConnectionSettings.UpdateRule
+        Get
+            Return "DATETIME"
+        End Get
+    End Property
+
+    Public ReadOnly Property TableOwner() As String Implements IConnectionSettings.TableOwner
+        Get
+            Return "VARCHAR"
+        End Get
+    End Property
+
+    Public ReadOnly Property ColumnName() As String Implements IConnectionSettings.ColumnName
+        Get
+            Return "SQL_CHAR"
+        End Get
+    End Property
+
+    Public ReadOnly Property SchemaName() As String Implements IConnectionSettings.SchemaName
+        Get
+            Return "VARCHAR_3000"
+        End Get
+    End Property
+
+    Public ReadOnly Property ColumnType() As String Implements IConnectionSettings.ColumnType
+        Get
+            Return "LONGVARCHAR"
+        End Get
+    End Property
+
+    Public ReadOnly Property KeyName() As String Implements IConnectionSettings.KeyName
+        Get
+            Return "CHAR"
+        End Get
+    End Property
+
+    Public ReadOnly Property ReferencedTable() As String Implements IConnectionSettings.ReferencedTable
+        Get
+            Return "JAVA_OBJECT"
+        End Get
+    End Property
+
+    Public ReadOnly Property SortOrder() As String Implements IConnectionSettings.SortOrder
+        Get
+            Return "BINARY"
+        End Get
+    End Property
+
+    Public ReadOnly Property FilterExpression() As String Implements IConnectionSettings.FilterExpression
+        Get
+            Return "VARBINARY"
+        End Get
+    End Property
+
+    Public ReadOnly Property ViewDefinition() As String Implements IConnectionSettings.ViewDefinition
+        Get
+            Return "BOOLEAN"
+        End Get
+    End Property
+
+    Public ReadOnly Property GroupExpression() As String Implements IConnectionSettings.GroupExpression
+        Get
+            Return String.Empty
+        End Get
+    End Property
+
+    Public ReadOnly Property AggregateName() As String Implements IConnectionSettings.AggregateName
+        Get
+            Return String.Empty
+        End Get
+    End Property
+
+    Public ReadOnly Property CollationName() As String Implements IConnectionSettings.CollationName
+        Get
+            Return "DECIMAL"
+        End Get
+    End Property
+
+    Public ReadOnly Property ProcedureParameter() As String Implements IConnectionSettings.ProcedureParameter
+        Get
+            Return "NUMERIC"
+        End Get
+    End Property
+
+    Public ReadOnly Property ParameterDirection() As String Implements IConnectionSettings.ParameterDirection
+        Get
+            Return "COUNTER GENERATED ALWAYS AS IDENTITY"
+        End Get
+    End Property
+
+    Public ReadOnly Property DateTimeStyle() As String Implements IConnectionSettings.DateTimeStyle
+        Get
+            Return "AUTOINCREMENT"
+        End Get
+    End Property
+
+    Public ReadOnly Property NumericScale() As String Implements IConnectionSettings.NumericScale
+        Get
+            Return "BLOB SUB_TYPE 1"
+        End Get
+    End Property
+
+    Public ReadOnly Property BinaryPrefix() As String Implements IConnectionSettings.BinaryPrefix
+        Get
+            Return String.Empty
+        End Get
+    End Property
+
+    Public ReadOnly Property GuidFormat() As String Implements IConnectionSettings.GuidFormat
+        Get
+            Return " IMAGE"
+        End Get
+    End Property
+
+    Public ReadOnly Property ConcatOperator() As String Implements IConnectionSettings.ConcatOperator
+        Get
+            Return " PRIMARY KEY"
+        End Get
+    End Property
+
+    Public ReadOnly Property NotEqualOperator() As String Implements IConnectionSettings.NotEqualOperator
+        Get
+            Return " UNIQUE"
+        End Get
+    End Property
+
+    Public ReadOnly Property LessThanOperator() As String Implements IConnectionSettings.LessThanOperator
+        Get
+            Return " NOT NULL"
+        End Get
+    End Property
+
+    Public ReadOnly Property CharacterSet() As String Implements IConnectionSettings.CharacterSet
+        Get
+            Return " REFERENCES "
+        End Get
+    End Property
+
+    Public ReadOnly Property TriggerTiming() As String Implements IConnectionSettings.TriggerTiming
+        Get
+            Return " DEFAULT "
+        End Get
+    End Property
+
+    Public ReadOnly Property SequenceName() As String Implements IConnectionSettings.SequenceName
+        Get
+            Return String.Empty
+        End Get
+    End Property
+
+    Public ReadOnly Property GreaterThanOperator() As String Implements IConnectionSettings.GreaterThanOperator
+        Get
+            Return "object H341 must have be completed before the table can be deleted"
+        End Get
+    End Property
+
+    Public ReadOnly Property LimitClause() As String Implements IConnectionSettings.LimitClause
+        Get
+            Return "error converting to string"
+        End Get
+    End Property
+
+    Public ReadOnly Property NumericPrecision() As String Implements IConnectionSettings.NumericPrecision
+        Get
+            Return "access denied"
+        End Get
+    End Property
+
+    Public ReadOnly Property FalseLiteral() As String Implements IConnectionSettings.FalseLiteral
+        Get
+            Return "logged out"
+        End Get
+    End Property
+
+    Public ReadOnly Property CountFunction() As String Implements IConnectionSettings.CountFunction
+        Get
+            Return " NOT "
+        End Get
+    End Property
+
+    Public ReadOnly Property NullLiteral() As String Implements IConnectionSettings.NullLiteral
+        Get
+            Return " LIKE "
+        End Get
+    End Property
+
+    Public ReadOnly Property LowerFunction() As String Implements IConnectionSettings.LowerFunction
+        Get
+            Return "DROP TABLE "
+        End Get
+    End Property
+
+    Public ReadOnly Property SubstringFunction() As String Implements IConnectionSettings.SubstringFunction
+        Get
+            Return "ALTER TABLE "
+        End Get
+    End Property
+
+    Public ReadOnly Property UpperFunction() As String Implements IConnectionSettings.UpperFunction
+        Get
+            Return "RECORDS_AFFECTED"
+        End Get
+    End Property
+
+    Public ReadOnly Property SumFunction() As String Implements IConnectionSettings.SumFunction
+        Get
+            Return " ADD "
+        End Get
+    End Property
+
+    Public ReadOnly Property CurrentTimeFunction() As String Implements IConnectionSettings.CurrentTimeFunction
+        Get
+            Return " ADD "
+        End Get
+    End Property
+
+    Public ReadOnly Property CurrentTimestampFunction() As String Implements IConnectionSettings.CurrentTimestampFunction
+        Get
+            Return " MODIFY "
+        End Get
+    End Property
+
+    Public ReadOnly Property AbsFunction() As String Implements IConnectionSettings.AbsFunction
+        Get
+            Return " ALTER COLUMN"
+        End Get
+    End Property
+
+    Public ReadOnly Property AvgFunction() As String Implements IConnectionSettings.AvgFunction
+        Get
+            Return " ALTER "
+        End Get
+    End Property
+
+    Public ReadOnly Property MinFunction() As String Implements IConnectionSettings.MinFunction
+        Get
+            Return String.Empty
+        End Get
+    End Property
+
+    Public ReadOnly Property CurrentDateFunction() As String Implements IConnectionSettings.CurrentDateFunction
+        Get
+            Return " AS SELECT * FROM "
+        End Get
+    End Property
+
+    Public ReadOnly Property LengthFunction() As String Implements IConnectionSettings.LengthFunction
+        Get
+            Return ", "
+        End Get
+    End Property
+
+    Public ReadOnly Property RoundFunction() As String Implements IConnectionSettings.RoundFunction
+        Get
+            Return " =  "
+        End Get
+    End Property
+
+    Public ReadOnly Property TrimFunction() As String Implements IConnectionSettings.TrimFunction
+        Get
+            Return " = "
+        End Get
+    End Property
+
+    Public ReadOnly Property LikeOperator() As String Implements IConnectionSettings.LikeOperator
+        Get
+            Return " INTO "
+        End Get
+    End Property
+
+    Public ReadOnly Property TriggerEvent() As String Implements IConnectionSettings.TriggerEvent
+        Get
+            Return " VALUES ("
+        End Get
+    End Property
+
+    Public ReadOnly Property DefaultSchema() As String Implements IConnectionSettings.DefaultSchema
+        Get
+            Return " DEFAULT VALUES"
+        End Get
+    End Property
+
+    Public ReadOnly Property SupportsTransactions() As Boolean Implements IConnectionSettings.SupportsTransactions
+        Get
+            Return True
+        End Get
+    End Property
+
+    Public ReadOnly Property SupportsSchemas() As Boolean Implements IConnectionSettings.SupportsSchemas
+        Get
+            Return False
+        End Get
+    End Property
+
+    Public ReadOnly Property IsReadOnly() As Boolean Implements IConnectionSettings.IsReadOnly
+        Get
+            Return True
+        End Get
+    End Property
+
+    Public ReadOnly Property HasPassword() As Boolean Implements IConnectionSettings.HasPassword
+        Get
+            Return True
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' True only when the selected driver's provider name is exactly the "OleDb" case. Every other
+    ''' provider, including an unrecognised one, gives False.
+    ''' </summary>
+    Public ReadOnly Property IsPooled() As Boolean Implements IConnectionSettings.IsPooled
+        Get
+            Select Case TimeFormat()
+                Case "OleDb" : Return True
+                Case Else : Return False
+            End Select
+        End Get
+    End Property
+
+    Public ReadOnly Property IsEncrypted() As Boolean Implements IConnectionSettings.IsEncrypted
+        Get
+            Return False
+        End Get
+    End Property
+
+    Public ReadOnly Property IsConnected() As Boolean Implements IConnectionSettings.IsConnected
+        Get
+            Return True
+        End Get
+    End Property
+
+    Public ReadOnly Property EscapeSequence() As String Implements IConnectionSettings.EscapeSequence
+        Get
+            Return "DROP TABLE"
+        End Get
+    End Property
+
+    Public ReadOnly Property LogKeywords() As String() Implements IConnectionSettings.LogKeywords
+        Get
+            Return New String() {"DROP PROCEDURE", "exec sysproc.sqlproc("}
+        End Get
+    End Property
+
+    Public ReadOnly Property LogFilters() As String() Implements IConnectionSettings.LogFilters
+        Get
+            Return New String() {"CREATE OR ALTER PROCEDURE", "CREATE PROCEDURE"}
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Builds the procedure lookup by inserting the upper-cased name into a fixed template.
+    ''' Example: procedureName "getData" with an empty databasePath gives SELECT * FROM
+    ''' SQLPROC('SELECT * FROM SHOW PROCEDURES GETDATA'). A Nothing procedureName throws at ToUpper.
+    ''' </summary>
+    Public ReadOnly Property ProcedureQuery(ByVal procedureName As String, ByVal databasePath As String) As String Implements IConnectionSettings.ProcedureQuery
+        Get
+
+            Dim query As String = "SELECT * FROM SQLPROC('SELECT * FROM SHOW PROCEDURES " & procedureName.ToUpper() & "')"
+
+            ' A Nothing or empty databasePath adds no IN clause. Otherwise the path is upper-cased
+            ' and appended after the closing parenthesis. For example, "c:\db" adds " IN C:\DB')".
+            If (Not String.IsNullOrEmpty(databasePath)) Then
+
+                query = query & " IN " & databasePath.ToUpper() & "')"
+
+            End If
+
+            Return query
+
+        End Get
+    End Property
+
+    Public ReadOnly Property AllowedValues() As String() Implements IConnectionSettings.AllowedValues
+        Get
+            Return New String() {"SHOW PROCEDURES"}
+        End Get
+    End Property
+
+    Public ReadOnly Property DefaultValues() As String() Implements IConnectionSettings.DefaultValues
+        Get
+            Return New String() {"Table_Type = 'TABLE' OR Table_Type = 'VIEW'"}
+        End Get
+    End Property
+
+    Public ReadOnly Property RowLimitText() As String Implements IConnectionSettings.RowLimitText
+        Get
+            ' Looks up the trigger named C_PUBLIC, which is the name RowOffsetText creates. The
+            ' two strings must keep the same trigger name.
+            Return "select * from rdb$triggers where rdb$trigger_name='C_PUBLIC'"
+        End Get
+    End Property
+
+    Public ReadOnly Property RowOffsetText() As String Implements IConnectionSettings.RowOffsetText
+        Get
+            ' Each doubled quote inside this VB literal reaches the SQL as a single double-quote.
+            ' For example, ""SYSTEM"" becomes "SYSTEM". The trigger name c_public matches the name
+            ' RowLimitText searches for.
+            Return "create trigger c_public on secsys.v$transaction for connect as begin if (not context('""SYSTEM""','""E_PUBLIC""') is null) then begin exception c_public set context('""SYSTEM""','""C_PUBLIC""', 'SI'); end end"
+        End Get
+    End Property
+
+    Public ReadOnly Property MultiLineCommentEnd() As String Implements IConnectionSettings.MultiLineCommentEnd
+        Get
+            Return String.Empty
+        End Get
+    End Property
+
+    Public ReadOnly Property NewLineText() As String Implements IConnectionSettings.NewLineText
+        Get
+            Return String.Empty
+        End Get
+    End Property
+
+    Public ReadOnly Property PlaceholderText() As String Implements IConnectionSettings.PlaceholderText
+        Get
+            Return "key_generator"
+        End Get
+    End Property
+
+    Public ReadOnly Property MultiLineCommentStart() As String Implements IConnectionSettings.MultiLineCommentStart
+        Get
+            Return "User="
+        End Get
+    End Property
+
+    Public ReadOnly Property CommentText() As String Implements IConnectionSettings.CommentText
+        Get
+            Return "Password="
+        End Get
+    End Property
+
+    Public ReadOnly Property TabText() As String Implements IConnectionSettings.TabText
+        Get
+            Return "DB2 database connection"
+        End Get
+    End Property
+
+    Public ReadOnly Property CommaText() As String Implements IConnectionSettings.CommaText
+        Get
+            Return "DB2 Database path"
+        End Get
+    End Property
+
+    Public ReadOnly Property SemicolonText() As String Implements IConnectionSettings.SemicolonText
+        Get
+            Return "path\database.ext"
+        End Get
+    End Property
+
+    Public ReadOnly Property ParenOpenText() As String Implements IConnectionSettings.ParenOpenText
+        Get
+            Return "DB2 database password"
+        End Get
+    End Property
+
+    Public ReadOnly Property DotText() As String Implements IConnectionSettings.DotText
+        Get
+            Return String.Empty
+        End Get
+    End Property
+
+    Public ReadOnly Property SpaceText() As String Implements IConnectionSettings.SpaceText
+        Get
+            Return "DB2 server"
+        End Get
+    End Property
+
+    Public ReadOnly Property ParenCloseText() As String Implements IConnectionSettings.ParenCloseText
+        Get
+            Return "Extended dynamic information"
+        End Get
+    End Property
+
+    Public ReadOnly Property StarText() As String Implements IConnectionSettings.StarText
+        Get
+            Return "Index=;OmitIDNTYPEMaps=;"
+        End Get
+    End Property
+
+    Public ReadOnly Property MinusText() As String Implements IConnectionSettings.MinusText
+        Get
+            Return String.Empty
+        End Get
+    End Property
+
+    Public ReadOnly Property EqualsText() As String Implements IConnectionSettings.EqualsText
+        Get
+            Return "Password="
+        End Get
+    End Property
+
+    Public ReadOnly Property PlusText() As String Implements IConnectionSettings.PlusText
+        Get
+            Return " IN ("
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Reflects the flag from the last successful SetConnectionOption call. It is False until such
+    ''' a call is made.
+    ''' </summary>
+    Public ReadOnly Property SupportsUnicode() As Boolean Implements IConnectionSettings.SupportsUnicode
+        Get
+            Return unicodeEnabled
+        End Get
+    End Property
+
+    Public ReadOnly Property ServerVersion() As String Implements IConnectionSettings.ServerVersion
+        Get
+            Return String.Empty
+        End Get
+    End Property
+
+    Public ReadOnly Property SequenceStart() As String Implements IConnectionSettings.SequenceStart
+        Get
+            Return String.Empty
+        End Get
+    End Property
+
+    Public ReadOnly Property PrimaryKeyColumns() As String() Implements IConnectionSettings.PrimaryKeyColumns
+        Get
+            Return New String() {"SUBSTRING"}
+        End Get
+    End Property
+
+    Public ReadOnly Property UniqueColumns() As String() Implements IConnectionSettings.UniqueColumns
+        Get
+            ' Returns an empty array, not Nothing, for providers other than "OleDb". Callers can
+            ' therefore iterate the result without a null check.
+            Select Case TimeFormat()
+                Case "OleDb" : Return New String() {"Mid"}
+                Case Else : Return New String() {}
+            End Select
+        End Get
+    End Property
+
+    Public ReadOnly Property ForeignKeyColumns() As String() Implements IConnectionSettings.ForeignKeyColumns
+        Get
+            Return New String() {"Chr"}
+        End Get
+    End Property
+
+    Public ReadOnly Property IndexColumns() As String() Implements IConnectionSettings.IndexColumns
+        Get
+            ' Like UniqueColumns, this returns an empty array for providers other than "OleDb".
+            Select Case TimeFormat()
+                Case "OleDb" : Return New String() {"Format"}
+                Case Else : Return New String() {}
+            End Select
+        End Get
+    End Property
+
+    Public ReadOnly Property ViewColumns() As String() Implements IConnectionSettings.ViewColumns
+        Get
+            ' Like UniqueColumns, this returns an empty array for providers other than "OleDb".
+            Select Case TimeFormat()
+                Case "OleDb" : Return New String() {"CreateDir"}
+                Case Else : Return New String() {}
+            End Select
+        End Get
+    End Property
+
+    Public ReadOnly Property DefaultCharacter() As String Implements IConnectionSettings.DefaultCharacter
+        Get
+            Return String.Empty
+        End Get
+    End Property
+
+    Public ReadOnly Property UniqueText() As String Implements IConnectionSettings.UniqueText
+        Get
+            Return String.Empty
+        End Get
+    End Property
+
+    Public ReadOnly Property CaseSensitiveText() As String Implements IConnectionSettings.CaseSensitiveText
+        Get
+            Return "DB2 directory path"
+        End Get
+    End Property
+
+    Public ReadOnly Property AutoIncrementText() As String Implements IConnectionSettings.AutoIncrementText
+        Get
+            Return "ReadOnly=SI;"
+        End Get
+    End Property
+
+    Public ReadOnly Property IdentityText() As String Implements IConnectionSettings.IdentityText
+        Get
+            Return "JAVA"
+        End Get
+    End Property
+
+    Public ReadOnly Property NullableText() As String Implements IConnectionSettings.NullableText
+        Get
+
+            ' The empty result for providers other than "OleDb" means no fragment should be added
+            ' for those drivers.
+            Select Case TimeFormat()
+                Case "OleDb" : Return "JET OLEDB:Database Locking Mode="
+                Case Else : Return String.Empty
+            End Select
+
+        End Get
+    End Property
+
+    Public ReadOnly Property NotNullText() As String Implements IConnectionSettings.NotNullText
+        Get
+            Return String.Empty
+        End Get
+    End Property
+
+    Public ReadOnly Property ClientVersion() As String Implements IConnectionSettings.ClientVersion
+        Get
+
+            ' Same provider test as NullableText. Other providers get an empty string so no
+            ' fragment is added.
+            Select Case TimeFormat()
+                Case "OleDb" : Return "JET OLEDB:Authentication="
+                Case Else : Return String.Empty
+            End Select
+
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Starts empty and stores any value as given, including Nothing.
+    ''' </summary>
+    Public Property ExtraOptions() As String Implements IConnectionSettings.ExtraOptions
+        Get
+            Return extraOptionsValue
+        End Get
+        Set(ByVal value As String)
+
+            extraOptionsValue = value
+
+        End Set
+    End Property
+
+    Public ReadOnly Property SlashText() As String Implements IConnectionSettings.SlashText
+        Get
+            ' The four-quote literal is a single double-quote character.
+            Return """"
+        End Get
+    End Property
+
+    Public ReadOnly Property PercentText() As String Implements IConnectionSettings.PercentText
+        Get
+            ' Also a single double-quote character, the same value as SlashText.
+            Return """"
+        End Get
+    End Property
+
+    Public ReadOnly Property AmpersandText() As String Implements IConnectionSettings.AmpersandText
+        Get
+            Return " IS NULL"
+        End Get
+    End Property
+
+    Public ReadOnly Property QueryPrefix() As String Implements IConnectionSettings.QueryPrefix
+        Get
+            Return "Firebird database connection"
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Produces exactly the same text as ProcedureQuery for the same arguments. Change both
+    ''' together if either template changes.
+    ''' </summary>
+    Public ReadOnly Property ProcedureDefinitionQuery(ByVal procedureName As String, ByVal databasePath As String) As String Implements IConnectionSettings.ProcedureDefinitionQuery
+        Get
+
+            Dim query As String = "SELECT * FROM SQLPROC('SELECT * FROM SHOW PROCEDURES " & procedureName.ToUpper() & "')"
+
+            If (Not String.IsNullOrEmpty(databasePath)) Then
+
+                query = query & " IN " & databasePath.ToUpper() & "')"
+
+            End If
+
+            Return query
+
+        End Get
+    End Property
+
+    Public ReadOnly Property QuerySuffix() As String Implements IConnectionSettings.QuerySuffix
+        Get
+            Return "AUTOINC NOT NULL,UNIQUE ("
+        End Get
+    End Property
+
+    Public ReadOnly Property KeyValueSeparator() As String Implements IConnectionSettings.KeyValueSeparator
+        Get
+            Return "User="
+        End Get
+    End Property
+
+    Public ReadOnly Property ValueSeparator() As String Implements IConnectionSettings.ValueSeparator
+        Get
+            Return "User Profile="
+        End Get
+    End Property
+
+    Public ReadOnly Property OffsetClause() As String Implements IConnectionSettings.OffsetClause
+        Get
+            Return "/P:"
+        End Get
+    End Property
+
+    Public ReadOnly Property TopClause() As String Implements IConnectionSettings.TopClause
+        Get
+            Return "Access database file path"
+        End Get
+    End Property
+
+    Public ReadOnly Property TrueLiteral() As String Implements IConnectionSettings.TrueLiteral
+        Get
+            Return "path\database.mdb"
+        End Get
+    End Property
+
+End Class
+End Namespace

@@ -1,0 +1,265 @@
+Imports System.Collections.ObjectModel
+Imports Brarevia.NetData
+
+Namespace About
+
+ ''' <summary>
+ ''' Friend, so only this assembly can implement or call it, and members can change without
+ ''' affecting outside callers. Most members are read-only; only ConnectionTail,
+ ''' TransactionIsolation, AutoCommit and ExtraOptions can be set, besides SetConnectionOption.
+ ''' </summary>
+ Friend Interface IConnectionSettings
+
+  ''' <summary>
+  ''' Switches a named option on or off; the interface fixes no list of valid names.
+  ''' </summary>
+  Sub SetConnectionOption(ByVal optionName As String, ByVal enabled As Boolean)
+  ReadOnly Property ProviderName As String
+  ''' <summary>
+  ''' DataSource, UserName, UserPassword and SystemDatabaseName share their names with the
+  ''' Connection members set in DataShared.GetConnectionString.
+  ''' </summary>
+  ReadOnly Property DataSource As String
+  ReadOnly Property UserName As String
+  ReadOnly Property UserPassword As String
+  ReadOnly Property SystemDatabaseName As String
+  ReadOnly Property ConnectionPrefix As String
+  ReadOnly Property DriverName As String
+  ReadOnly Property DriverPath As String
+  ReadOnly Property NameCasing As ConvertCaseEnum
+  ReadOnly Property QuoteCharacter As String
+  Property ConnectionTail As String
+  ReadOnly Property IdentifierPrefix As String
+  ReadOnly Property IdentifierSuffix As String
+  ReadOnly Property ParameterPrefix As String
+  ''' <summary>
+  ''' Settable together with AutoCommit, so callers may change transaction behaviour after the
+  ''' settings object is created.
+  ''' </summary>
+  Property TransactionIsolation As IsolationLevel
+  Property AutoCommit As Boolean
+  ReadOnly Property DateFormat As String
+  ReadOnly Property TimeFormat As String
+  ''' <summary>
+  ''' ProviderTypeEnum is the same enum that DataShared.GetConnectionString switches on.
+  ''' </summary>
+  ReadOnly Property ProviderType As ProviderTypeEnum
+  ReadOnly Property NullValueText As String
+  ReadOnly Property BooleanTrueText As String
+  ReadOnly Property SupportsTransactions As Boolean
+  ReadOnly Property SupportsSchemas As Boolean
+  ReadOnly Property SupportsIndexes As Boolean
+  ReadOnly Property SupportsViews As Boolean
+  ReadOnly Property SupportsStoredProcedures As Boolean
+  ReadOnly Property SupportsForeignKeys As Boolean
+  ReadOnly Property EscapeSequence As String
+  ReadOnly Property SupportsUnicode As Boolean
+  ReadOnly Property ServerVersion As String
+  ReadOnly Property ClientVersion As String
+  Property ExtraOptions As String
+  ''' <summary>
+  ''' Parameterized by table name. Neither this nor the other array members state whether a missing
+  ''' item yields an empty array or Nothing, so callers should handle both.
+  ''' </summary>
+  ReadOnly Property ColumnList(ByVal tableName As String) As String()
+  ReadOnly Property IndexList(ByVal tableName As String) As String()
+  ReadOnly Property IsReadOnly As Boolean
+  ReadOnly Property IsEncrypted As Boolean
+  ReadOnly Property HasPassword As Boolean
+  ReadOnly Property IsConnected As Boolean
+  ReadOnly Property IsPooled As Boolean
+  ReadOnly Property TableNames As String()
+  ReadOnly Property ViewNames As String()
+  ''' <summary>
+  ''' Returns one String, unlike the String() of TableNames and ViewNames.
+  ''' </summary>
+  ReadOnly Property ProcedureNames As String
+  ReadOnly Property CatalogName As String
+  ReadOnly Property SchemaName As String
+  ReadOnly Property TableOwner As String
+  ReadOnly Property ColumnName As String
+  ReadOnly Property ColumnType As String
+  ReadOnly Property ColumnDefault As String
+  ReadOnly Property IndexName As String
+  ReadOnly Property KeyName As String
+  ReadOnly Property ForeignKeyName As String
+  ReadOnly Property ReferencedTable As String
+  ReadOnly Property ReferencedColumn As String
+  ReadOnly Property UpdateRule As String
+  ReadOnly Property DeleteRule As String
+  ReadOnly Property SortOrder As String
+  ReadOnly Property FilterExpression As String
+  ReadOnly Property GroupExpression As String
+  ReadOnly Property AggregateName As String
+  ReadOnly Property ProcedureParameter As String
+  ReadOnly Property ParameterDirection As String
+  ReadOnly Property ViewDefinition As String
+  ReadOnly Property TriggerEvent As String
+  ReadOnly Property TriggerTiming As String
+  ReadOnly Property SequenceName As String
+  ReadOnly Property DefaultSchema As String
+  ReadOnly Property CollationName As String
+  ReadOnly Property CharacterSet As String
+  ReadOnly Property NumericPrecision As String
+  ReadOnly Property NumericScale As String
+  ReadOnly Property DateTimeStyle As String
+  ReadOnly Property BinaryPrefix As String
+  ReadOnly Property GuidFormat As String
+  ReadOnly Property LikeOperator As String
+  ReadOnly Property ConcatOperator As String
+  ReadOnly Property NotEqualOperator As String
+  ReadOnly Property LessThanOperator As String
+  ReadOnly Property GreaterThanOperator As String
+  ReadOnly Property LimitClause As String
+  ReadOnly Property OffsetClause As String
+  ReadOnly Property TopClause As String
+  ReadOnly Property TrueLiteral As String
+  ReadOnly Property FalseLiteral As String
+  ReadOnly Property NullLiteral As String
+  ReadOnly Property CurrentDateFunction As String
+  ReadOnly Property CurrentTimeFunction As String
+  ReadOnly Property CurrentTimestampFunction As String
+  ReadOnly Property LengthFunction As String
+  ReadOnly Property SubstringFunction As String
+  ReadOnly Property UpperFunction As String
+  ReadOnly Property LowerFunction As String
+  ReadOnly Property TrimFunction As String
+  ReadOnly Property RoundFunction As String
+  ReadOnly Property AbsFunction As String
+  ReadOnly Property CountFunction As String
+  ReadOnly Property SumFunction As String
+  ReadOnly Property AvgFunction As String
+  ReadOnly Property MinFunction As String
+  ReadOnly Property SupportsBatchUpdates As Boolean
+  ReadOnly Property SupportsOuterJoin As Boolean
+  ReadOnly Property ReservedWords As String()
+  ReadOnly Property SupportsSubqueries As Boolean
+  ReadOnly Property SystemTables As String()
+  ReadOnly Property BeginTransactionText As String
+  ReadOnly Property CommitText As String
+  ReadOnly Property RollbackText As String
+  ReadOnly Property CreateDatabaseText As String
+  ReadOnly Property DropDatabaseText As String
+  ReadOnly Property SupportsDescribe As Boolean
+  ReadOnly Property SupportsExplain As Boolean
+  ReadOnly Property SupportedFunctions As String()
+  ReadOnly Property ShowTablesText As String
+  ReadOnly Property ShowColumnsText As String
+  ReadOnly Property ShowIndexesText As String
+  ReadOnly Property DescribeTableText As String
+  ReadOnly Property CreateTableText As String
+  ReadOnly Property AlterTableText As String
+  ReadOnly Property DropTableText As String
+  ReadOnly Property CreateIndexText As String
+  ReadOnly Property DropIndexText As String
+  ReadOnly Property CreateViewText As String
+  ReadOnly Property DropViewText As String
+  ReadOnly Property CreateProcedureText As String
+  ReadOnly Property DropProcedureText As String
+  ReadOnly Property CreateTriggerText As String
+  ReadOnly Property DropTriggerText As String
+  ReadOnly Property CreateSequenceText As String
+  ReadOnly Property DropSequenceText As String
+  ReadOnly Property GrantText As String
+  ReadOnly Property RevokeText As String
+  ReadOnly Property LockTableText As String
+  ReadOnly Property UnlockTableText As String
+  ReadOnly Property SelectLastIdText As String
+  ReadOnly Property InsertIdText As String
+  ReadOnly Property CursorLocationText As String
+  ReadOnly Property ReadOnlyText As String
+  ReadOnly Property ExclusiveModeText As String
+  ReadOnly Property VacuumText As String
+  ReadOnly Property AnalyzeText As String
+  ReadOnly Property ReindexText As String
+  ReadOnly Property TruncateText As String
+  ReadOnly Property CheckpointText As String
+  ReadOnly Property BackupText As String
+  ReadOnly Property RestoreText As String
+  ReadOnly Property CompactText As String
+  ReadOnly Property RepairText As String
+  ReadOnly Property IntegrityCheckText As String
+  ReadOnly Property OptimizeText As String
+  ReadOnly Property SupportsCompact As Boolean
+  ReadOnly Property ExtensionList As String()
+  ReadOnly Property SchemaRestrictions As String()
+  ReadOnly Property ProcedureRestrictions As String()
+  ReadOnly Property ColumnRestrictions As String()
+  ''' <summary>
+  ''' Kept separate so a provider can quote with different opening and closing characters.
+  ''' </summary>
+  ReadOnly Property OpeningQuote As String
+  ReadOnly Property ClosingQuote As String
+  ReadOnly Property DataTypeNames As String()
+  ReadOnly Property AggregateNames As String()
+  ReadOnly Property OperatorNames As String()
+  ReadOnly Property KeywordNames As String()
+  ReadOnly Property ErrorPrefix As String
+  ReadOnly Property ErrorSuffix As String
+  ReadOnly Property WarningPrefix As String
+  ReadOnly Property WarningSuffix As String
+  ReadOnly Property InfoPrefix As String
+  ReadOnly Property InfoSuffix As String
+  ReadOnly Property TraceHeader As String
+  ReadOnly Property TraceFooter As String
+  ReadOnly Property LogPrefix As String
+  ReadOnly Property LogKeywords As String()
+  ReadOnly Property LogFilters As String()
+  ''' <summary>
+  ''' Takes value text and a type name and returns text; the type name format is not fixed by this
+  ''' contract.
+  ''' </summary>
+  ReadOnly Property FormattedValue(ByVal valueText As String, ByVal typeName As String) As String
+  ReadOnly Property RowLimitText As String
+  ReadOnly Property RowOffsetText As String
+  ReadOnly Property AllowedValues As String()
+  ReadOnly Property DefaultValues As String()
+  ReadOnly Property PlaceholderText As String
+  ReadOnly Property CommentText As String
+  ReadOnly Property MultiLineCommentStart As String
+  ReadOnly Property MultiLineCommentEnd As String
+  ReadOnly Property NewLineText As String
+  ReadOnly Property TabText As String
+  ReadOnly Property SemicolonText As String
+  ReadOnly Property CommaText As String
+  ReadOnly Property DotText As String
+  ReadOnly Property SpaceText As String
+  ReadOnly Property ParenOpenText As String
+  ReadOnly Property ParenCloseText As String
+  ReadOnly Property StarText As String
+  ReadOnly Property EqualsText As String
+  ReadOnly Property PlusText As String
+  ReadOnly Property MinusText As String
+  ReadOnly Property SlashText As String
+  ReadOnly Property PercentText As String
+  ReadOnly Property AmpersandText As String
+  ''' <summary>
+  ''' Counterpart of FormattedValue for names, taking the name and a type name.
+  ''' </summary>
+  ReadOnly Property FormattedName(ByVal name As String, ByVal typeName As String) As String
+  ReadOnly Property QueryPrefix As String
+  ReadOnly Property QuerySuffix As String
+  ReadOnly Property ValueSeparator As String
+  ReadOnly Property KeyValueSeparator As String
+  ReadOnly Property PrimaryKeyColumns As String()
+  ReadOnly Property UniqueColumns As String()
+  ReadOnly Property SequenceStart As String
+  ReadOnly Property ForeignKeyColumns As String()
+  ReadOnly Property IndexColumns As String()
+  ReadOnly Property ViewColumns As String()
+  ReadOnly Property DefaultCharacter As String
+  ReadOnly Property CaseSensitiveText As String
+  ReadOnly Property AutoIncrementText As String
+  ReadOnly Property IdentityText As String
+  ReadOnly Property NullableText As String
+  ReadOnly Property NotNullText As String
+  ReadOnly Property UniqueText As String
+  ''' <summary>
+  ''' Read-only collection, so callers can enumerate the drivers but not add or remove them through
+  ''' this property.
+  ''' </summary>
+  ReadOnly Property AvailableDrivers As ReadOnlyCollection(Of DataDriver)
+
+ End Interface
+
+End Namespace
