@@ -209,7 +209,7 @@ Friend Class BackupForm
             strDestination &= "_"
             strDestination &= Format(Year(Now), "00")
             strDestination &= Format(Month(Now), "00")
-            strDestination &= Format(Day(Now), "00")
+            strDestination &= Format(DateAndTime.Day(Now), "00")
             strDestination &= "_"
             strDestination &= Format(Hour(Now), "00")
             strDestination &= Format(Minute(Now), "00")

@@ -371,8 +371,8 @@ Partial Friend Class ConnectionDialog
 
 			With _connection.ProviderDriver
 				'Display windows components
-				If (Not .cc1574aa0a74b8754d0d08b9844bafe1f) Then
-					If (.c3bde53baf3cea982778036ca701d0a94 = ProviderTypeEnum.Access) OrElse (.c3bde53baf3cea982778036ca701d0a94 = ProviderTypeEnum.SQLite) Then
+				If (Not .SupportsIndexes) Then
+					If (.ProviderType = ProviderTypeEnum.Access) OrElse (.ProviderType = ProviderTypeEnum.SQLite) Then
 						cmbDataSource.Enabled = False
 						cmbDataSource.Visible = False
 
@@ -396,16 +396,16 @@ Partial Friend Class ConnectionDialog
 						cmbDataSource.Enabled = False
 					End If
 				Else
-					LabDataSource.Enabled = connection.ProviderDriver.cc1574aa0a74b8754d0d08b9844bafe1f
-					cmbDataSource.Enabled = connection.ProviderDriver.cc1574aa0a74b8754d0d08b9844bafe1f
+					LabDataSource.Enabled = connection.ProviderDriver.SupportsIndexes
+					cmbDataSource.Enabled = connection.ProviderDriver.SupportsIndexes
 				End If
-				LabDatabaseName.Enabled = connection.ProviderDriver.c7262dbdc21d7413c498c75ee9f8f4fd0
-				txtDatabaseName.Enabled = connection.ProviderDriver.c7262dbdc21d7413c498c75ee9f8f4fd0
-				BtnBrowseDatabase.Enabled = connection.ProviderDriver.c55e8b2af01915e31967d38a245b24912
+				LabDatabaseName.Enabled = connection.ProviderDriver.SupportsViews
+				txtDatabaseName.Enabled = connection.ProviderDriver.SupportsViews
+				BtnBrowseDatabase.Enabled = connection.ProviderDriver.BrowseDatabase
 
-				LabSystemDatabase.Enabled = connection.ProviderDriver.c6afd688b927aacdeb2ed025235d05d47
-				txtSystemDatabase.Enabled = connection.ProviderDriver.c6afd688b927aacdeb2ed025235d05d47
-				BtnBrowseSystem.Enabled = connection.ProviderDriver.c6afd688b927aacdeb2ed025235d05d47
+				LabSystemDatabase.Enabled = connection.ProviderDriver.SupportsForeignKeys
+				txtSystemDatabase.Enabled = connection.ProviderDriver.SupportsForeignKeys
+				BtnBrowseSystem.Enabled = connection.ProviderDriver.SupportsForeignKeys
 
 				If connection.Supports(Brarevia.NetData.SupportsEnum.Authentication) Then
                     LabUserName.Enabled = True
@@ -432,17 +432,17 @@ Partial Friend Class ConnectionDialog
                     txtUserPassword.Width = cmbDataSource.Width
                 End If
 
-                ChkOSAuthentication.Enabled = .c4883a47d8ed717b0eb2ec94e00840bfa
-                ChkOSAuthentication.Checked = (.c4883a47d8ed717b0eb2ec94e00840bfa AndAlso .ceb4282c25760db1ad2282299e3d67c56)
+                ChkOSAuthentication.Enabled = .IsEncrypted
+                ChkOSAuthentication.Checked = (.IsEncrypted AndAlso .AutoCommit)
 
-				If (connection.ProviderDriver.c55e8b2af01915e31967d38a245b24912) Then
-					Extensions = Split(connection.ProviderDriver.c5b07515953effcca8e60ca0fc5fd0cb7, ",")
+				If (connection.ProviderDriver.BrowseDatabase) Then
+					Extensions = Split(connection.ProviderDriver.ParameterPrefix, ",")
 					With DialogOpenDb
 						.CheckFileExists = True
 						.CheckPathExists = True
 						' The first listed extension is the database file extension.
 						.DefaultExt = Extensions(0)
-                        .Filter = connection.ProviderDriver.c8cb95feba2398a79f38f678a10962b41 + StringTable.ReadPackedString(82745) + Extensions(0)
+                        .Filter = connection.ProviderDriver.FileDescription + StringTable.ReadPackedString(82745) + Extensions(0)
                         .FilterIndex = 1
 						.Multiselect = False
 						.ShowHelp = False
@@ -455,7 +455,7 @@ Partial Friend Class ConnectionDialog
 						.CheckPathExists = True
 						.CreatePrompt = True
 						.DefaultExt = Extensions(0)
-                        .Filter = connection.ProviderDriver.c8cb95feba2398a79f38f678a10962b41 + StringTable.ReadPackedString(82745) + Extensions(0)
+                        .Filter = connection.ProviderDriver.FileDescription + StringTable.ReadPackedString(82745) + Extensions(0)
                         .FilterIndex = 1
 						.OverwritePrompt = True
 						.ShowHelp = False
@@ -463,8 +463,8 @@ Partial Friend Class ConnectionDialog
 					End With
                 End If
 
-                If (connection.ProviderDriver.c6afd688b927aacdeb2ed025235d05d47 = True) Then
-					Extensions = Split(connection.ProviderDriver.c5b07515953effcca8e60ca0fc5fd0cb7, ",")
+                If (connection.ProviderDriver.SupportsForeignKeys = True) Then
+					Extensions = Split(connection.ProviderDriver.ParameterPrefix, ",")
 					With DialogOpenSystemDb
 						.CheckFileExists = True
 						.CheckPathExists = True

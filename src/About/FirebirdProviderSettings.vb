@@ -16,7 +16,7 @@ Friend Class FirebirdProviderSettings
     ''' <summary>
     ''' Starting value returned by ConnectionTail until the setter replaces it.
     ''' </summary>
-    Private connectionTailValue As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=;"
+    Private connectionTailValue As String = String.Empty
     ''' <summary>
     ''' Holds only drivers added by the constructor. Its order decides which entry wins when several
     ''' share a name in SetConnectionOption.
@@ -42,7 +42,7 @@ Friend Class FirebirdProviderSettings
 
         ' This is the only place in this class that fills the driver list. If this call adds
         ' nothing, the list stays empty and every SetConnectionOption call throws.
-        DataShared.AddDriverIfRegistered(drivers, New DataDriver("Firebird", "OleDb", ProviderTypeEnum.Firebird))
+        DataShared.AddDriverIfRegistered(drivers, New DataDriver("Firebird", "FirebirdSql.Data.FirebirdClient", ProviderTypeEnum.Firebird))
 
     End Sub
 
@@ -87,11 +87,11 @@ Friend Class FirebirdProviderSettings
                 ' that is already loaded is therefore reused, and Assembly.Load runs only
                 ' otherwise. Assembly.Load throws FileNotFoundException when the assembly cannot
                 ' be found.
-                Return If(DataShared.FindLoadedAssembly("Firebird.v2"), System.Reflection.Assembly.Load("Firebird.v2"))
+                Return If(DataShared.FindLoadedAssembly("FirebirdSql.Data.FirebirdClient"), System.Reflection.Assembly.Load("FirebirdSql.Data.FirebirdClient"))
             ElseIf (Environment.Version.Major = 8) Then
-                Return If(DataShared.FindLoadedAssembly("Firebird.v2"), System.Reflection.Assembly.Load("Firebird.v2"))
+                Return If(DataShared.FindLoadedAssembly("FirebirdSql.Data.FirebirdClient"), System.Reflection.Assembly.Load("FirebirdSql.Data.FirebirdClient"))
             ElseIf (Environment.Version.Major = 9) Then
-                Return If(DataShared.FindLoadedAssembly("Firebird.v2"), System.Reflection.Assembly.Load("Firebird.v2"))
+                Return If(DataShared.FindLoadedAssembly("FirebirdSql.Data.FirebirdClient"), System.Reflection.Assembly.Load("FirebirdSql.Data.FirebirdClient"))
             Else
                 Throw New NotSupportedException
             End If
@@ -102,43 +102,43 @@ Friend Class FirebirdProviderSettings
 
     Public ReadOnly Property DataSource() As String Implements IConnectionSettings.DataSource
         Get
-            Return "A."
+            Return "FirebirdSql.Data.FirebirdClient.FbCommand"
         End Get
     End Property
 
     Public ReadOnly Property UserName() As String Implements IConnectionSettings.UserName
         Get
-            Return "A[]"
+            Return "FirebirdSql.Data.FirebirdClient.FbCommandBuilder"
         End Get
     End Property
 
     Public ReadOnly Property UserPassword() As String Implements IConnectionSettings.UserPassword
         Get
-            Return "A#"
+            Return "FirebirdSql.Data.FirebirdClient.FbConnection"
         End Get
     End Property
 
     Public ReadOnly Property SystemDatabaseName() As String Implements IConnectionSettings.SystemDatabaseName
         Get
-            Return "@A"
+            Return "FirebirdSql.Data.FirebirdClient.FbConnectionStringBuilder"
         End Get
     End Property
 
     Public ReadOnly Property DriverName() As String Implements IConnectionSettings.DriverName
         Get
-            Return "#A"
+            Return "FirebirdSql.Data.FirebirdClient.FbDataAdapter"
         End Get
     End Property
 
     Public ReadOnly Property ConnectionPrefix() As String Implements IConnectionSettings.ConnectionPrefix
         Get
-            Return "${"
+            Return "FirebirdSql.Data.FirebirdClient.FbParameter"
         End Get
     End Property
 
-    Public ReadOnly Property DriverPath() As String Implements IConnectionSettings.DriverPath
+    Public ReadOnly Property CommandClassName() As String Implements IConnectionSettings.CommandClassName
         Get
-            Return "}"
+            Return "FirebirdSql.Data.FirebirdClient.FbCommand"
         End Get
     End Property
 
@@ -298,7 +298,7 @@ Friend Class FirebirdProviderSettings
 
     Public ReadOnly Property IdentifierSuffix() As String Implements IConnectionSettings.IdentifierSuffix
         Get
-            Return "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=;"
+            Return "SYSDBA"
         End Get
     End Property
 
@@ -322,7 +322,7 @@ Friend Class FirebirdProviderSettings
 
     Public ReadOnly Property ParameterPrefix() As String Implements IConnectionSettings.ParameterPrefix
         Get
-            Return "Sconosciuto"
+            Return "fdb"
         End Get
     End Property
 
@@ -586,9 +586,12 @@ Friend Class FirebirdProviderSettings
     Public ReadOnly Property DateFormat() As String Implements IConnectionSettings.DateFormat
         Get
 
-            ' Maps the selected driver's provider name to a connection-string provider fragment.
-            ' Any provider name other than the two listed gives an empty string.
+            ' Maps the selected driver's provider name to its parameter marker, or for the two
+            ' OleDb-style names to a connection-string provider fragment. Any other name gives an
+            ' empty string.
             Select Case TimeFormat()
+
+                Case "FirebirdSql.Data.FirebirdClient" : Return "@"
 
                 Case "OleDb" : Return "Provider=Microsoft.Jet.OLEDB.4.0"
 
@@ -741,13 +744,13 @@ Friend Class FirebirdProviderSettings
 
     Public ReadOnly Property NullValueText() As String Implements IConnectionSettings.NullValueText
         Get
-            Return String.Empty
+            Return """"
         End Get
     End Property
 
     Public ReadOnly Property BooleanTrueText() As String Implements IConnectionSettings.BooleanTrueText
         Get
-            Return String.Empty
+            Return """"
         End Get
     End Property
 
@@ -757,7 +760,7 @@ Friend Class FirebirdProviderSettings
     ''' lengths, from 10 up to 22 entries, and several contain Nothing elements. Callers must not
     ''' assume a fixed length and must skip null entries.
     ''' </summary>
-    Public ReadOnly Property ConvertibleTypes(ByVal sourceType As String) As String() Implements IConnectionSettings.ConvertibleTypes
+    Public ReadOnly Property SplitLines(ByVal sourceType As String) As String() Implements IConnectionSettings.SplitLines
         Get
 
             Select Case sourceType
@@ -829,7 +832,7 @@ Friend Class FirebirdProviderSettings
     ''' <summary>
     ''' Always an empty array, whatever sourceType is passed.
     ''' </summary>
-    Public ReadOnly Property ExtraConvertibleTypes(ByVal sourceType As String) As String() Implements IConnectionSettings.ExtraConvertibleTypes
+    Public ReadOnly Property RequiredAssemblies(ByVal sourceType As String) As String() Implements IConnectionSettings.RequiredAssemblies
         Get
             Return New String() {}
         End Get
@@ -861,97 +864,97 @@ Friend Class FirebirdProviderSettings
 
     Public ReadOnly Property DeleteRule() As String Implements IConnectionSettings.DeleteRule
         Get
-            Return "TINYINT"
+            Return "ABS($exp0)"
         End Get
     End Property
 
     Public ReadOnly Property ReferencedColumn() As String Implements IConnectionSettings.ReferencedColumn
         Get
-            Return "SMALLINT"
+            Return "CAST($exp0 AS BLOB)"
         End Get
     End Property
 
     Public ReadOnly Property CatalogName() As String Implements IConnectionSettings.CatalogName
         Get
-            Return "INTEGER"
+            Return "CAST($exp0 AS SMALLINT)"
         End Get
     End Property
 
     Public ReadOnly Property ForeignKeyName() As String Implements IConnectionSettings.ForeignKeyName
         Get
-            Return "BIGINT"
+            Return "CAST($exp0 AS TIMESTAMP)"
         End Get
     End Property
 
     Public ReadOnly Property ColumnDefault() As String Implements IConnectionSettings.ColumnDefault
         Get
-            Return "FLOAT"
+            Return "CAST($exp0 AS DECIMAL(18,4))"
         End Get
     End Property
 
     Public ReadOnly Property IndexName() As String Implements IConnectionSettings.IndexName
         Get
-            Return "DOUBLE PRECISION"
+            Return "CAST($exp0 AS DOUBLE PRECISION)"
         End Get
     End Property
 
     Public ReadOnly Property UpdateRule() As String Implements IConnectionSettings.UpdateRule
         Get
-            Return "DATETIME"
+            Return "CAST($exp0 AS CHAR(38))"
         End Get
     End Property
 
     Public ReadOnly Property TableOwner() As String Implements IConnectionSettings.TableOwner
         Get
-            Return "VARCHAR"
+            Return "CAST($exp0 AS INTEGER)"
         End Get
     End Property
 
     Public ReadOnly Property ColumnName() As String Implements IConnectionSettings.ColumnName
         Get
-            Return "SQL_CHAR"
+            Return "CAST($exp0 AS BIGINT)"
         End Get
     End Property
 
     Public ReadOnly Property SchemaName() As String Implements IConnectionSettings.SchemaName
         Get
-            Return "VARCHAR_3000"
+            Return "CAST($exp0 AS SMALLINT)"
         End Get
     End Property
 
     Public ReadOnly Property ColumnType() As String Implements IConnectionSettings.ColumnType
         Get
-            Return "LONGVARCHAR"
+            Return "CAST($exp0 AS FLOAT)"
         End Get
     End Property
 
     Public ReadOnly Property KeyName() As String Implements IConnectionSettings.KeyName
         Get
-            Return "CHAR"
+            Return "CAST($exp0 AS VARCHAR(8000))"
         End Get
     End Property
 
     Public ReadOnly Property ReferencedTable() As String Implements IConnectionSettings.ReferencedTable
         Get
-            Return "JAVA_OBJECT"
+            Return "CAST($exp0 AS TIME)"
         End Get
     End Property
 
     Public ReadOnly Property SortOrder() As String Implements IConnectionSettings.SortOrder
         Get
-            Return "BINARY"
+            Return "$exp0 || $exp1"
         End Get
     End Property
 
     Public ReadOnly Property FilterExpression() As String Implements IConnectionSettings.FilterExpression
         Get
-            Return "VARBINARY"
+            Return "$exp0 || $exp1 || $exp2"
         End Get
     End Property
 
     Public ReadOnly Property ViewDefinition() As String Implements IConnectionSettings.ViewDefinition
         Get
-            Return "BOOLEAN"
+            Return "EXTRACT(DAY FROM $exp0)"
         End Get
     End Property
 
@@ -969,7 +972,7 @@ Friend Class FirebirdProviderSettings
 
     Public ReadOnly Property CollationName() As String Implements IConnectionSettings.CollationName
         Get
-            Return "DECIMAL"
+            Return "EXTRACT(HOUR FROM $exp0)"
         End Get
     End Property
 
@@ -987,55 +990,55 @@ Friend Class FirebirdProviderSettings
 
     Public ReadOnly Property DateTimeStyle() As String Implements IConnectionSettings.DateTimeStyle
         Get
-            Return "AUTOINCREMENT"
+            Return "COALESCE($exp0, $exp1)"
         End Get
     End Property
 
     Public ReadOnly Property NumericScale() As String Implements IConnectionSettings.NumericScale
         Get
-            Return "BLOB SUB_TYPE 1"
+            Return "IIF($exp0, $exp1, $exp2)"
         End Get
     End Property
 
     Public ReadOnly Property BinaryPrefix() As String Implements IConnectionSettings.BinaryPrefix
         Get
-            Return String.Empty
+            Return "POSITION($exp1 IN $exp0)"
         End Get
     End Property
 
     Public ReadOnly Property GuidFormat() As String Implements IConnectionSettings.GuidFormat
         Get
-            Return " IMAGE"
+            Return "LOWER($exp0)"
         End Get
     End Property
 
     Public ReadOnly Property ConcatOperator() As String Implements IConnectionSettings.ConcatOperator
         Get
-            Return " PRIMARY KEY"
+            Return "LEFT($exp0, $exp1)"
         End Get
     End Property
 
     Public ReadOnly Property NotEqualOperator() As String Implements IConnectionSettings.NotEqualOperator
         Get
-            Return " UNIQUE"
+            Return "CHAR_LENGTH($exp0)"
         End Get
     End Property
 
     Public ReadOnly Property LessThanOperator() As String Implements IConnectionSettings.LessThanOperator
         Get
-            Return " NOT NULL"
+            Return "SUBSTRING($exp0 FROM $exp1 FOR $exp2)"
         End Get
     End Property
 
     Public ReadOnly Property CharacterSet() As String Implements IConnectionSettings.CharacterSet
         Get
-            Return " REFERENCES "
+            Return "EXTRACT(MINUTE FROM $exp0)"
         End Get
     End Property
 
     Public ReadOnly Property TriggerTiming() As String Implements IConnectionSettings.TriggerTiming
         Get
-            Return " DEFAULT "
+            Return "EXTRACT(MONTH FROM $exp0)"
         End Get
     End Property
 
@@ -1047,19 +1050,19 @@ Friend Class FirebirdProviderSettings
 
     Public ReadOnly Property GreaterThanOperator() As String Implements IConnectionSettings.GreaterThanOperator
         Get
-            Return "object H341 must have be completed before the table can be deleted"
+            Return "REPLACE($exp0, $exp1, $exp2)"
         End Get
     End Property
 
     Public ReadOnly Property LimitClause() As String Implements IConnectionSettings.LimitClause
         Get
-            Return "error converting to string"
+            Return "RIGHT($exp0, $exp1)"
         End Get
     End Property
 
     Public ReadOnly Property NumericPrecision() As String Implements IConnectionSettings.NumericPrecision
         Get
-            Return "access denied"
+            Return "EXTRACT(SECOND FROM $exp0)"
         End Get
     End Property
 
@@ -1161,19 +1164,19 @@ Friend Class FirebirdProviderSettings
 
     Public ReadOnly Property LikeOperator() As String Implements IConnectionSettings.LikeOperator
         Get
-            Return " INTO "
+            Return "UPPER($exp0)"
         End Get
     End Property
 
     Public ReadOnly Property TriggerEvent() As String Implements IConnectionSettings.TriggerEvent
         Get
-            Return " VALUES ("
+            Return "EXTRACT(WEEK FROM $exp0)"
         End Get
     End Property
 
     Public ReadOnly Property DefaultSchema() As String Implements IConnectionSettings.DefaultSchema
         Get
-            Return " DEFAULT VALUES"
+            Return "EXTRACT(YEAR FROM $exp0)"
         End Get
     End Property
 
@@ -1185,7 +1188,7 @@ Friend Class FirebirdProviderSettings
 
     Public ReadOnly Property SupportsSchemas() As Boolean Implements IConnectionSettings.SupportsSchemas
         Get
-            Return False
+            Return True
         End Get
     End Property
 
@@ -1202,13 +1205,13 @@ Friend Class FirebirdProviderSettings
     End Property
 
     ''' <summary>
-    ''' True only when the selected driver's provider name is exactly the "OleDb" case. Every other
+    ''' True only when the selected driver's provider name is exactly the Firebird client. Every other
     ''' provider, including an unrecognised one, gives False.
     ''' </summary>
     Public ReadOnly Property IsPooled() As Boolean Implements IConnectionSettings.IsPooled
         Get
             Select Case TimeFormat()
-                Case "OleDb" : Return True
+                Case "FirebirdSql.Data.FirebirdClient" : Return True
                 Case Else : Return False
             End Select
         End Get
@@ -1222,13 +1225,13 @@ Friend Class FirebirdProviderSettings
 
     Public ReadOnly Property IsConnected() As Boolean Implements IConnectionSettings.IsConnected
         Get
-            Return True
+            Return False
         End Get
     End Property
 
     Public ReadOnly Property EscapeSequence() As String Implements IConnectionSettings.EscapeSequence
         Get
-            Return "DROP TABLE"
+            Return " AS "
         End Get
     End Property
 
@@ -1249,7 +1252,7 @@ Friend Class FirebirdProviderSettings
     ''' Example: procedureName "getData" with an empty databasePath gives SELECT * FROM
     ''' SQLPROC('SELECT * FROM SHOW PROCEDURES GETDATA'). A Nothing procedureName throws at ToUpper.
     ''' </summary>
-    Public ReadOnly Property ProcedureQuery(ByVal procedureName As String, ByVal databasePath As String) As String Implements IConnectionSettings.ProcedureQuery
+    Public ReadOnly Property FormattedValue(ByVal procedureName As String, ByVal databasePath As String) As String Implements IConnectionSettings.FormattedValue
         Get
 
             Dim query As String = "SELECT * FROM SQLPROC('SELECT * FROM SHOW PROCEDURES " & procedureName.ToUpper() & "')"
@@ -1560,10 +1563,10 @@ Friend Class FirebirdProviderSettings
     End Property
 
     ''' <summary>
-    ''' Produces exactly the same text as ProcedureQuery for the same arguments. Change both
+    ''' Produces exactly the same text as FormattedValue for the same arguments. Change both
     ''' together if either template changes.
     ''' </summary>
-    Public ReadOnly Property ProcedureDefinitionQuery(ByVal procedureName As String, ByVal databasePath As String) As String Implements IConnectionSettings.ProcedureDefinitionQuery
+    Public ReadOnly Property FormattedName(ByVal procedureName As String, ByVal databasePath As String) As String Implements IConnectionSettings.FormattedName
         Get
 
             Dim query As String = "SELECT * FROM SQLPROC('SELECT * FROM SHOW PROCEDURES " & procedureName.ToUpper() & "')"
@@ -1599,19 +1602,179 @@ Friend Class FirebirdProviderSettings
 
     Public ReadOnly Property OffsetClause() As String Implements IConnectionSettings.OffsetClause
         Get
-            Return "/P:"
+            Return "TRIM($exp0)"
         End Get
     End Property
 
     Public ReadOnly Property TopClause() As String Implements IConnectionSettings.TopClause
         Get
-            Return "Access database file path"
+            Return "TRIM(LEADING FROM $exp0)"
         End Get
     End Property
 
     Public ReadOnly Property TrueLiteral() As String Implements IConnectionSettings.TrueLiteral
         Get
-            Return "path\database.mdb"
+            Return "TRIM(TRAILING FROM $exp0)"
+        End Get
+    End Property
+
+    Public ReadOnly Property format_date_sql() As String Implements IConnectionSettings.format_date_sql
+        Get
+            Return "yyyy-MM-dd HH:mm:ss"
+        End Get
+    End Property
+
+    Public ReadOnly Property format_ts_sql() As String Implements IConnectionSettings.format_ts_sql
+        Get
+            Return "yyyy-MM-dd HH:mm:ss"
+        End Get
+    End Property
+
+    Public ReadOnly Property format_dt() As String Implements IConnectionSettings.format_dt
+        Get
+            Return "yyyy-MM-dd"
+        End Get
+    End Property
+
+    Public ReadOnly Property format_dt_sql() As String Implements IConnectionSettings.format_dt_sql
+        Get
+            Return "yyyy-MM-dd"
+        End Get
+    End Property
+
+    Public ReadOnly Property IsMsAccess() As Boolean Implements IConnectionSettings.IsMsAccess
+        Get
+            Return ProviderType = Brarevia.NetData.ProviderTypeEnum.Access
+        End Get
+    End Property
+
+    Public ReadOnly Property BrowseDatabase() As Boolean Implements IConnectionSettings.BrowseDatabase
+        Get
+            Return True
+        End Get
+    End Property
+
+    Public ReadOnly Property FileDescription() As String Implements IConnectionSettings.FileDescription
+        Get
+            Return "Firebird database"
+        End Get
+    End Property
+
+    Public ReadOnly Property DBH_CreateBooleanColumn() As String Implements IConnectionSettings.DBH_CreateBooleanColumn
+        Get
+            Return "SMALLINT"
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Only the type is kept without auto-numbering; an auto-numbered column takes the whole
+    ''' clause, which TryCreateTable closes with ")". The same holds for the two below.
+    ''' </summary>
+    Public ReadOnly Property DBH_CreateShortColumn() As String Implements IConnectionSettings.DBH_CreateShortColumn
+        Get
+            Return "SMALLINT GENERATED BY DEFAULT AS IDENTITY (START WITH 1"
+        End Get
+    End Property
+
+    Public ReadOnly Property DBH_CreateIntegerColumn() As String Implements IConnectionSettings.DBH_CreateIntegerColumn
+        Get
+            Return "INTEGER GENERATED BY DEFAULT AS IDENTITY (START WITH 1"
+        End Get
+    End Property
+
+    Public ReadOnly Property DBH_CreateLongColumn() As String Implements IConnectionSettings.DBH_CreateLongColumn
+        Get
+            Return "BIGINT GENERATED BY DEFAULT AS IDENTITY (START WITH 1"
+        End Get
+    End Property
+
+    Public ReadOnly Property DBH_CreateSingleColumn() As String Implements IConnectionSettings.DBH_CreateSingleColumn
+        Get
+            Return "FLOAT"
+        End Get
+    End Property
+
+    Public ReadOnly Property DBH_CreateDecimalColumn() As String Implements IConnectionSettings.DBH_CreateDecimalColumn
+        Get
+            Return "DECIMAL(18,4)"
+        End Get
+    End Property
+
+    Public ReadOnly Property DBH_CreateDoubleColumn() As String Implements IConnectionSettings.DBH_CreateDoubleColumn
+        Get
+            Return "DOUBLE PRECISION"
+        End Get
+    End Property
+
+    Public ReadOnly Property DBH_CreateDateColumn() As String Implements IConnectionSettings.DBH_CreateDateColumn
+        Get
+            Return "TIMESTAMP"
+        End Get
+    End Property
+
+    Public ReadOnly Property DBH_CreateTimeColumn() As String Implements IConnectionSettings.DBH_CreateTimeColumn
+        Get
+            Return "TIME"
+        End Get
+    End Property
+
+    Public ReadOnly Property DBH_CreateTextColumn() As String Implements IConnectionSettings.DBH_CreateTextColumn
+        Get
+            Return "VARCHAR([Length])"
+        End Get
+    End Property
+
+    Public ReadOnly Property DBH_CreateMemoColumn() As String Implements IConnectionSettings.DBH_CreateMemoColumn
+        Get
+            Return "BLOB(80,1)"
+        End Get
+    End Property
+
+    Public ReadOnly Property DBH_CreateGuidColumn() As String Implements IConnectionSettings.DBH_CreateGuidColumn
+        Get
+            Return "CHAR(38)"
+        End Get
+    End Property
+
+    Public ReadOnly Property DBH_CreateBinaryColumn() As String Implements IConnectionSettings.DBH_CreateBinaryColumn
+        Get
+            Return "BLOB"
+        End Get
+    End Property
+
+    Public ReadOnly Property DBH_BeginCreateIndex() As String Implements IConnectionSettings.DBH_BeginCreateIndex
+        Get
+            Return String.Empty
+        End Get
+    End Property
+
+    Public ReadOnly Property DBH_EndCreateIndex() As String Implements IConnectionSettings.DBH_EndCreateIndex
+        Get
+            Return String.Empty
+        End Get
+    End Property
+
+    Public ReadOnly Property DBH_ConstraintName() As String Implements IConnectionSettings.DBH_ConstraintName
+        Get
+            Return String.Empty
+        End Get
+    End Property
+
+    Public ReadOnly Property DBH_ConstraintColumns() As String Implements IConnectionSettings.DBH_ConstraintColumns
+        Get
+            Return String.Empty
+        End Get
+    End Property
+
+    Public ReadOnly Property DBH_IndexName() As String Implements IConnectionSettings.DBH_IndexName
+        Get
+            Return String.Empty
+        End Get
+    End Property
+
+    Public ReadOnly Property DBH_CreateTable() As String() Implements IConnectionSettings.DBH_CreateTable
+        Get
+            Return New String() {"CREATE TABLE [Table] ([Columns])"}
         End Get
     End Property
 

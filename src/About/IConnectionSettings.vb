@@ -25,7 +25,7 @@ Namespace About
   ReadOnly Property SystemDatabaseName As String
   ReadOnly Property ConnectionPrefix As String
   ReadOnly Property DriverName As String
-  ReadOnly Property DriverPath As String
+  ReadOnly Property CommandClassName As String
   ReadOnly Property NameCasing As ConvertCaseEnum
   ReadOnly Property QuoteCharacter As String
   Property ConnectionTail As String
@@ -58,11 +58,11 @@ Namespace About
   ReadOnly Property ClientVersion As String
   Property ExtraOptions As String
   ''' <summary>
-  ''' Parameterized by table name. Neither this nor the other array members state whether a missing
+  ''' Keyed by code template. Neither this nor the other array members state whether a missing
   ''' item yields an empty array or Nothing, so callers should handle both.
   ''' </summary>
-  ReadOnly Property ColumnList(ByVal tableName As String) As String()
-  ReadOnly Property IndexList(ByVal tableName As String) As String()
+  ReadOnly Property SplitLines(ByVal sourceCode As String) As String()
+  ReadOnly Property RequiredAssemblies(ByVal sourceCode As String) As String()
   ReadOnly Property IsReadOnly As Boolean
   ReadOnly Property IsEncrypted As Boolean
   ReadOnly Property HasPassword As Boolean
@@ -259,6 +259,36 @@ Namespace About
   ''' this property.
   ''' </summary>
   ReadOnly Property AvailableDrivers As ReadOnlyCollection(Of DataDriver)
+  Default ReadOnly Property ProviderAssembly(ByVal assemblyName As String) As System.Reflection.Assembly
+  ReadOnly Property format_date_sql As String
+  ReadOnly Property format_ts_sql As String
+  ReadOnly Property format_dt As String
+  ReadOnly Property format_dt_sql As String
+  ReadOnly Property IsMsAccess As Boolean
+  ReadOnly Property BrowseDatabase As Boolean
+  ReadOnly Property FileDescription As String
+  ''' <summary>
+  ''' Column type templates for TryCreateTable, with [Length], [Table] and [Column] placeholders.
+  ''' </summary>
+  ReadOnly Property DBH_CreateBooleanColumn As String
+  ReadOnly Property DBH_CreateShortColumn As String
+  ReadOnly Property DBH_CreateIntegerColumn As String
+  ReadOnly Property DBH_CreateLongColumn As String
+  ReadOnly Property DBH_CreateSingleColumn As String
+  ReadOnly Property DBH_CreateDecimalColumn As String
+  ReadOnly Property DBH_CreateDoubleColumn As String
+  ReadOnly Property DBH_CreateDateColumn As String
+  ReadOnly Property DBH_CreateTimeColumn As String
+  ReadOnly Property DBH_CreateTextColumn As String
+  ReadOnly Property DBH_CreateMemoColumn As String
+  ReadOnly Property DBH_CreateGuidColumn As String
+  ReadOnly Property DBH_CreateBinaryColumn As String
+  ReadOnly Property DBH_BeginCreateIndex As String
+  ReadOnly Property DBH_EndCreateIndex As String
+  ReadOnly Property DBH_ConstraintName As String
+  ReadOnly Property DBH_ConstraintColumns As String
+  ReadOnly Property DBH_IndexName As String
+  ReadOnly Property DBH_CreateTable As String()
 
  End Interface
 

@@ -46,11 +46,11 @@ Public NotInheritable Class Command
             'Command Type and Command
             Select Case pCommandType
                 Case CommandType.StoredProcedure
-                    moCommand.CommandType = CommandTypeEnum.adCmdStoredProc
+                    moCommand.CommandType = ADODB.CommandTypeEnum.adCmdStoredProc
                 Case CommandType.TableDirect
-                    moCommand.CommandType = CommandTypeEnum.adCmdTableDirect
+                    moCommand.CommandType = ADODB.CommandTypeEnum.adCmdTableDirect
                 Case Else
-                    moCommand.CommandType = CommandTypeEnum.adCmdText
+                    moCommand.CommandType = ADODB.CommandTypeEnum.adCmdText
             End Select
 
             ' -1 means keep the driver's default timeout.
@@ -171,7 +171,7 @@ Public NotInheritable Class Command
         If moNetCommand IsNot Nothing Then
             Return moNetCommand.ExecuteScalar()
         Else
-            Dim rs As Recordset = Nothing
+            Dim rs As ADODB.Recordset = Nothing
             Dim oValue As Object = Nothing
 
             Try
@@ -340,9 +340,9 @@ Public NotInheritable Class Command
             Else
                 ' Any ADO type other than stored procedure or table direct is reported as Text.
                 Select Case moCommand.CommandType
-                    Case CommandTypeEnum.adCmdStoredProc
+                    Case ADODB.CommandTypeEnum.adCmdStoredProc
                         Return CommandType.StoredProcedure
-                    Case CommandTypeEnum.adCmdTableDirect
+                    Case ADODB.CommandTypeEnum.adCmdTableDirect
                         Return CommandType.TableDirect
                     Case Else
                         Return CommandType.Text
@@ -357,11 +357,11 @@ Public NotInheritable Class Command
             Else
                 Select Case Value
                     Case CommandType.StoredProcedure
-                        moCommand.CommandType = CommandTypeEnum.adCmdStoredProc
+                        moCommand.CommandType = ADODB.CommandTypeEnum.adCmdStoredProc
                     Case CommandType.TableDirect
-                        moCommand.CommandType = CommandTypeEnum.adCmdTableDirect
+                        moCommand.CommandType = ADODB.CommandTypeEnum.adCmdTableDirect
                     Case Else
-                        moCommand.CommandType = CommandTypeEnum.adCmdText
+                        moCommand.CommandType = ADODB.CommandTypeEnum.adCmdText
                 End Select
             End If
         End Set

@@ -185,7 +185,7 @@ Namespace Brarevia.NetData
                         ' InvariantCulture keeps the output independent of the thread culture.
                         If FullDateTime Then
                             Select Case ProviderType
-                                Case ProviderTypeEnum.MSAccess
+                                Case ProviderTypeEnum.Access
                                     sret = UNDERSCORE & CDate(sret).ToString(_driver.format_date_sql, System.Globalization.CultureInfo.InvariantCulture) & UNDERSCORE
                                 Case ProviderTypeEnum.MSSQL
                                     sret = QUOTATION & CDate(sret).ToString(_driver.format_ts_sql, System.Globalization.CultureInfo.InvariantCulture) & QUOTATION
@@ -203,7 +203,7 @@ Namespace Brarevia.NetData
 
                         Else
                             Select Case ProviderType
-                                Case ProviderTypeEnum.MSAccess
+                                Case ProviderTypeEnum.Access
                                     sret = UNDERSCORE & CDate(sret).ToString(_driver.format_dt, System.Globalization.CultureInfo.InvariantCulture) & UNDERSCORE
                                 Case ProviderTypeEnum.MSSQL
                                     sret = QUOTATION & CDate(sret).ToString(_driver.format_dt_sql, System.Globalization.CultureInfo.InvariantCulture) & QUOTATION
@@ -227,7 +227,7 @@ Namespace Brarevia.NetData
                         sret = NULLS
                     Else
                         Select Case ProviderType
-                            Case ProviderTypeEnum.MSAccess
+                            Case ProviderTypeEnum.Access
                                 sret = UNDERSCORE & DataShared.FormatTimeValue(sret) & UNDERSCORE
                             Case ProviderTypeEnum.MSSQL
                                 ' For MSSQL the raw value gets ".000" appended and does not go
@@ -237,7 +237,7 @@ Namespace Brarevia.NetData
                                 sret = APEX & DataShared.FormatTimeValue(sret) & APEX
                         End Select
                     End If
-                Case DataTypeEnum.dtString, DataTypeEnum.dtMemo, DataTypeEnum.dtGuid
+                Case DataTypeEnum.dtText, DataTypeEnum.dtMemo, DataTypeEnum.dtGuid
                     ' Only a NULL text is cleared, so both NULL and empty produce an empty quoted
                     ' literal, never SQL NULL.
                     If sret.ToUpper = NULLS Then sret = String.Empty

@@ -213,9 +213,9 @@ Partial Public NotInheritable Class Connection : Implements IDisposable
 				oTables.Refresh()
 
 				' Rights are granted only when a user id is set and the connected user name
-				' differs from CurrentUser, compared case-insensitively.
+				' differs from DefaultUserName, compared case-insensitively.
 				If _userId.Length > 0 Then
-					If _userName.ToLower <> CurrentUser.ToLower Then
+					If _userName.ToLower <> DefaultUserName.ToLower Then
 						oUsers = oCatalog.Users
 
 						For iUser As Integer = 0 To oUsers.Count - 1

@@ -101,7 +101,7 @@ Partial Public NotInheritable Class Connection
             sNomeTabella = ApplyParameters(_driver.CommentText, psh)
             sCommand = ApplyOptionalParameters(_driver.MultiLineCommentStart, psh)
             'Prendo il nome della Tabella
-            sDatabaseName = _driver.NomeCompletoTabella(TableName, sOwnerLike)
+            sDatabaseName = _driver.FormattedName(TableName, sOwnerLike)
 
             ' A leading "%" selects a schema-rowset lookup. The rest must hold at least two
             ' ';'-separated parts: the schema to open, then its restrictions with placeholders
@@ -147,7 +147,7 @@ Partial Public NotInheritable Class Connection
 
         ' The ADO.NET provider goes through ADOX. Every other provider goes through
         ' TableFieldAdd2.
-        If ProviderType = ProviderTypeEnum.edbADO_NET Then
+        If ProviderType = ProviderTypeEnum.Access Then
             Return AddFieldViaAdox(TableName, FieldName, FieldType, FieldSize, FieldAllowDBNull, False, DBNull.Value)
         Else
             Return TableFieldAdd2(TableName, FieldName, FieldType, FieldSize, FieldAllowDBNull, False, DBNull.Value)
@@ -160,7 +160,7 @@ Partial Public NotInheritable Class Connection
 
         RemoveTableFromCache(TableName)
 
-        If ProviderType = ProviderTypeEnum.edbADO_NET Then
+        If ProviderType = ProviderTypeEnum.Access Then
             Return AddFieldViaAdox(TableName, FieldName, FieldType, FieldSize, FieldAllowDBNull, FieldAutoIncrement, DBNull.Value)
         Else
             Return TableFieldAdd2(TableName, FieldName, FieldType, FieldSize, FieldAllowDBNull, FieldAutoIncrement, DBNull.Value)
@@ -174,7 +174,7 @@ Partial Public NotInheritable Class Connection
 
         RemoveTableFromCache(TableName)
 
-        If ProviderType = ProviderTypeEnum.edbADO_NET Then
+        If ProviderType = ProviderTypeEnum.Access Then
             Return AddFieldViaAdox(TableName, FieldName, FieldType, FieldSize, FieldAllowDBNull, FieldAutoIncrement, DefaultValue)
         Else
             Return TableFieldAdd2(TableName, FieldName, FieldType, FieldSize, FieldAllowDBNull, FieldAutoIncrement, DefaultValue)

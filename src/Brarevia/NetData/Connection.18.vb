@@ -132,13 +132,13 @@ Partial Public NotInheritable Class Connection
         ' data.
         ParseThreePartName(TableName, Database, UserName, Name)
 
-        If (ProviderType = ProviderTypeEnum.MSADO) Then
+        If (ProviderType = ProviderTypeEnum.Access) Then
 
             Dim rs As ADODB.Recordset = Nothing
 
             Try
                 Dim sSQL As String
-                If (ProviderType = ProviderTypeEnum.MSADO) Then
+                If (ProviderType = ProviderTypeEnum.Access) Then
 
                     rs = New ADODB.Recordset()
 
@@ -232,7 +232,7 @@ Partial Public NotInheritable Class Connection
                     cmd.CommandTimeout = CInt(Me._commandTimeoutSeconds)
                 End If
 
-                If ProviderType = ProviderTypeEnum.MSADO Then
+                If ProviderType = ProviderTypeEnum.Access Then
 
                     cmd.CommandText = StringTable.ReadPackedString(83549) + FormatSQL(FieldName, False) + StringTable.ReadPackedString(83564) + FormatSQL(TableName, False)
 
@@ -419,13 +419,13 @@ Partial Public NotInheritable Class Connection
 
         ParseThreePartName(TableName, Database, UserName, Name)
 
-        If (ProviderType = ProviderTypeEnum.MSADO) Then
+        If (ProviderType = ProviderTypeEnum.Access) Then
 
             Dim rs As ADODB.Recordset = Nothing
 
             Try
                 Dim sSQL As String
-                If (ProviderType = ProviderTypeEnum.MSADO) Then
+                If (ProviderType = ProviderTypeEnum.Access) Then
 
                     rs = New ADODB.Recordset()
 
@@ -521,7 +521,7 @@ Partial Public NotInheritable Class Connection
 
                 cmd.CommandType = System.Data.CommandType.Text
 
-                If ProviderType = ProviderTypeEnum.MSADO Then
+                If ProviderType = ProviderTypeEnum.Access Then
                     cmd.CommandText = StringTable.ReadPackedString(83661) & If(NoLock, SqlNoLock(TableName), FormatSQL(TableName, False))
                 Else
                     cmd.CommandText = DataShared.ApplyColumnLength(StringTable.ReadPackedString(83661) & If(NoLock, SqlNoLock(TableName), FormatSQL(TableName, False)), _driver.ProviderType, 1)

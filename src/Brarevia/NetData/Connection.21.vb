@@ -110,7 +110,7 @@ Partial Public NotInheritable Class Connection
 
         If _activeConnection IsNot Nothing Then
             If IsOpen Then
-                If ProviderType = ProviderTypeEnum.ADO Then
+                If ProviderType = ProviderTypeEnum.Access Then
                     GetAdodbConnection().Close()
                 Else
                     GetNativeDbConnection().Close()
@@ -463,7 +463,7 @@ Partial Public NotInheritable Class Connection
             End If
 
             ' The second argument is True for every provider except ADO.
-            oRecordset = Me.Recordset(StringTable.ReadPackedString(83661) + FormatSQL(TableSource, False), ProviderType <> ProviderTypeEnum.ADO)
+            oRecordset = Me.Recordset(StringTable.ReadPackedString(83661) + FormatSQL(TableSource, False), ProviderType <> ProviderTypeEnum.Access)
             If oRecordset.IsValid() Then
                 Dim iLastField As Integer = -1
                 Dim aFieldNames() As String = New String() {}

@@ -301,7 +301,7 @@ Namespace Brarevia.NetData
             Get
                 ' With no connection object, this reports closed.
                 If (_activeConnection IsNot Nothing) Then
-                    If (ProviderType = ProviderTypeEnum.Interop) Then
+                    If (ProviderType = ProviderTypeEnum.Access) Then
                         Return (GetAdodbConnection().State = ADODB.ObjectStateEnum.adStateClosed)
                     Else
                         ' A Broken ADO.NET connection counts as closed, so IsOpen is False and the
@@ -325,7 +325,7 @@ Namespace Brarevia.NetData
             Set(ByVal Value As System.Data.IsolationLevel)
 
                 ' --- Aplica la propiedad nativa cuando se usa ADO
-                If (ProviderType = ProviderTypeEnum.Interop) Then
+                If (ProviderType = ProviderTypeEnum.Access) Then
                     ' For ADO the level goes onto the ADODB connection object, which accepts it
                     ' only while closed. The stored level is updated too, so TransBegin and the
                     ' getter stay in step.
@@ -423,7 +423,7 @@ Namespace Brarevia.NetData
 
                 If (_driver IsNot Nothing) Then
                     Select Case _driver.ProviderType
-                        Case ProviderTypeEnum.Interop
+                        Case ProviderTypeEnum.Access
                             ' Only ADO accepts every open mode.
                             _currentOpenMode = Value
 
@@ -771,7 +771,7 @@ Namespace Brarevia.NetData
 
                 WriteLog(About.StringTable.ReadPackedString(99599), About.StringTable.ReadPackedString(99620)) 'pb=
 
-                If (ProviderType = ProviderTypeEnum.Interop) Then
+                If (ProviderType = ProviderTypeEnum.Access) Then
                     GetAdodbConnection().BeginTrans()
                     ' ADO has no transaction object, so True is stored only as a marker. Because
                     ' of this, Transaction returns Nothing for ADO while TransactionPending is
@@ -796,7 +796,7 @@ Namespace Brarevia.NetData
 
                 WriteLog(About.StringTable.ReadPackedString(99717), About.StringTable.ReadPackedString(99620)) 'pb=
 
-                If (ProviderType = ProviderTypeEnum.Interop) Then
+                If (ProviderType = ProviderTypeEnum.Access) Then
                     GetAdodbConnection().CommitTrans()
                     _activeTransaction = Nothing
                 Else
@@ -835,7 +835,7 @@ Namespace Brarevia.NetData
                 If (_driver IsNot Nothing) Then
                     If (_activeConnection IsNot Nothing) Then
                         If (Me.IsOpen) Then
-                            If (ProviderType = ProviderTypeEnum.Interop) Then
+                            If (ProviderType = ProviderTypeEnum.Access) Then
                                 GetAdodbConnection().RollbackTrans()
                             Else
                                 DirectCast(_activeTransaction, System.Data.Common.DbTransaction).Rollback()
@@ -852,7 +852,7 @@ Namespace Brarevia.NetData
             Finally
                 ' The transaction field is always cleared here, even if rollback or Dispose fails,
                 ' so the next TransBegin can start.
-                If (ProviderType = ProviderTypeEnum.Interop) Then
+                If (ProviderType = ProviderTypeEnum.Access) Then
                     _activeTransaction = Nothing
                 Else
                     Try

@@ -12,10 +12,10 @@ Partial Public NotInheritable Class Connection
     ''' </summary>
     Public Function IsAccessLinkedTable(ByVal sTableName As String) As Boolean
         Dim RetVal As Boolean = False
-        If ProviderType = ProviderTypeEnum.msaccess Then
+        If ProviderType = ProviderTypeEnum.Access Then
             If TableExist(sTableName) Then
                 Select Case ProviderType
-                    Case ProviderTypeEnum.msaccess
+                    Case ProviderTypeEnum.Access
                         ' These are declared outside the Try so that the Finally block can release
                         ' whichever COM objects were obtained before a failure.
                         Dim oCatalog As New ADOX.Catalog

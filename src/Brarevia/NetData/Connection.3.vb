@@ -166,7 +166,7 @@ Namespace Brarevia.NetData
                                   ByVal iParameterDirection As ParameterDirection,
                                   ByVal oParameterType As DbType,
                                   ByVal oValue As Object, ByVal iParameterSize As Integer) As Object
-            If (Me.ProviderType = ProviderTypeEnum.OleDb) Then
+            If (Me.ProviderType = ProviderTypeEnum.Access) Then
                 Dim NewParameter As New ADODB.Parameter
                 NewParameter.Name = sParameterName
                 Select Case iParameterDirection
@@ -233,7 +233,7 @@ Namespace Brarevia.NetData
         Public Function DataAdapter(ByVal oCommand As Command) As System.Data.Common.DbDataAdapter
             Dim O As DbDataAdapter = Nothing
             If (oCommand Is Nothing) Then Throw New Exception("Debe indicar un objeto NetData.Command para poder acceder a los datos.")
-            If (Me.ProviderType = ProviderTypeEnum.OleDb) Then
+            If (Me.ProviderType = ProviderTypeEnum.Access) Then
                 O = New OleDb.OleDbDataAdapter(oCommand.CommandText, ConnectionStringDriver(True))
             Else
                 O = DirectCast(CreateProviderInstance(_driver.DriverName), DbDataAdapter)
@@ -267,7 +267,7 @@ Namespace Brarevia.NetData
             Dim j As Integer = 0
             DatabaseBackup = False
             Try
-                If (Me.ProviderType = ProviderTypeEnum.OleDb OrElse Me.ProviderType = ProviderTypeEnum.SQLite) Then
+                If (Me.ProviderType = ProviderTypeEnum.Access OrElse Me.ProviderType = ProviderTypeEnum.SQLite) Then
                     If (BackupDatabaseFile(DBName, sDestination) = True) Then
                         RaiseEvent DatabaseBackuped(DBName, sDestination)
                         DatabaseBackup = True
@@ -436,7 +436,7 @@ Namespace Brarevia.NetData
             DatabaseChangePassword = False
             Try
                 Select Case ProviderType
-                    Case ProviderTypeEnum.OleDb
+                    Case ProviderTypeEnum.Access
                         If (Me.IsOpen) Then
                             ReleaseResources(False)
                             Open = True

@@ -14,6 +14,9 @@ Namespace Brarevia.NetData
         ''' </summary>
         Friend DialogAccepted As Boolean
 
+        Public Event DatabaseRestored As DatabaseRestoredEventHandler
+        Public Event DriverListFilter As DriverListFilterEventHandler
+
 #End Region
 
 #Region "Method Functions and Subs"

@@ -196,7 +196,7 @@ Partial Public NotInheritable Class Connection
 
 		Try
 
-			If Me.ProviderType = ProviderTypeEnum.Ado Then
+			If Me.ProviderType = ProviderTypeEnum.Access Then
 
 
 				' adExecuteNoRecords tells ADO not to build a recordset for the result.
@@ -273,7 +273,7 @@ Partial Public NotInheritable Class Connection
         End If
 
 
-		If Me.ProviderType = ProviderTypeEnum.Ado Then
+		If Me.ProviderType = ProviderTypeEnum.Access Then
 
 			Dim recordset As New ADODB.Recordset
 

@@ -426,7 +426,7 @@ Partial Public NotInheritable Class Connection
 			If ProviderType = ProviderTypeEnum.Access Then
 				Return DirectCast(GetAdodbConnection(), _Connection).ConnectionString
 			Else
-				Return GetDataConnection().ConnectionString
+				Return GetNativeDbConnection().ConnectionString
 			End If
 		End If
 

@@ -185,7 +185,7 @@ Namespace Brarevia.NetData
             Return CType(Me._activeConnection, ADODB.Connection)
         End Function
 
-        Friend Function GetDbConnection() As DbConnection
+        Friend Function GetNativeDbConnection() As DbConnection
             ' This is the ADO.NET counterpart of the cast above. Only one of the two fits a given
             ' connection.
             Return CType(Me._activeConnection, DbConnection)

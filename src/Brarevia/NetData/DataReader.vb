@@ -23,7 +23,7 @@ Namespace Brarevia.NetData
         Friend Sub New(ByVal oComand As Command, ByVal oReturn As Object)
             Me._oComand = oComand
             _bFirstRead = False
-            If Me._oComand.OwnerConnection.ProviderType = enuProviderType.ADO Then
+            If Me._oComand.OwnerConnection.ProviderType = ProviderTypeEnum.Access Then
                 Me._rsAdo = CType(oReturn, ADODB.Recordset)
                 _bIsADO = True
             Else
@@ -40,7 +40,7 @@ Namespace Brarevia.NetData
                 ' For a DbDataReader it is the provider's own type name, so the two paths can give
                 ' different text for the same column.
                 With CType(Me._rsAdo, ADODB._Recordset).Fields.Item(Index)
-                    sName = DataShared.ToClrType(DataShared.ToDataType(Me._oComand.OwnerConnection.ServerTypeName, .Type, .DefinedSize, .Precision, .NumericScale)).ToString
+                    sName = DataShared.ToClrType(DataShared.ToDataType(Me._oComand.OwnerConnection.ProviderDriver, .Type, .DefinedSize, .Precision, .NumericScale)).ToString
                 End With
             Else
                 sName = Me._odrData.GetDataTypeName(Index)
@@ -52,7 +52,7 @@ Namespace Brarevia.NetData
             Dim sName As String
             If _bIsADO Then
                 With CType(Me._rsAdo, ADODB._Recordset).Fields.Item(Name)
-                    sName = DataShared.ToClrType(DataShared.ToDataType(Me._oComand.OwnerConnection.ServerTypeName, .Type, .DefinedSize, .Precision, .NumericScale)).ToString
+                    sName = DataShared.ToClrType(DataShared.ToDataType(Me._oComand.OwnerConnection.ProviderDriver, .Type, .DefinedSize, .Precision, .NumericScale)).ToString
                 End With
             Else
                 sName = Me._odrData.GetDataTypeName(Me._odrData.GetOrdinal(Name))
@@ -64,7 +64,7 @@ Namespace Brarevia.NetData
             Dim typ As Type
             If _bIsADO Then
                 With CType(Me._rsAdo, ADODB._Recordset).Fields.Item(Index)
-                    typ = DataShared.ToClrType(DataShared.ToDataType(Me._oComand.OwnerConnection.ServerTypeName, .Type, .DefinedSize, .Precision, .NumericScale))
+                    typ = DataShared.ToClrType(DataShared.ToDataType(Me._oComand.OwnerConnection.ProviderDriver, .Type, .DefinedSize, .Precision, .NumericScale))
                 End With
             Else
                 typ = Me._odrData.GetFieldType(Index)
@@ -76,7 +76,7 @@ Namespace Brarevia.NetData
             Dim typ As Type
             If _bIsADO Then
                 With CType(Me._rsAdo, ADODB._Recordset).Fields.Item(Name)
-                    typ = DataShared.ToClrType(DataShared.ToDataType(Me._oComand.OwnerConnection.ServerTypeName, .Type, .DefinedSize, .Precision, .NumericScale))
+                    typ = DataShared.ToClrType(DataShared.ToDataType(Me._oComand.OwnerConnection.ProviderDriver, .Type, .DefinedSize, .Precision, .NumericScale))
                 End With
             Else
                 typ = Me._odrData.GetFieldType(Me._odrData.GetOrdinal(Name))
@@ -108,7 +108,7 @@ Namespace Brarevia.NetData
 
         Public Function GetSchemaTable() As System.Data.DataTable
             If _bIsADO Then
-                Return DataShared.RecordsetSchemaTable(Me._oComand.OwnerConnection.ServerTypeName, Me._rsAdo)
+                Return DataShared.RecordsetSchemaTable(Me._oComand.OwnerConnection.ProviderDriver, Me._rsAdo)
             End If
             Return DataShared.ReaderSchemaTable(Me._odrData)
         End Function

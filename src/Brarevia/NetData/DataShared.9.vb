@@ -195,7 +195,7 @@ Partial Public Class DataShared
     ''' is caught, and the driver is then left out.
     ''' </summary>
     Friend Shared Sub AddDriverIfRegistered(ByVal col As List(Of DataDriver), ByVal prov As DataDriver)
-        If prov.ProviderType = DataTypeEnum.dtFileBased Then
+        If prov.ProviderType = ProviderTypeEnum.Access Then
             'Zumindest bei Windows GUI prüfen ob wirklich installiert
             Dim regClasses As Microsoft.Win32.RegistryKey = Nothing
             Dim keyProvider As Microsoft.Win32.RegistryKey = Nothing

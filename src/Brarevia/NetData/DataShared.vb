@@ -7,6 +7,9 @@ Namespace Brarevia.NetData
         Friend Const SemicolonSeparator As String = ";"
 
         Friend Const MySqlDateTimeTypeName As String = "MySqlDateTime"
+        Friend Const NULLVALUE As String = NULLS
+        Friend Const SPECIALLIKE As String = "SIMILAR TO"
+        Friend Const KeyLastPathBackup As String = "Backup_Path"
 
         ''' <summary>
         ''' Holds Nothing until a dictionary is assigned.

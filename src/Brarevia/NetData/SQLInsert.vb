@@ -170,7 +170,7 @@ Public NotInheritable Class SQLInsert
             For i As Integer = 0 To _Fields.Count - 1
 
                 With _Fields.Item(i)
-                    If Not ((Not .AutoIncrement AndAlso Not .ReadOnly) OrElse .FullSchema) Then Continue For
+                    If Not ((Not .AutoIncrement AndAlso Not .ReadOnly) OrElse .InsertExplicitValue) Then Continue For
                     If Not .HasValue() Then Continue For
                     If .DataType = DataTypeEnum.dtBinary Then
                         If ExcludeBinaryFieldsType = False Then
@@ -214,7 +214,7 @@ Public NotInheritable Class SQLInsert
 
                 With _Fields(i)
 
-                    If Not ((Not .AutoIncrement AndAlso Not .ReadOnly) OrElse .FullSchema) Then Continue For
+                    If Not ((Not .AutoIncrement AndAlso Not .ReadOnly) OrElse .InsertExplicitValue) Then Continue For
 
                     If Not .HasValue() Then Continue For
 

@@ -298,8 +298,8 @@ Namespace Brarevia.NetData
                             End If
                         Next
                         If iJoinCount > 1 Then
-                            ' Drops the separator after the last condition; the 6 must equal the
-                            ' length of SQLSelectStdJoinAnd.
+                            ' Drops the separator after the last condition except its first
+                            ' character, the bracket that closes SQLSelectStdJoinOnBrOpen.
                             m_SQLStatement.Length = m_SQLStatement.Length - 6
                         End If
                         If m_oTables.Count > 0 Then

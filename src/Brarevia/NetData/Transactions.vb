@@ -17,6 +17,11 @@ Namespace Brarevia.NetData
    MyBase.New(info, context)
   End Sub
 
+  Public Sub New(ByVal databaseName As String)
+   MyBase.New()
+   m_DatabaseName = databaseName
+  End Sub
+
   Public ReadOnly Property DatabaseName() As String
    Get
     Return m_DatabaseName
@@ -38,6 +43,11 @@ Namespace Brarevia.NetData
   <System.Security.SecuritySafeCritical()> _
   Protected Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
    MyBase.New(info, context)
+  End Sub
+
+  Public Sub New(ByVal databaseName As String)
+   MyBase.New()
+   m_DatabaseName = databaseName
   End Sub
 
   Public ReadOnly Property DatabaseName() As String
