@@ -496,14 +496,13 @@ Partial Public NotInheritable Class Connection : Implements IDisposable
 		Else
 			Select Case iType
 				Case DataTypeEnum.dtShort, DataTypeEnum.dtInteger, DataTypeEnum.dtSingle, DataTypeEnum.dtDouble, DataTypeEnum.dtDecimal, DataTypeEnum.dtLong
-					' Numeric types get "0" wrapped in double quotes, text types get two single
-					' quotes, and dtGuid gets two double quotes. Every other type gets an empty
-					' string, which leaves the second slot blank.
-					sSQL = sSQL.Replace(BF("%2"), """0""")
+					' Numeric types get 0, text types and dtGuid get two single quotes. Every
+					' other type gets an empty string, which leaves the second slot blank.
+					sSQL = sSQL.Replace(BF("%2"), "0")
 				Case DataTypeEnum.dtText, DataTypeEnum.dtMemo
 					sSQL = sSQL.Replace(BF("%2"), "''")
 				Case DataTypeEnum.dtGuid
-					sSQL = sSQL.Replace(BF("%2"), """""")
+					sSQL = sSQL.Replace(BF("%2"), "''")
 				Case Else
 					sSQL = sSQL.Replace(BF("%2"), "")
 			End Select

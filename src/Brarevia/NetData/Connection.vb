@@ -12,8 +12,8 @@ Namespace Brarevia.NetData
 
 #Region "Variables Locali"
 
-        Private _commandTimeoutSeconds As Short
-        Private _connectionTimeout As Short
+        Private _commandTimeoutSeconds As Short = 30
+        Private _connectionTimeout As Short = 15
         Private _dataSource As String
         Private _databasePassword As String
         Private _dataSource2 As String

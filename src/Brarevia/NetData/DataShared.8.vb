@@ -46,7 +46,7 @@ Partial Public Class DataShared
 
 
                             If OperatorType = ">" OrElse OperatorType = ">=" OrElse OperatorType = "<=" OrElse OperatorType = "LIKE" OrElse OperatorType = "NOT LIKE" OrElse OperatorType = DataShared.SPECIALLIKE Then
-                                sReturn = "(" & sExpression & " IS NOT NULL) AND " & OperatorType & " " & SqlValueExpression(sFormat, FieldType)
+                                sReturn = "(" & sExpression & " IS NOT NULL) AND " & sExpression & " " & OperatorType & " " & SqlValueExpression(sFormat, FieldType)
                             Else
                                 ' Operators not listed above go out unchanged, with the value
                                 ' built as it is.
@@ -59,7 +59,7 @@ Partial Public Class DataShared
                 If CheckNull = False Then
                     sReturn = sExpression & " " & OperatorType & " " & SqlValueExpression(sFormat, FieldType)
                 Else
-                    sReturn = "(" & sExpression & " IS NULL) OR (" & OperatorType & " " & SqlValueExpression(sFormat, FieldType)
+                    sReturn = "(" & sExpression & " IS NULL) OR (" & sExpression & " " & OperatorType & " " & SqlValueExpression(sFormat, FieldType) & ")"
                 End If
             Case DataTypeEnum.dtDate
                 ' FullDateTime is passed to both FormatFieldValue and SqlValueExpression. The
@@ -83,9 +83,9 @@ Partial Public Class DataShared
                             If OperatorType = ">" OrElse OperatorType = ">=" OrElse OperatorType = "<=" OrElse OperatorType = "LIKE" OrElse OperatorType = "NOT LIKE" OrElse OperatorType = DataShared.SPECIALLIKE Then
 
                                 If sFormat.Length = 0 OrElse sFormat = DataShared.NULLVALUE Then
-                                    sReturn = "(" & sExpression & " IS NOT NULL) AND " & OperatorType & " " & DataShared.NULLVALUE
+                                    sReturn = "(" & sExpression & " IS NOT NULL) AND " & sExpression & " " & OperatorType & " " & DataShared.NULLVALUE
                                 Else
-                                    sReturn = "(" & sExpression & " IS NOT NULL) AND " & OperatorType & " " & SqlValueExpression(sFormat, FieldType, FullDateTime)
+                                    sReturn = "(" & sExpression & " IS NOT NULL) AND " & sExpression & " " & OperatorType & " " & SqlValueExpression(sFormat, FieldType, FullDateTime)
                                 End If
                             Else
                                 sReturn = sExpression & " " & OperatorType & " " & SqlValueExpression(sFormat, FieldType, FullDateTime)
@@ -109,9 +109,9 @@ Partial Public Class DataShared
                         Else
                             If OperatorType = ">" OrElse OperatorType = ">=" OrElse OperatorType = "<=" OrElse OperatorType = "LIKE" OrElse OperatorType = "NOT LIKE" OrElse OperatorType = DataShared.SPECIALLIKE Then
                                 If sFormat.Length = 0 OrElse sFormat = DataShared.NULLVALUE Then
-                                    sReturn = "(" & sExpression & " IS NOT NULL) AND " & OperatorType & " " & DataShared.NULLVALUE
+                                    sReturn = "(" & sExpression & " IS NOT NULL) AND " & sExpression & " " & OperatorType & " " & DataShared.NULLVALUE
                                 Else
-                                    sReturn = "(" & sExpression & " IS NOT NULL) AND " & OperatorType & " " & SqlValueExpression(sFormat, FieldType, False)
+                                    sReturn = "(" & sExpression & " IS NOT NULL) AND " & sExpression & " " & OperatorType & " " & SqlValueExpression(sFormat, FieldType, False)
                                 End If
                             Else
                                 sReturn = sExpression & " " & OperatorType & " " & SqlValueExpression(sFormat, FieldType, False)
@@ -138,9 +138,9 @@ Partial Public Class DataShared
                     Else
                         If OperatorType = ">" OrElse OperatorType = ">=" OrElse OperatorType = "<=" OrElse OperatorType = "LIKE" OrElse OperatorType = "NOT LIKE" OrElse OperatorType = DataShared.SPECIALLIKE Then
                             If sFormat.Length = 0 OrElse sFormat = DataShared.NULLVALUE Then
-                                sReturn = "(" & sExpression & " IS NOT NULL) AND " & OperatorType & " " & DataShared.NULLVALUE
+                                sReturn = "(" & sExpression & " IS NOT NULL) AND " & sExpression & " " & OperatorType & " " & DataShared.NULLVALUE
                             Else
-                                sReturn = "(" & sExpression & " IS NOT NULL) AND " & OperatorType & " " & SqlValueExpression(sFormat, FieldType)
+                                sReturn = "(" & sExpression & " IS NOT NULL) AND " & sExpression & " " & OperatorType & " " & SqlValueExpression(sFormat, FieldType)
                             End If
                         Else
                             sReturn = sExpression & " " & OperatorType & " " & SqlValueExpression(sFormat, FieldType)
