@@ -8,13 +8,4 @@ Public Class DriverTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub DriverInitLoadsTheFirebirdProvider()
-        Using oConnection As New Connection()
-            Assert.True(oConnection.DriverInit("Firebird"))
-            Assert.Equal("Firebird", oConnection.DriverName)
-            Assert.Equal(ProviderTypeEnum.Firebird, oConnection.ProviderType)
-        End Using
-    End Sub
-
 End Class

@@ -27,6 +27,7 @@ Partial Friend Class RestoreDialog
                 LabPath.Text = Localize.DialogRestoreSourcePath
                 BtnOK.Text = Localize.ButtonTextOK
                 BtnCancel.Text = Localize.ButtonTextCancel
+                TxtPath.Text = DatabaseSuggestDest
                 If .Supports(SupportsEnum.DatabasesList) = True Then
                     Databases = .DatabasesList
                     For i = 0 To Databases.Length - 1

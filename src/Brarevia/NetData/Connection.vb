@@ -14,7 +14,7 @@ Namespace Brarevia.NetData
 
         Private _commandTimeoutSeconds As Short = 30
         Private _connectionTimeout As Short = 15
-        Private _dataSource As String
+        Private _dataSource As String = String.Empty
         Private _databasePassword As String
         Private _dataSource2 As String
         Private _activeConnection As Object 'database object
