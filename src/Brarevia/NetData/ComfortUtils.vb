@@ -21,9 +21,6 @@ Namespace Brarevia.NetData
         End Function
     End Module
 
-    Friend Module FieldType
-    End Module
-
     ''' <summary>
     ''' Registry names under which the dialogs keep their settings.
     ''' </summary>
