@@ -114,7 +114,7 @@ Public NotInheritable Class Command
 
             ' RecordsAffected is passed by reference and read back below. adExecuteNoRecords stops
             ' ADO from building a recordset that would then need closing and releasing.
-            moCommand.Execute(y, Type.Missing, CInt(ADODB.CommandTypeEnum.adCmdText) Or CInt(ADODB.ExecuteOptionEnum.adExecuteNoRecords))
+            moCommand.Execute(y, Type.Missing, CInt(moCommand.CommandType) Or CInt(ADODB.ExecuteOptionEnum.adExecuteNoRecords))
 
             Return CInt(y)
         End If
@@ -143,7 +143,7 @@ Public NotInheritable Class Command
                 oRs = moNetCommand.ExecuteReader()
             End If
         Else
-            Dim iOptions As Integer = CInt(ADODB.CommandTypeEnum.adCmdText)
+            Dim iOptions As Integer = CInt(moCommand.CommandType)
 
             mbAsyncFetch = bAsyncFetch
             ' The request is stored even when the connection cannot fetch asynchronously, so
@@ -175,7 +175,7 @@ Public NotInheritable Class Command
             Dim oValue As Object = Nothing
 
             Try
-                rs = moCommand.Execute(Type.Missing, Type.Missing, CInt(ADODB.CommandTypeEnum.adCmdText))
+                rs = moCommand.Execute(Type.Missing, Type.Missing, CInt(moCommand.CommandType))
 
                 ' An empty result returns Nothing. Only the first field of the first row is read.
                 If rs.EOF = False Then

@@ -192,11 +192,12 @@ Namespace Brarevia.NetData
             If _bIsADO Then
                 Dim rs As ADODB.Recordset
                 ' On False the current recordset is left in place. On True the current one is
-                ' closed through Dispose before the next recordset replaces it.
+                ' closed before the next recordset replaces it, and Read starts again at its first row.
                 rs = CType(Me._rsAdo, ADODB._Recordset).NextRecordset
                 If rs IsNot Nothing Then
-                    Me.Dispose()
+                    DataShared.CloseRecordset(Me._rsAdo, False)
                     Me._rsAdo = rs
+                    _bFirstRead = False
                     Return True
                 End If
                 Return False
