@@ -243,7 +243,9 @@ Namespace Brarevia.NetData
         End Function
 
         Public Function DatabaseBackup(ByVal DBName As String) As Boolean
-            Return DatabaseBackup(DBName, String.Empty)
+            ' The destination is the one the backup dialog proposes: the database name with the
+            ' .ndb extension in the last backup folder, or else in the folder of this assembly.
+            Return DatabaseBackup(DBName, IO.Path.Combine(GetSetting("BrareVia", DriverName, DataShared.KeyLastPathBackup, DataShared.GetExecutingDirectory()), IO.Path.GetFileNameWithoutExtension(DBName) & ".ndb"))
         End Function
 
         ''' <summary>
@@ -295,9 +297,8 @@ Namespace Brarevia.NetData
                         If bPerTable Then
                             aTableNames = TablesList()
                             For i = 0 To aTableNames.Length - 1
-                                ' sDestination must contain a path. The one-argument overload
-                                ' passes an empty string, and Path.GetDirectoryName throws
-                                ' ArgumentException for that.
+                                ' sDestination must contain a path, or Path.GetDirectoryName
+                                ' throws ArgumentException.
                                 sFileDestino = System.IO.Path.GetDirectoryName(sDestination)
                                 If (sFileDestino.EndsWith("\") = False) Then sFileDestino &= "\"
                                 sFileDestino &= DBName
@@ -460,11 +461,9 @@ Namespace Brarevia.NetData
                                 ADOX_Catalog = Adox.Create(_dataSource, True, False, String.Empty)
                             End If
                             ADOX_Catalog.Connect(_databasePassword, sPassword)
-                            ' The stored password changes only when the connection was open on
-                            ' entry, which is the same condition under which it is reopened.
-                            If Open Then
-                                _databasePassword = sPassword
-                            End If
+                            ' The stored password follows the database whether the connection was
+                            ' open on entry or not, so later opens use the new one.
+                            _databasePassword = sPassword
                             Return True
                         Finally
                             ' The catalog is released before Adox, and both are released through

@@ -680,8 +680,8 @@ Namespace Brarevia.NetData
 
         Public Function DatabaseRestore(ByVal DBName As String) As Boolean
 
-            ' This passes an empty string as the second argument.
-            Return DatabaseRestore(DBName, String.Empty)
+            ' The source is the file the one-argument DatabaseBackup writes for this database.
+            Return DatabaseRestore(DBName, IO.Path.Combine(GetSetting("BrareVia", DriverName, DataShared.KeyLastPathBackup, DataShared.GetExecutingDirectory()), IO.Path.GetFileNameWithoutExtension(DBName) & ".ndb"))
 
         End Function
 

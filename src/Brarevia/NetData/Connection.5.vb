@@ -288,8 +288,9 @@ Namespace Brarevia.NetData
                     diParams.Add("DBLCID#", _userName)
                     diParams.Add("DBCompatibilityLevel", _extraOptions)
 
-                    If sSQL.StartsWith("SELECT ") Then
-                        ' The text must contain a double quote, otherwise index 1 does not exist.
+                    If sSQL.StartsWith("SELECT ") AndAlso sSQL.Contains("""") Then
+                        ' Only text with a double quote comes here, so index 1 exists. A query
+                        ' without one runs below as a command.
                         ' Element 1 gets the parameters and is parsed into restriction values, and
                         ' element 0 is passed as the first argument to OpenSchemaTable.
                         Dim sTableNames As String() = Split(sSQL.Substring(1), """")
@@ -483,7 +484,7 @@ Namespace Brarevia.NetData
                 Case DbType.AnsiString
                     Return 200
                 Case DbType.Decimal
-                    Return 8
+                    Return 14
                 Case DbType.DateTime
                     Return 7
                 Case DbType.Time
@@ -589,6 +590,7 @@ Namespace Brarevia.NetData
             Else
                 DlgCnx.ShowDialog(CType(FrmOwner, IWin32Window))
             End If
+            DlgCnx.Dispose()
             DlgCnx = Nothing
             Return DialogAccepted
 

@@ -97,6 +97,10 @@ Public NotInheritable Class ConnectionStringBuild
     Public Function ConnectionString() As String
 
         ConnectionString = StringTable.ReadPackedString(56) & sDriverName & StringTable.ReadPackedString(79)
+        ' Written under the name FromConnectionString reads, so a reload loads the driver the same way.
+        If (bUnicode) Then
+            ConnectionString = ConnectionString & StringTable.ReadPackedString(978) & StringTable.ReadPackedString(899) & True.ToString & StringTable.ReadPackedString(79)
+        End If
         If (sDataSource.Length > 0) Then
             ConnectionString = ConnectionString & StringTable.ReadPackedString(82) & sDataSource & StringTable.ReadPackedString(79)
         End If
@@ -225,7 +229,11 @@ Public NotInheritable Class ConnectionStringBuild
                         Case ConnectionStringValueTypeEnum.[Integer]
                             sConnectionString = sConnectionString & listProperties(index).Key & StringTable.ReadPackedString(899) & CInt(Val(sValue)).ToString & StringTable.ReadPackedString(79)
                         Case ConnectionStringValueTypeEnum.[String]
-                            sConnectionString = sConnectionString & listProperties(index).Key & StringTable.ReadPackedString(899) & sValue & StringTable.ReadPackedString(79)
+                            ' The builder quotes a value that holds separators or quotes, so a
+                            ' user name or password cannot end the pair or add keys.
+                            Dim sbPair As New System.Text.StringBuilder
+                            System.Data.Common.DbConnectionStringBuilder.AppendKeyValuePair(sbPair, listProperties(index).Key, sValue)
+                            sConnectionString = sConnectionString & sbPair.ToString & StringTable.ReadPackedString(79)
                     End Select
                 End If
             Next
