@@ -6,6 +6,7 @@ Public Class DataSharedTests
         Assert.Equal("ID IS NOT NULL", DataShared.SqlWhereExpression("ID", DataTypeEnum.dtLong, Nothing, "<>"))
         Assert.Equal("D IS NULL", DataShared.SqlWhereExpression("D", DataTypeEnum.dtDate, Nothing, "=", False, True))
         Assert.Equal("(D IS NOT NULL) AND D > NULL", DataShared.SqlWhereExpression("D", DataTypeEnum.dtDate, Nothing, ">"))
+        Assert.Equal("(D IS NOT NULL) AND D <= NULL", DataShared.SqlWhereExpression("D", DataTypeEnum.dtDate, Nothing, "<=", True, True))
         Assert.Equal("(T IS NOT NULL) AND T >= NULL", DataShared.SqlWhereExpression("T", DataTypeEnum.dtTime, DBNull.Value, ">=", False))
     End Sub
 

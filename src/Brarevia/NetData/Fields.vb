@@ -14,7 +14,7 @@ Public NotInheritable Class Fields
     End Sub
 
     Friend Sub New(ByVal bReadOnly As Boolean)
-        _ReadOnly = True
+        _ReadOnly = bReadOnly
     End Sub
 
 
@@ -152,6 +152,7 @@ Public NotInheritable Class Fields
     Private Sub GenerateHashList()
         _FieldsHash.Clear()
         For i As Integer = 0 To _Fields.Count - 1
+            _Fields.Item(i).SetIndex(i)
             _FieldsHash.Add(_Fields.Item(i).Name.ToUpper, i)
         Next
     End Sub
