@@ -259,7 +259,7 @@ Partial Public Class DataShared
     End Function
 
     Public Shared Sub DataTableSetPrimaryKey(ByVal oDataTable As DataTable, ByVal ColName As String)
-        Dim ColPrim(1) As System.Data.DataColumn
+        Dim ColPrim(0) As System.Data.DataColumn
         ColPrim(0) = oDataTable.Columns(ColName)
         oDataTable.PrimaryKey = ColPrim
     End Sub
