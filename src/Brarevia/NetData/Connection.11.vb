@@ -321,7 +321,7 @@ Partial Public NotInheritable Class Connection : Implements IDisposable
 					"FMTONLY", _
 					"FORCEPLAN", _
 					"IDENTITY_INSERT", _
-					"IMPLICIT_TRANSACITONS", _
+					"IMPLICIT_TRANSACTIONS", _
 					"LANGUAGE", _
 					"LOCK_TIMEOUT", _
 					"NOCOUNT", _
@@ -338,7 +338,7 @@ Partial Public NotInheritable Class Connection : Implements IDisposable
 					"TEXTSIZE", _
 					"XACT_ABORT"
 
-					bRet = ExecuteSqlCommand("SET " + _dataSource + " " + Value, True)
+					bRet = ExecuteSqlCommand("SET " + Value, True)
 
 				Case Else
 					Throw New ArgumentException

@@ -164,7 +164,8 @@ Partial Public NotInheritable Class Connection
                     If (eProviderType <> Brarevia.NetData.ProviderTypeEnum.SQLite AndAlso oColumn.AutoIncrement) OrElse (eProviderType = Brarevia.NetData.ProviderTypeEnum.SQLite AndAlso oColumn.AutoIncrement AndAlso oColumn.PrimaryKey) Then
                         If eProviderType = Brarevia.NetData.ProviderTypeEnum.SQLite AndAlso oColumn.AutoIncrement AndAlso oColumn.PrimaryKey Then
                             ' This branch appends no nullability or default clause.
-                            sbFields.Append(" PRIMARY KEY AUTOINCREMENT")
+                            Dim asColumn() As String = Split(sFieldClause, " ")
+                            sbFields.Append(" " & asColumn(0) & " PRIMARY KEY AUTOINCREMENT")
 
                         Else
                             If _driver.DBH_BeginCreateIndex.Length > 0 AndAlso _driver.DBH_EndCreateIndex.Length > 0 Then

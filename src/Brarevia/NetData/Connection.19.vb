@@ -34,7 +34,7 @@ Partial Public NotInheritable Class Connection
 								lDiccionario.Add(StringTable.ReadPackedString(95916), OldTableName)
 								lDiccionario.Add(StringTable.ReadPackedString(95945), NewTableName)
 								lDiccionario.Add(StringTable.ReadPackedString(96152), Me.FormatSQL(OldTableName, False) & StringTable.ReadPackedString(81420) & Me.FormatSQL(lField.Name & StringTable.ReadPackedString(96187), False))
-								lDiccionario.Add(StringTable.ReadPackedString(96196), Me.FormatSQL(NewTableName, False) & StringTable.ReadPackedString(81420) & Me.FormatSQL(lField.Name, False) & StringTable.ReadPackedString(96187))
+								lDiccionario.Add(StringTable.ReadPackedString(96196), Me.FormatSQL(NewTableName, False) & StringTable.ReadPackedString(81420) & Me.FormatSQL(lField.Name & StringTable.ReadPackedString(96187), False))
 								lSentenciaSQL = Me.ApplyParameterValues(Me._driver.NewLineText, lDiccionario)
 								If (Me.ExecuteSqlCommand(lSentenciaSQL, True) = False) Then
 									Return False

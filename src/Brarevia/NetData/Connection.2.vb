@@ -36,7 +36,7 @@ Partial Public NotInheritable Class Connection
         ' ReDim without Preserve drops whatever the caller passed in, so values never carries
         ' entries from an earlier record.
         ReDim values(upperBound)
-        If upperBound > 0 Then
+        If upperBound >= 0 Then
             For fieldIndex = 0 To upperBound
                 fieldText = fields(fieldIndex)
                 ' A field that is wrapped in brackets has no type letter. Any other field gives up
@@ -101,6 +101,12 @@ Partial Public NotInheritable Class Connection
                                         ' separator is always a period. CBool turns any nonzero
                                         ' value into True.
                                         boolArray(itemIndex) = CBool(Val(itemText))
+                                    End If
+                                Case ""
+                                    If itemText = "" Or itemText.Length = 0 Then
+                                        byteArray(itemIndex) = 0
+                                    Else
+                                        byteArray(itemIndex) = CByte(Val(itemText))
                                     End If
                                 Case ""
                                     If itemText = "" Or itemText.Length = 0 Then

@@ -467,6 +467,7 @@ Partial Public NotInheritable Class Connection
             If oRecordset.IsValid() Then
                 Dim iLastField As Integer = -1
                 Dim aFieldNames() As String = New String() {}
+                Dim aFieldIndexes() As Integer = New Integer() {}
                 Dim oInsert As SQLInsert
                 Dim iField As Integer
                 Dim oField As Field
@@ -480,6 +481,8 @@ Partial Public NotInheritable Class Connection
                         iLastField = CShort(iLastField + 1)
                         ReDim Preserve aFieldNames(iLastField)
                         aFieldNames(iLastField) = oRecordset.FieldName(iField)
+                        ReDim Preserve aFieldIndexes(iLastField)
+                        aFieldIndexes(iLastField) = iField
                     End If
                 Next
 
@@ -488,7 +491,7 @@ Partial Public NotInheritable Class Connection
                 ' For MSSQL only the first auto-increment field is handled. It is switched to
                 ' explicit values so source keys are kept, and bIdentityInsert records that the
                 ' matching closing statement must run afterwards, here or in Finally.
-                If ProviderType = ProviderTypeEnum.MSSQL Then
+                If Destination.ProviderType = ProviderTypeEnum.MSSQL Then
                     For Each oField In oInsert.Fields
                         If oField.AutoIncrement Then
                             Destination.ExecuteSQL(StringTable.ReadPackedString(95758) + Destination.FormatSQL(TableDestination, False) + StringTable.ReadPackedString(95799))
@@ -497,7 +500,7 @@ Partial Public NotInheritable Class Connection
                             Exit For
                         End If
                     Next
-                ElseIf ProviderType = ProviderTypeEnum.PostgreSql Then
+                ElseIf Destination.ProviderType = ProviderTypeEnum.PostgreSql Then
                     For Each oField In oInsert.Fields
                         If oField.AutoIncrement Then
                             oField.InsertExplicitValue = True
@@ -513,7 +516,7 @@ Partial Public NotInheritable Class Connection
                         .ClearValues()
                         For iField = 0 To iLastField
                             sFieldName = aFieldNames(iField)
-                            oValue = oRecordset(iField)
+                            oValue = oRecordset(aFieldIndexes(iField))
                             ' Text values are formatted and cut to the destination's DefinedSize.
                             ' For example, with DefinedSize 10 a 25-character value keeps its
                             ' first 10 characters. FullDateTime is used only on this path.

@@ -131,7 +131,13 @@ Partial Public NotInheritable Class Connection
     ' next call.
     If _cacheEnabled AndAlso result IsNot Nothing AndAlso result.Count > 0 Then
 
-      _tableFieldsCache.Add(TableName.ToUpper, result)
+      Dim copy As New Fields()
+
+      For I As Integer = 0 To result.Count - 1
+        copy.Add(result(I).Clone())
+      Next
+
+      _tableFieldsCache.Add(TableName.ToUpper, copy)
     End If
 
     Return result
