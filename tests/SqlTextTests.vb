@@ -41,4 +41,12 @@ Public Class SqlTextTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub SqlWhereTakesAGuidValue()
+        Using oConnection As New Connection()
+            oConnection.DriverInit("Firebird")
+            Assert.Null(Record.Exception(Function() oConnection.SqlWhere("ID", DataTypeEnum.dtGuid, Guid.NewGuid())))
+        End Using
+    End Sub
+
 End Class

@@ -114,7 +114,7 @@ Namespace Brarevia.NetData
                                         If _driver.SupportsUnicode AndAlso (_driver.ServerVersion.Length > 0 AndAlso _driver.ServerVersion.Equals(sChar)) OrElse (_driver.AggregateName.Length > 0 AndAlso _driver.AggregateName.Equals(sChar)) Then
                                             ' sPrec starts empty, so a candidate character at
                                             ' position 0 is never exempted.
-                                            If (sPrec.Equals(" ") OrElse (sPrec.Equals(",") OrElse (sPrec.Equals("(") OrElse (sPrec.Equals("?") OrElse (sPrec.Equals("=") OrElse (sPrec.Equals("<") OrElse sPrec.Equals(">="))))))) Then
+                                            If (sPrec.Equals(" ") OrElse (sPrec.Equals(",") OrElse (sPrec.Equals("(") OrElse (sPrec.Equals("?") OrElse (sPrec.Equals("=") OrElse (sPrec.Equals("<") OrElse sPrec.Equals(">"))))))) Then
                                                 ' A prefix character directly before an opening APEX
                                                 ' keeps its case, so it reaches the engine as
                                                 ' written.
@@ -210,7 +210,7 @@ Namespace Brarevia.NetData
                                 Case ProviderTypeEnum.SQLite
                                     sret = "'" & CDate(sret).ToString(_driver.format_date_sql, System.Globalization.CultureInfo.InvariantCulture) & "'"
                                 Case ProviderTypeEnum.PostgreSql
-                                    sret = APEX & CDate(sret).ToString(_driver.format_date_sql, System.Globalization.CultureInfo.InvariantCulture) & "'::time"
+                                    sret = APEX & CDate(sret).ToString(_driver.format_date_sql, System.Globalization.CultureInfo.InvariantCulture) & "'::date"
                                 ' SQLite has its own case above, so only in this branch does it
                                 ' fall into Case Else.
                                 Case Else 'oracle, db2, firebird, mysql

@@ -21,7 +21,7 @@ Partial Public NotInheritable Class Connection
         Dim sValue As String
 
         ' Evaluates if is a Null value.
-        If FieldValue Is Nothing OrElse FieldValue Is DBNull.Value OrElse CStr(FieldValue).ToUpper = "NULL" Then
+        If FieldValue Is Nothing OrElse FieldValue Is DBNull.Value OrElse FieldValue.ToString.ToUpper = "NULL" Then
             sValue = "NULL"
         Else
             ' Every other value is formatted from FieldType and FullDateTime. The date and time

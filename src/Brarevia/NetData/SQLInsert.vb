@@ -72,8 +72,9 @@ Public NotInheritable Class SQLInsert
         Execute = False
         If Check() Then
 
-            Dim sStart As String = GetStart(ExcludeBinaryFieldsType)
+            ' The values come first: they set the counter field, which the column list then includes.
             Dim sValues As String = GetValues(FieldCounter, ExcludeBinaryFieldsType)
+            Dim sStart As String = GetStart(ExcludeBinaryFieldsType)
 
             If sValues.Length = 0 Then Throw New System.Exception("No Valid field type for insert operation!")
 
@@ -120,7 +121,7 @@ Public NotInheritable Class SQLInsert
     ''' <returns>String</returns>
     ''' <remarks></remarks>
     Public Function SQL() As String
-        Return SQL(String.Empty, False)
+        Return SQL(String.Empty, True)
     End Function
 
     ''' <summary>
@@ -135,8 +136,9 @@ Public NotInheritable Class SQLInsert
 
         SQL = String.Empty
         If Check() Then
-            Dim sStart As String = GetStart(ExcludeBinaryFieldsType)
+            ' The values come first: they set the counter field, which the column list then includes.
             Dim sValues As String = GetValues(FieldCounter, ExcludeBinaryFieldsType)
+            Dim sStart As String = GetStart(ExcludeBinaryFieldsType)
 
             If sValues.Length = 0 Then Throw New System.Exception("No Valid field type for insert operation!")
 
@@ -216,8 +218,6 @@ Public NotInheritable Class SQLInsert
 
                     If Not ((Not .AutoIncrement AndAlso Not .ReadOnly) OrElse .InsertExplicitValue) Then Continue For
 
-                    If Not .HasValue() Then Continue For
-
                     If FieldCounter.Length > 0 Then
                         If FieldCounter.ToUpper = .Name.ToUpper Then
                             If .BaseName.Length > 0 Then
@@ -228,6 +228,8 @@ Public NotInheritable Class SQLInsert
 
                         End If
                     End If
+
+                    If Not .HasValue() Then Continue For
                     If .DataType = DataTypeEnum.dtBinary Then
                         If ExcludeBinaryFieldsType = False Then
                             Throw New System.Exception("Binary field cannot be included in value fields for table '" & _TableName & "', column: " & .Name)

@@ -343,7 +343,7 @@ Namespace Brarevia.NetData
                 For iTb As Integer = 0 To m_oTables.Count - 1
                     Dim t As SQLTable = m_oTables(iTb)
                     ' Join
-                    If Not alreadyInList.Contains(t.JoinTable.ToUpper()) Then
+                    If t.JoinTable.Length > 0 AndAlso Not alreadyInList.Contains(t.JoinTable.ToUpper()) Then
                         alreadyInList.Add(t.JoinTable.ToUpper())
                         Dim joinTableExpr As String = String.Empty
                         If t.JoinTableContainsAlias() Then
