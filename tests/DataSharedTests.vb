@@ -18,9 +18,10 @@ Public Class DataSharedTests
             oFields.Add(FieldsTests.NewField(oConnection, "Name", GetType(String), 30))
             oFields.Add(FieldsTests.NewField(oConnection, "Note", GetType(String), 0))
             oFields.Add(FieldsTests.NewField(oConnection, "Data", GetType(Byte()), 0))
+            oFields.Add(FieldsTests.NewField(oConnection, "At", GetType(TimeSpan), 0))
             Dim oTable As DataTable = DataShared.DataTableCreate("T", oFields)
             Assert.Equal("T", oTable.TableName)
-            Assert.Equal(New Type() {GetType(Long), GetType(String), GetType(String), GetType(Byte())},
+            Assert.Equal(New Type() {GetType(Long), GetType(String), GetType(String), GetType(Byte()), GetType(TimeSpan)},
                          oTable.Columns.Cast(Of DataColumn).Select(Function(c) c.DataType).ToArray())
             Assert.Equal(30, oTable.Columns("Name").MaxLength)
             Assert.Equal(-1, oTable.Columns("Note").MaxLength)

@@ -65,4 +65,30 @@ Public Class FieldsTests
         End Using
     End Sub
 
+    Private Class NumericAdoField
+        Implements ADODB.Field
+        Public Property Precision As Byte Implements ADODB.Field.Precision
+        Public Property NumericScale As Byte Implements ADODB.Field.NumericScale
+        Public ReadOnly Property Name As String = "Qty" Implements ADODB.Field.Name
+        Public ReadOnly Property Type As ADODB.DataTypeEnum = ADODB.DataTypeEnum.adNumeric Implements ADODB.Field.Type
+        Public ReadOnly Property DefinedSize As Integer Implements ADODB.Field.DefinedSize
+        Public ReadOnly Property Attributes As Integer Implements ADODB.Field.Attributes
+        Public ReadOnly Property Properties As ADODB.Properties Implements ADODB.Field.Properties
+        Public ReadOnly Property Value As Object Implements ADODB.Field.Value
+    End Class
+
+    <Fact>
+    Public Sub FieldFromNumericAdoFieldHoldsItsDigits()
+        Using oConnection As New Connection()
+            oConnection.DriverInit("Firebird")
+            Dim oField As New Field()
+            oField.Create(oConnection, 0, New NumericAdoField With {.Precision = 6, .NumericScale = 0}, "", "", "T", False)
+            Assert.Equal(DataTypeEnum.dtInteger, oField.DataType)
+            oField.Create(oConnection, 0, New NumericAdoField With {.Precision = 10, .NumericScale = 0}, "", "", "T", False)
+            Assert.Equal(DataTypeEnum.dtLong, oField.DataType)
+            oField.Create(oConnection, 0, New NumericAdoField With {.Precision = 15, .NumericScale = 2}, "", "", "T", False)
+            Assert.Equal(DataTypeEnum.dtDecimal, oField.DataType)
+        End Using
+    End Sub
+
 End Class

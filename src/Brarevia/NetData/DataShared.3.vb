@@ -347,10 +347,9 @@ Partial Public Class DataShared
     End Function
 
     ''' <summary>
-    ''' Numbers with no scale widen with precision: 1 gives dtBoolean, up to 6 gives dtShort, up to
-    ''' 11 gives dtInteger and above that dtLong. The bands up to 3 and up to 6 give the same
-    ''' result. Above precision 11, SQLite swaps the choices. Precision 12 with scale 2 gives
-    ''' dtDecimal on SQLite and dtSingle elsewhere, while scale 3 or 4 gives dtDouble on SQLite and
+    ''' Numbers with no scale widen with precision: 1 gives dtBoolean, up to 3 gives dtShort, up to
+    ''' 7 gives dtInteger and above that dtLong, so every value of the precision fits. Precision 12
+    ''' with scale 1 or 2 gives dtDecimal, while scale 3 or 4 gives dtDouble on SQLite and
     ''' dtDecimal elsewhere.
     ''' </summary>
     Private Shared Function MapNumericDataType(ByVal settings As IConnectionSettings, ByVal precision As Integer, ByVal scale As Integer) As DataTypeEnum
@@ -369,7 +368,7 @@ Partial Public Class DataShared
             End If
         ElseIf precision <= 6 Then
             If scale = 0 Then
-                Return DataTypeEnum.dtShort
+                Return DataTypeEnum.dtInteger
             Else
                 Return DataTypeEnum.dtSingle
             End If
@@ -381,7 +380,7 @@ Partial Public Class DataShared
             End If
         ElseIf precision <= 11 Then
             If scale = 0 Then
-                Return DataTypeEnum.dtInteger
+                Return DataTypeEnum.dtLong
             Else
                 Return DataTypeEnum.dtDouble
             End If
@@ -391,7 +390,7 @@ Partial Public Class DataShared
             If settings.ProviderType = ProviderTypeEnum.SQLite Then
                 Return DataTypeEnum.dtDecimal
             Else
-                Return DataTypeEnum.dtSingle
+                Return DataTypeEnum.dtDecimal
             End If
         ElseIf scale <= 4 Then
             If settings.ProviderType = ProviderTypeEnum.SQLite Then

@@ -17,7 +17,7 @@ Partial Public Class DataShared
         If Size >= 1 And Size <= 255 Then Return DataTypeEnum.dtText
         Return DataTypeEnum.dtMemo
       Case "Date", "DateTime" : Return DataTypeEnum.dtDate
-      Case "Time" : Return DataTypeEnum.dtTime
+      Case "Time", "TimeSpan" : Return DataTypeEnum.dtTime
       Case "Decimal" : Return DataTypeEnum.dtDecimal
       Case "Double" : Return DataTypeEnum.dtDouble
       Case "Integer", "Int32", "DWord" : Return DataTypeEnum.dtInteger
@@ -72,7 +72,7 @@ Partial Public Class DataShared
           Case Else
             Return DataTypeEnum.dtDate
         End Select
-      Case "Time" : Return DataTypeEnum.dtTime
+      Case "Time", "TimeSpan" : Return DataTypeEnum.dtTime
       Case "Decimal"
         Select Case TypeContainer.ProviderType
           Case ProviderTypeEnum.SQLite

@@ -239,8 +239,9 @@ Partial Public Class DataShared
             Dim dNow As Date
             ' CDate parses with the current culture, so the same text can give different dates on
             ' differently configured machines. Only the output below is culture-independent. Text
-            ' that cannot be parsed throws InvalidCastException.
-            dNow = CDate(NormalizeTimeSeparator(dateString))
+            ' that cannot be parsed throws InvalidCastException. Where the culture writes dates
+            ' with dots, the dots stay, as they belong to the date.
+            dNow = CDate(If(DateTimeFormatInfo.CurrentInfo.DateSeparator = ".", dateString, NormalizeTimeSeparator(dateString)))
 
             ' The invariant culture keeps the output separators independent of user settings.
             Return dNow.ToString(StringTable.ReadPackedString(93171), CultureInfo.InvariantCulture)
@@ -251,7 +252,7 @@ Partial Public Class DataShared
     Friend Shared Function FormatDateTimeValue(ByVal dateString As String) As String
         If Not String.IsNullOrEmpty(dateString) Then
             Dim dNow As Date
-            dNow = CDate(NormalizeTimeSeparator(dateString))
+            dNow = CDate(If(DateTimeFormatInfo.CurrentInfo.DateSeparator = ".", dateString, NormalizeTimeSeparator(dateString)))
             Return dNow.ToString(StringTable.ReadPackedString(92934), CultureInfo.InvariantCulture)
         Else
             Return String.Empty
@@ -261,9 +262,9 @@ Partial Public Class DataShared
         ' Empty text returns an empty string without parsing.
         If TimeSpanString.Length > 0 Then
             Dim dtResult As TimeSpan = New TimeSpan
-            ' If TryParse fails, dtResult is TimeSpan.Zero, so every component formatted below is
-            ' zero.
+            ' Text that TryParse cannot read throws FormatException instead of giving zero.
             Dim iresult As Boolean = System.TimeSpan.TryParse(TimeSpanString, dtResult)
+            If Not iresult Then Throw New FormatException()
             ' Only the Hours, Minutes and Seconds components are written. Days and fractions are
             ' dropped, so "1.02:03:04" gives hours 2, minutes 3 and seconds 4, and the day is
             ' lost.

@@ -289,8 +289,7 @@ Partial Public Class DataShared
                     ' that property.
                     oFieldValues(8) = bAutoIncrement AndAlso ToBooleanOrFalse(.Properties.Item("ISAUTOINCREMENT").Value)   'coll.9  IsAutoIncrement
                     oFieldValues(9) = (iFlags And 32768) <> 0                                  'coll.10 Hidden
-                    oFieldValues(10) = (iFlags And 8) <> 0 OrElse
-                                       (iFlags And 4) = 0                                      'coll.11 IsLong
+                    oFieldValues(10) = (iFlags And 128) <> 0                                   'coll.11 IsLong
 
                     ' Row-id (0x100) and row-version (0x200) columns are reported as read-only.
                     oFieldValues(11) = (iFlags And 256) <> 0 OrElse
