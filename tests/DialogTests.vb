@@ -84,4 +84,43 @@ Public Class DialogTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub DialogBackupBrowseOpensTheSaveDialog()
+        Dim seen As String = Nothing, clicks As Integer = 0, path As String = Nothing
+        Using oConnection As New Connection()
+            oConnection.DriverInit("Firebird")
+            oConnection.DatabaseName = "shop.fdb"
+            Run(AddressOf oConnection.DialogBackup, Function(f)
+                                                        clicks += 1
+                                                        If clicks = 1 Then Return CType(f.Controls("BtnPath"), IButtonControl)
+                                                        If clicks = 2 Then
+                                                            f.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = "copy"
+                                                            Return f.Controls.OfType(Of Button).First(Function(b) b.Text = "Save")
+                                                        End If
+                                                        path = f.Controls("TxtPath").Text
+                                                        Return f.CancelButton
+                                                    End Function, seen)
+        End Using
+        Assert.EndsWith("copy.ndb", path)
+    End Sub
+
+    <Fact>
+    Public Sub DialogBackupStampKeepsTheUnderscoreInTheName()
+        Dim seen As String = Nothing, path As String = Nothing
+        Microsoft.VisualBasic.SaveSetting("BrareVia", "Firebird", "Backup_AppendDateTime", "-1")
+        Try
+            Using oConnection As New Connection()
+                oConnection.DriverInit("Firebird")
+                oConnection.DatabaseName = "my_shop.fdb"
+                Run(AddressOf oConnection.DialogBackup, Function(f)
+                                                            path = f.Controls("TxtPath").Text
+                                                            Return f.CancelButton
+                                                        End Function, seen)
+            End Using
+        Finally
+            Microsoft.VisualBasic.DeleteSetting("BrareVia", "Firebird", "Backup_AppendDateTime")
+        End Try
+        Assert.Matches("my_shop_\d{8}_\d{4}\.ndb$", path)
+    End Sub
+
 End Class

@@ -33,7 +33,7 @@ Friend Class AboutForm
 
 #Region "Label Mail Click"
     Private Sub LabMail_Click(sender As System.Object, e As System.EventArgs) Handles LabMail.Click
-        StartAPP("http://www.timeapp.example")
+        StartAPP("mailto:" & LabMail.Text)
         Me.Close()
     End Sub
 #End Region

@@ -81,8 +81,8 @@ Friend Class BackupForm
     Private Sub BtnPath_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnPath.Click
         With SaveFileBackup
 
-            .DefaultExt = "*.mdb"
-            .Filter = "*.mdb"
+            .DefaultExt = "ndb"
+            .Filter = "ndb files (*.ndb)|*.ndb"
             .FilterIndex = 1
             .Title = Me.Text
 
@@ -194,9 +194,9 @@ Friend Class BackupForm
         Else
             strDestination &= System.IO.Path.GetFileNameWithoutExtension(fileName)
             If bolAppendedTimeLastTime Then                             ' We appended the time last time in the file name.
-                ' The search starts where the name part begins, so an underscore in the folder is
-                ' never matched; everything from the first underscore in the name onward is cut.
-                intDashPos = strDestination.IndexOf("_"c, strDestination.Length - System.IO.Path.GetFileNameWithoutExtension(fileName).Length)            ' AND if there ARE time, then remove it before adding the time again.
+                ' Only a trailing "_yyyymmdd_hhmm" stamp is cut, so underscores in the folder or in
+                ' the name itself are kept, and a newly chosen name without a stamp stays whole.
+                intDashPos = If(System.Text.RegularExpressions.Regex.IsMatch(strDestination, "_\d{8}_\d{4}$"), strDestination.Length - 14, -1)            ' AND if there ARE time, then remove it before adding the time again.
 
                 If intDashPos > -1 Then
                     strDestination = strDestination.Substring(0, intDashPos)

@@ -245,10 +245,16 @@ Partial Friend Class ConnectionDialog
                 If (cmbDataSource.Enabled) Then
                     If cmbDataSource.Text.Length > 0 Then
                         SaveSetting(StringTable.ReadPackedString(81224), _connection.DriverName, StringTable.ReadPackedString(82645), cmbDataSource.Text)
-                        ' A data source not yet in the list is saved under a key equal to the
-                        ' current item count. With three entries listed it is saved as "3", which
-                        ' extends the numbered keys that the Load handler reads from "0" upward.
-                        If (cmbDataSource.FindStringExact(cmbDataSource.Text) = -1) Then SaveSetting(StringTable.ReadPackedString(81224), _connection.DriverName, cmbDataSource.Items.Count.ToString(), cmbDataSource.Text)
+                        ' A data source not yet in the list is saved under the first numbered key
+                        ' that holds no entry, which extends the keys the Load handler reads from
+                        ' "0" upward even when the drop-down has replaced the list.
+                        If (cmbDataSource.FindStringExact(cmbDataSource.Text) = -1) Then
+                            Dim index As Integer = 0
+                            Do While GetSetting(StringTable.ReadPackedString(81224), _connection.DriverName, index.ToString(), String.Empty).Length > 0
+                                index = index + 1
+                            Loop
+                            SaveSetting(StringTable.ReadPackedString(81224), _connection.DriverName, index.ToString(), cmbDataSource.Text)
+                        End If
                     End If
                 End If
                 ' Only data source, database name, system database and user name are written to

@@ -148,26 +148,26 @@ Friend Class FirebirdProviderSettings
             ' bound, not the length. Adding a token means raising the bound; otherwise the new
             ' assignment throws IndexOutOfRangeException. A new array is built on every read, so
             ' callers may change it without affecting later reads.
-            Dim tokens(17) As String
+            Dim tokens(18) As String
             tokens(0) = "Identifier("
             tokens(1) = "[]"
             tokens(2) = "IdentifierEnd[]"
             tokens(3) = "#"
             tokens(4) = "${"
-            tokens(4) = "}"
-            tokens(5) = "Rem"
-            tokens(6) = "/*"
-            tokens(7) = "*/"
-            tokens(8) = "--"
-            tokens(9) = "CREATE OR ALTER PROCEDURE"
-            tokens(10) = "AS"
-            tokens(11) = "BEGIN"
-            tokens(12) = "END"
-            tokens(13) = "END;"
-            tokens(14) = "END"
-            tokens(15) = ";;"
-            tokens(16) = "SET TERM"
-            tokens(17) = "#"
+            tokens(5) = "}"
+            tokens(6) = "Rem"
+            tokens(7) = "/*"
+            tokens(8) = "*/"
+            tokens(9) = "--"
+            tokens(10) = "CREATE OR ALTER PROCEDURE"
+            tokens(11) = "AS"
+            tokens(12) = "BEGIN"
+            tokens(13) = "END"
+            tokens(14) = "END;"
+            tokens(15) = "END"
+            tokens(16) = ";;"
+            tokens(17) = "SET TERM"
+            tokens(18) = "#"
 
             Return tokens
         End Get
@@ -1255,15 +1255,16 @@ Friend Class FirebirdProviderSettings
     Public ReadOnly Property FormattedValue(ByVal procedureName As String, ByVal databasePath As String) As String Implements IConnectionSettings.FormattedValue
         Get
 
-            Dim query As String = "SELECT * FROM SQLPROC('SELECT * FROM SHOW PROCEDURES " & procedureName.ToUpper() & "')"
+            Dim query As String = "SELECT * FROM SQLPROC('SELECT * FROM SHOW PROCEDURES " & procedureName.ToUpper()
 
             ' A Nothing or empty databasePath adds no IN clause. Otherwise the path is upper-cased
-            ' and appended after the closing parenthesis. For example, "c:\db" adds " IN C:\DB')".
+            ' and appended inside the quoted text. For example, "c:\db" adds " IN C:\DB".
             If (Not String.IsNullOrEmpty(databasePath)) Then
 
-                query = query & " IN " & databasePath.ToUpper() & "')"
+                query = query & " IN " & databasePath.ToUpper()
 
             End If
+            query = query & "')"
 
             Return query
 
@@ -1569,13 +1570,14 @@ Friend Class FirebirdProviderSettings
     Public ReadOnly Property FormattedName(ByVal procedureName As String, ByVal databasePath As String) As String Implements IConnectionSettings.FormattedName
         Get
 
-            Dim query As String = "SELECT * FROM SQLPROC('SELECT * FROM SHOW PROCEDURES " & procedureName.ToUpper() & "')"
+            Dim query As String = "SELECT * FROM SQLPROC('SELECT * FROM SHOW PROCEDURES " & procedureName.ToUpper()
 
             If (Not String.IsNullOrEmpty(databasePath)) Then
 
-                query = query & " IN " & databasePath.ToUpper() & "')"
+                query = query & " IN " & databasePath.ToUpper()
 
             End If
+            query = query & "')"
 
             Return query
 

@@ -114,7 +114,7 @@ Partial Friend Class RestoreDialog
     Private Sub BrowsePath()
         If TxtPath.Text.Length > 0 Then
             Dim cValue As String = Path.GetDirectoryName(TxtPath.Text)
-            If cValue.EndsWith("\") = False Then
+            If cValue.Length > 0 AndAlso cValue.EndsWith("\") = False Then
                 cValue &= "\"
             End If
             cValue &= Path.GetFileNameWithoutExtension(TxtPath.Text)
