@@ -6,11 +6,11 @@ Namespace About
 Friend Class GlobalAssemblyCache
 
     <DllImport("fusion.dll", EntryPoint:="CreateAssemblyEnum")>
-    Private Shared Function CreateAssemblyEnum(<Out()> ByRef ppEnum As INativeDataSourceFactory, ByVal pUnkReserved As IntPtr, ByVal pName As INativeDataSource, ByVal dwFlags As ProviderExtraFlags, ByVal pvReserved As IntPtr) As Integer
+    Private Shared Function CreateAssemblyEnum(<Out()> ByRef ppEnum As IAssemblyEnum, ByVal pUnkReserved As IntPtr, ByVal pName As IAssemblyName, ByVal dwFlags As AssemblyCacheFlags, ByVal pvReserved As IntPtr) As Integer
     End Function
 
     <DllImport("fusion.dll", EntryPoint:="CreateAssemblyNameObject")>
-    Private Shared Function CreateAssemblyNameObject(<Out()> ByRef ppAssemblyNameObj As INativeDataSource, <MarshalAs(UnmanagedType.LPWStr)> ByVal szAssemblyName As String, ByVal dwFlags As ProviderFlags, ByVal pvReserved As IntPtr) As Integer
+    Private Shared Function CreateAssemblyNameObject(<Out()> ByRef ppAssemblyNameObj As IAssemblyName, <MarshalAs(UnmanagedType.LPWStr)> ByVal szAssemblyName As String, ByVal dwFlags As CreateAssemblyNameObjectFlags, ByVal pvReserved As IntPtr) As Integer
     End Function
 
     ''' <summary>
@@ -19,18 +19,18 @@ Friend Class GlobalAssemblyCache
     ''' </summary>
     Public Shared Function GetGacAssemblies() As Dictionary(Of String, AssemblyName)
         Dim Elenco As New Dictionary(Of String, AssemblyName)
-        Dim IAssemblyName As INativeDataSource = Nothing
-        Dim IAssemblyEnumerator As INativeDataSourceFactory = Nothing
+        Dim IAssemblyName As IAssemblyName = Nothing
+        Dim IAssemblyEnumerator As IAssemblyEnum = Nothing
         Dim Hr As Integer
         ' IAssemblyName is still Nothing here, so no name filter is passed. A negative HRESULT is
         ' a failure.
-        Hr = CreateAssemblyEnum(IAssemblyEnumerator, IntPtr.Zero, IAssemblyName, ProviderExtraFlags.ExtendedOption, IntPtr.Zero)
+        Hr = CreateAssemblyEnum(IAssemblyEnumerator, IntPtr.Zero, IAssemblyName, AssemblyCacheFlags.Gac, IntPtr.Zero)
         If Hr < 0 Then
             Marshal.ThrowExceptionForHR(Hr)
         Else
             ' The loop ends only when the enumerator yields no name; errors leave by exception.
             While True
-                Hr = IAssemblyEnumerator.OpenNativeStore(IntPtr.Zero, IAssemblyName, 0)
+                Hr = IAssemblyEnumerator.GetNextAssembly(IntPtr.Zero, IAssemblyName, 0)
                 If Hr < 0 Then
                     Marshal.ThrowExceptionForHR(Hr)
                 Else
@@ -38,7 +38,7 @@ Friend Class GlobalAssemblyCache
                         Exit While
                     End If
                     Dim SStr As New StringBuilder(1024)
-                    Dim Hr1 As Integer = IAssemblyName.CopyNativeText(SStr, 1024, 167)
+                    Dim Hr1 As Integer = IAssemblyName.GetDisplayName(SStr, 1024, 167)
                     If Hr1 < 0 Then
                         Marshal.ThrowExceptionForHR(Hr1)
                     Else
