@@ -47,8 +47,7 @@ Friend Class AboutForm
             ' Shell execute is what lets a URL open in the default browser. Without it the URL is
             ' treated as an executable path.
             Process.StartInfo.UseShellExecute = True
-            Dim ret As Boolean
-            ret = Process.Start()
+            Process.Start()
         Catch
         Finally
             ' Disposing only frees this handle; the started browser keeps running. A failed start
