@@ -26,9 +26,7 @@ Friend Class BackupForm
         Try
             ' Valid database and path and file specified?
             If CmbDatabases.Text.Length = 0 Or TxtPath.Text.Length = 0 Then
-                Select Case True
-                    Case Else : MsgBox(Localize.MessageEnterDatabasePath, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, Text)
-                End Select
+                MsgBox(Localize.MessageEnterDatabasePath, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, Text)
                 Return
             End If
             ' Initialize controls
@@ -67,7 +65,7 @@ Friend Class BackupForm
         Close()
     End Sub
 
-    Private Sub Form_Disactivate(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub BackupForm_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         ' Releases the connection so its events no longer reach this closed form.
         m_Connection = Nothing
     End Sub
@@ -221,8 +219,7 @@ Friend Class BackupForm
         bolAppendedTimeLastTime = appendDateTime
 
         ' The whole path is lowercased, including the folder.
-        GetDatabaseName = strDestination.ToLower
-        Return GetDatabaseName
+        Return strDestination.ToLower
 
     End Function
 #End Region
