@@ -66,7 +66,7 @@ Friend Class DatabaseSelectDialog
             ' populate the combobox list of databases
             Me.cmbDatabases.BeginUpdate()
             Me.cmbDatabases.Items.Clear()
-            For iLoop As Integer = 0 To CInt(asDatabaseNames.Length) - 1 Step 1
+            For iLoop As Integer = 0 To asDatabaseNames.Length - 1 Step 1
                 Me.cmbDatabases.Items.Add(asDatabaseNames(iLoop))
             Next
             Me.cmbDatabases.EndUpdate()
