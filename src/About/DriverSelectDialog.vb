@@ -42,12 +42,12 @@ Friend Class DriverSelectDialog
         CmbType.Items.Clear()
         ' The order of these items is the index saved in the setting and compared with
         ' ProviderType, so reordering or inserting items changes both meanings.
-        Dim indexAccess As Integer = CmbType.Items.Add("Access")
-        Dim indexSqlServer As Integer = CmbType.Items.Add("SQLServer")
+        CmbType.Items.Add("Access")
+        CmbType.Items.Add("SQLServer")
         CmbType.Items.Add("MySQLServer")
-        Dim indexMaxDb As Integer = CmbType.Items.Add("MaxDBServer")
-        Dim indexPostgreSql As Integer = CmbType.Items.Add("PostgreSQLServer")
-        Dim indexOracle As Integer = CmbType.Items.Add("OracleServer")
+        CmbType.Items.Add("MaxDBServer")
+        CmbType.Items.Add("PostgreSQLServer")
+        CmbType.Items.Add("OracleServer")
 
         '-Initialize language
 
