@@ -111,7 +111,7 @@ Partial Friend Class RestoreDialog
     ''' Keeps the folder and file name, drops the extension and appends a hyphen, e.g.
     ''' "C:\bak\sales.bak" becomes "C:\bak\sales-".
     ''' </summary>
-    Private Sub BrowsePath()
+    Private Sub SuggestFileName()
         If TxtPath.Text.Length > 0 Then
             Dim cValue As String = Path.GetDirectoryName(TxtPath.Text)
             If cValue.Length > 0 AndAlso cValue.EndsWith("\") = False Then
@@ -124,7 +124,7 @@ Partial Friend Class RestoreDialog
     End Sub
 
     Private Sub BtnSuggestFile_Click(sender As Object, e As EventArgs)
-        BrowsePath()
+        SuggestFileName()
     End Sub
 End Class
 End Namespace
