@@ -441,7 +441,7 @@ Public NotInheritable Class Parameters
         If moCommand.OwnerConnection.ProviderType = ProviderTypeEnum.Access Then
             ' For Access, oParameter must be an ADO parameter. For other providers it must be a
             ' parameter the DbCommand's collection accepts.
-            CType(oADOCommand, ADODB._Command).Parameters.Append(oParameter)
+            oADOCommand.Parameters.Append(oParameter)
         Else
             Dim k As Integer
 
@@ -472,10 +472,10 @@ Public NotInheritable Class Parameters
             ' The ADO collection has no Clear, so the first item is deleted until Count reaches 0.
             ' Count is reread on each pass because it shrinks.
             Do
-                If CType(oADOCommand, ADODB._Command).Parameters.Count = 0 Then
+                If oADOCommand.Parameters.Count = 0 Then
                     Exit Do
                 Else
-                    CType(oADOCommand, ADODB._Command).Parameters.Delete(0)
+                    oADOCommand.Parameters.Delete(0)
                 End If
             Loop
         Else
@@ -487,14 +487,14 @@ Public NotInheritable Class Parameters
         If moCommand.OwnerConnection.ProviderType = ProviderTypeEnum.Access Then
             ' Asks the ADO provider to fill the collection from the command text. For other
             ' providers this does nothing.
-            CType(oADOCommand, ADODB._Command).Parameters.Refresh()
+            oADOCommand.Parameters.Refresh()
         End If
     End Sub
 
     'Remove Sub method
     Public Sub Remove(ByVal Index As Int32)
         If moCommand.OwnerConnection.ProviderType = ProviderTypeEnum.Access Then
-            CType(oADOCommand, ADODB._Command).Parameters.Delete(CInt(Index))
+            oADOCommand.Parameters.Delete(CInt(Index))
         Else
             oADOParameters.Parameters.RemoveAt(CInt(Index))
         End If
@@ -503,7 +503,7 @@ Public NotInheritable Class Parameters
     'Remove Sub method
     Public Sub Remove(ByVal Name As String)
         If moCommand.OwnerConnection.ProviderType = ProviderTypeEnum.Access Then
-            CType(oADOCommand, ADODB._Command).Parameters.Delete(Name)
+            oADOCommand.Parameters.Delete(Name)
         Else
             oADOParameters.Parameters.RemoveAt(Name)
         End If
@@ -513,7 +513,7 @@ Public NotInheritable Class Parameters
     Public ReadOnly Property Count() As Int32
         Get
             If Me.moCommand.OwnerConnection.ProviderType = ProviderTypeEnum.Access Then
-                Return CType(oADOCommand, ADODB._Command).Parameters.Count
+                Return oADOCommand.Parameters.Count
             Else
                 Return oADOParameters.Parameters.Count
             End If
@@ -542,7 +542,7 @@ Public NotInheritable Class Parameters
             'Branch to ADO or .NET on
             'which object we have available
             If moCommand.OwnerConnection.ProviderType = ProviderTypeEnum.Access Then
-                Return CType(oADOCommand, ADODB._Command).Parameters(CInt(Index))
+                Return oADOCommand.Parameters(CInt(Index))
             Else
                 Return oADOParameters.Parameters(Index)
             End If
@@ -555,7 +555,7 @@ Public NotInheritable Class Parameters
             'Branch to ADO or .NET on
             'which object we have available
             If moCommand.OwnerConnection.ProviderType = ProviderTypeEnum.Access Then
-                Return CType(oADOCommand, ADODB._Command).Parameters(Name)
+                Return oADOCommand.Parameters(Name)
             Else
                 Return oADOParameters.Parameters(Name)
             End If

@@ -39,7 +39,7 @@ Namespace Brarevia.NetData
                 ' For ADO this returns the name of the mapped CLR type, such as "System.Int32".
                 ' For a DbDataReader it is the provider's own type name, so the two paths can give
                 ' different text for the same column.
-                With CType(Me._rsAdo, ADODB._Recordset).Fields.Item(Index)
+                With Me._rsAdo.Fields.Item(Index)
                     sName = DataShared.ToClrType(DataShared.ToDataType(Me._oComand.OwnerConnection.ProviderDriver, .Type, .DefinedSize, .Precision, .NumericScale)).ToString
                 End With
             Else
@@ -51,7 +51,7 @@ Namespace Brarevia.NetData
         Public Function GetDataTypeName(ByVal Name As String) As String
             Dim sName As String
             If _bIsADO Then
-                With CType(Me._rsAdo, ADODB._Recordset).Fields.Item(Name)
+                With Me._rsAdo.Fields.Item(Name)
                     sName = DataShared.ToClrType(DataShared.ToDataType(Me._oComand.OwnerConnection.ProviderDriver, .Type, .DefinedSize, .Precision, .NumericScale)).ToString
                 End With
             Else
@@ -63,7 +63,7 @@ Namespace Brarevia.NetData
         Public Function GetFieldType(ByVal Index As Integer) As Type
             Dim typ As Type
             If _bIsADO Then
-                With CType(Me._rsAdo, ADODB._Recordset).Fields.Item(Index)
+                With Me._rsAdo.Fields.Item(Index)
                     typ = DataShared.ToClrType(DataShared.ToDataType(Me._oComand.OwnerConnection.ProviderDriver, .Type, .DefinedSize, .Precision, .NumericScale))
                 End With
             Else
@@ -75,7 +75,7 @@ Namespace Brarevia.NetData
         Public Function GetFieldType(ByVal Name As String) As Type
             Dim typ As Type
             If _bIsADO Then
-                With CType(Me._rsAdo, ADODB._Recordset).Fields.Item(Name)
+                With Me._rsAdo.Fields.Item(Name)
                     typ = DataShared.ToClrType(DataShared.ToDataType(Me._oComand.OwnerConnection.ProviderDriver, .Type, .DefinedSize, .Precision, .NumericScale))
                 End With
             Else
@@ -86,7 +86,7 @@ Namespace Brarevia.NetData
 
         Public Function GetName(ByVal i As Integer) As String
             If _bIsADO Then
-                Return CType(Me._rsAdo, ADODB._Recordset).Fields.Item(i).Name
+                Return Me._rsAdo.Fields.Item(i).Name
             End If
             Return Me._odrData.GetName(i)
         End Function
@@ -115,7 +115,7 @@ Namespace Brarevia.NetData
 
         Public Function GetValue(ByVal Index As Integer) As Object
             If _bIsADO Then
-                Return CType(Me._rsAdo, ADODB._Recordset).Fields.Item(Index).Value
+                Return Me._rsAdo.Fields.Item(Index).Value
             End If
             ' Only this path maps the MySQL minimum date to DBNull. ADO values and GetValues
             ' results are returned unchanged.
@@ -138,7 +138,7 @@ Namespace Brarevia.NetData
 
         Public Function GetValue(ByVal Name As String) As Object
             If _bIsADO Then
-                Return CType(Me._rsAdo, ADODB._Recordset).Fields.Item(Name).Value
+                Return Me._rsAdo.Fields.Item(Name).Value
             End If
             Dim i As Integer = Me._odrData.GetOrdinal(Name)
             Dim vRet As Object = Me._odrData.GetValue(i)
@@ -165,7 +165,7 @@ Namespace Brarevia.NetData
             If _bIsADO Then
                 Dim l As Integer = oRet.Length - 1
                 For i As Integer = 0 To l
-                    oRet(i) = CType(Me._rsAdo, ADODB._Recordset).Fields.Item(i).Value
+                    oRet(i) = Me._rsAdo.Fields.Item(i).Value
                 Next
             Else
                 Dim i As Integer = Me._odrData.GetValues(oRet)
@@ -175,14 +175,14 @@ Namespace Brarevia.NetData
 
         Public Function IsDBNull(ByVal i As Integer) As Boolean
             If _bIsADO Then
-                Return Information.IsDBNull(CType(Me._rsAdo, ADODB._Recordset).Fields.Item(i).Value)
+                Return Information.IsDBNull(Me._rsAdo.Fields.Item(i).Value)
             End If
             Return Me._odrData.IsDBNull(i)
         End Function
 
         Public Function IsDBNull(ByVal Name As String) As Boolean
             If _bIsADO Then
-                Return Information.IsDBNull(CType(Me._rsAdo, ADODB._Recordset).Fields.Item(Name).Value)
+                Return Information.IsDBNull(Me._rsAdo.Fields.Item(Name).Value)
             End If
             Dim iIndex As Integer = Me._odrData.GetOrdinal(Name)
             Return Me._odrData.IsDBNull(iIndex)
@@ -193,7 +193,7 @@ Namespace Brarevia.NetData
                 Dim rs As ADODB.Recordset
                 ' On False the current recordset is left in place. On True the current one is
                 ' closed before the next recordset replaces it, and Read starts again at its first row.
-                rs = CType(Me._rsAdo, ADODB._Recordset).NextRecordset
+                rs = Me._rsAdo.NextRecordset
                 If rs IsNot Nothing Then
                     DataShared.CloseRecordset(Me._rsAdo, False)
                     Me._rsAdo = rs
@@ -212,13 +212,13 @@ Namespace Brarevia.NetData
         ''' </summary>
         Public Function Read() As Boolean
             If _bIsADO Then
-                If CType(Me._rsAdo, ADODB._Recordset).EOF = True Then Return False
+                If Me._rsAdo.EOF = True Then Return False
                 If _bFirstRead = False Then
                     _bFirstRead = True
                     Return True
                 Else
-                    CType(Me._rsAdo, ADODB._Recordset).MoveNext()
-                    Return (CType(Me._rsAdo, ADODB._Recordset).EOF = False)
+                    Me._rsAdo.MoveNext()
+                    Return (Me._rsAdo.EOF = False)
                 End If
             End If
             Return Me._odrData.Read
@@ -281,7 +281,7 @@ Namespace Brarevia.NetData
         Public ReadOnly Property FieldCount() As Integer
             Get
                 If Me._bIsADO Then
-                    Return CType(Me._rsAdo, ADODB._Recordset).Fields.Count
+                    Return Me._rsAdo.Fields.Count
                 End If
                 Return Me._odrData.FieldCount
             End Get
@@ -292,7 +292,7 @@ Namespace Brarevia.NetData
                 ' This reflects the current position rather than whether the result had rows.
                 ' After Read has moved past the last row, it returns False.
                 If Me._bIsADO Then
-                    Return (CType(Me._rsAdo, ADODB._Recordset).EOF = False AndAlso CType(Me._rsAdo, ADODB._Recordset).BOF = False)
+                    Return (Me._rsAdo.EOF = False AndAlso Me._rsAdo.BOF = False)
                 End If
                 Return Me._odrData.HasRows
             End Get
@@ -305,7 +305,7 @@ Namespace Brarevia.NetData
                 End If
                 If Me._rsAdo Is Nothing = False Then
                     ' A State of 0 is ADO's closed state.
-                    Return (CType(Me._rsAdo, ADODB._Recordset).State = 0)
+                    Return (Me._rsAdo.State = 0)
                 End If
                 Return True
             End Get

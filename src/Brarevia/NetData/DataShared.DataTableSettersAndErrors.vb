@@ -430,19 +430,19 @@ Partial Public Class DataShared
         If oRs Is Nothing = False Then
             If bEnforceCancel Then
                 Try
-                    CType(oRs, ADODB._Recordset).Cancel()
+                    oRs.Cancel()
                 Catch ex As Exception
                 End Try
             End If
             Try
-                CType(oRs, ADODB._Recordset).Close()
+                oRs.Close()
             Catch ex As Exception
             End Try
             If bEnforceCancel Then
-                Dim oCon As ADODB.Connection = TryCast(CType(oRs, ADODB._Recordset).ActiveConnection, ADODB.Connection)
+                Dim oCon As ADODB.Connection = TryCast(oRs.ActiveConnection, ADODB.Connection)
                 If oCon Is Nothing = False Then
                     Try
-                        CType(oCon, ADODB._Connection).Cancel()
+                        oCon.Cancel()
                     Catch ex As Exception
                     Finally
                         ' FinalReleaseComObject drops every runtime reference to the connection.

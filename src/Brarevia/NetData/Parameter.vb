@@ -31,8 +31,8 @@ Namespace Brarevia.NetData
         Dim l_ParameterX As ADODB.Parameter = CType(cParameter, ADODB.Parameter)
         ' The ADO type enum is converted to Integer before the lookup. Codes that DataTypeToDbType
         ' does not list become DbType.Object.
-        l_DbType = DataTypeToDbType(CType(CType(l_ParameterX, _Parameter).Type, Integer))
-        Select Case CType(l_ParameterX, _Parameter).Direction
+        l_DbType = DataTypeToDbType(CType(l_ParameterX.Type, Integer))
+        Select Case l_ParameterX.Direction
           Case ParameterDirectionEnum.adParamInput
             l_Direction = System.Data.ParameterDirection.Input
           Case ParameterDirectionEnum.adParamOutput
@@ -46,11 +46,11 @@ Namespace Brarevia.NetData
             l_Direction = System.Data.ParameterDirection.InputOutput
         End Select
 
-        l_ParameterName = CType(l_ParameterX, _Parameter).Name
-        l_Size = CType(l_ParameterX, _Parameter).Size
+        l_ParameterName = l_ParameterX.Name
+        l_Size = l_ParameterX.Size
         ' Value is read only once. Assigning a new Value to the source parameter afterwards does
         ' not change this instance.
-        l_Value = CType(l_ParameterX, _Parameter).Value
+        l_Value = l_ParameterX.Value
         l_ParameterX = Nothing
       Else
         Dim l_ParameterX As DbParameter = CType(cParameter, DbParameter)
