@@ -110,13 +110,13 @@ Public NotInheritable Class Command
         If moNetCommand IsNot Nothing Then
             Return moNetCommand.ExecuteNonQuery()
         Else
-            Dim y As [Object] = -1
+            Dim oRecordsAffected As [Object] = -1
 
             ' RecordsAffected is passed by reference and read back below. adExecuteNoRecords stops
             ' ADO from building a recordset that would then need closing and releasing.
-            moCommand.Execute(y, Type.Missing, CInt(moCommand.CommandType) Or CInt(ADODB.ExecuteOptionEnum.adExecuteNoRecords))
+            moCommand.Execute(oRecordsAffected, Type.Missing, CInt(moCommand.CommandType) Or CInt(ADODB.ExecuteOptionEnum.adExecuteNoRecords))
 
-            Return CInt(y)
+            Return CInt(oRecordsAffected)
         End If
     End Function
 
@@ -430,7 +430,7 @@ Public NotInheritable Class Parameters
 
     'Internal .NET Command Property
 
-    Private ReadOnly Property oADOParameters() As System.Data.Common.DbCommand
+    Private ReadOnly Property oNetCommand() As System.Data.Common.DbCommand
         Get
             Return CType(moCommand.UnderlyingCommand, System.Data.Common.DbCommand)
         End Get
@@ -443,9 +443,7 @@ Public NotInheritable Class Parameters
             ' parameter the DbCommand's collection accepts.
             oADOCommand.Parameters.Append(oParameter)
         Else
-            Dim k As Integer
-
-            k = oADOParameters.Parameters.Add(oParameter)
+            oNetCommand.Parameters.Add(oParameter)
         End If
     End Sub
 
@@ -479,7 +477,7 @@ Public NotInheritable Class Parameters
                 End If
             Loop
         Else
-            oADOParameters.Parameters.Clear()
+            oNetCommand.Parameters.Clear()
         End If
     End Sub
 
@@ -494,9 +492,9 @@ Public NotInheritable Class Parameters
     'Remove Sub method
     Public Sub Remove(ByVal Index As Int32)
         If moCommand.OwnerConnection.ProviderType = ProviderTypeEnum.Access Then
-            oADOCommand.Parameters.Delete(CInt(Index))
+            oADOCommand.Parameters.Delete(Index)
         Else
-            oADOParameters.Parameters.RemoveAt(CInt(Index))
+            oNetCommand.Parameters.RemoveAt(Index)
         End If
     End Sub
 
@@ -505,7 +503,7 @@ Public NotInheritable Class Parameters
         If moCommand.OwnerConnection.ProviderType = ProviderTypeEnum.Access Then
             oADOCommand.Parameters.Delete(Name)
         Else
-            oADOParameters.Parameters.RemoveAt(Name)
+            oNetCommand.Parameters.RemoveAt(Name)
         End If
     End Sub
 
@@ -515,7 +513,7 @@ Public NotInheritable Class Parameters
             If Me.moCommand.OwnerConnection.ProviderType = ProviderTypeEnum.Access Then
                 Return oADOCommand.Parameters.Count
             Else
-                Return oADOParameters.Parameters.Count
+                Return oNetCommand.Parameters.Count
             End If
         End Get
     End Property
@@ -542,9 +540,9 @@ Public NotInheritable Class Parameters
             'Branch to ADO or .NET on
             'which object we have available
             If moCommand.OwnerConnection.ProviderType = ProviderTypeEnum.Access Then
-                Return oADOCommand.Parameters(CInt(Index))
+                Return oADOCommand.Parameters(Index)
             Else
-                Return oADOParameters.Parameters(Index)
+                Return oNetCommand.Parameters(Index)
             End If
         End Get
     End Property
@@ -557,7 +555,7 @@ Public NotInheritable Class Parameters
             If moCommand.OwnerConnection.ProviderType = ProviderTypeEnum.Access Then
                 Return oADOCommand.Parameters(Name)
             Else
-                Return oADOParameters.Parameters(Name)
+                Return oNetCommand.Parameters(Name)
             End If
         End Get
     End Property
