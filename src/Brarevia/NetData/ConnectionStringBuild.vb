@@ -132,7 +132,7 @@ Public NotInheritable Class ConnectionStringBuild
         End If
         ' Provider type 0 accepts every open mode, while SQLite accepts only Read. No other case
         ' appends a mode.
-        If (Me.oDriver.ProviderType = 0) Then
+        If (Me.oDriver.ProviderType = ProviderTypeEnum.Access) Then
             Select Case eOpenMode
                 Case OpenModeEnum.Read
                     ConnectionString = ConnectionString & StringTable.ReadPackedString(365)
@@ -447,7 +447,7 @@ Public NotInheritable Class ConnectionStringBuild
                     ' The application domain's friendly name, usually the executable file name.
                     sValue = AppDomain.CurrentDomain.FriendlyName
                 Case StringTable.ReadPackedString(2146)
-                    If (Me.oDriver.ProviderType = 0) Then
+                    If (Me.oDriver.ProviderType = ProviderTypeEnum.Access) Then
                         Select Case eOpenMode
                             Case OpenModeEnum.Read
                                 sValue = StringTable.ReadPackedString(2186)
@@ -648,7 +648,7 @@ Public NotInheritable Class ConnectionStringBuild
         Set(ByVal value As OpenModeEnum)
             eOpenMode = OpenModeEnum.Unspecified
             If (Me.oDriver IsNot Nothing) Then
-                If (Me.oDriver.ProviderType = 0) Then
+                If (Me.oDriver.ProviderType = ProviderTypeEnum.Access) Then
                     eOpenMode = value
                 ElseIf (Me.oDriver.ProviderType = ProviderTypeEnum.SQLite AndAlso value = OpenModeEnum.Read) Then
                     eOpenMode = value

@@ -305,7 +305,7 @@ Namespace Brarevia.NetData
                 End If
                 If Me._rsAdo Is Nothing = False Then
                     ' A State of 0 is ADO's closed state.
-                    Return (Me._rsAdo.State = 0)
+                    Return (Me._rsAdo.State = ADODB.ObjectStateEnum.adStateClosed)
                 End If
                 Return True
             End Get

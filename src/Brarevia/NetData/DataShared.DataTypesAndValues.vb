@@ -246,7 +246,7 @@ Partial Public Class DataShared
 
                     ' Provider type 0 always takes nullability from the COLUMN_FLAGS bit 0x20
                     ' (ISNULLABLE). Other providers use the OPTIONAL property when it exists.
-                    If CInt(oDataDrv.ProviderType) = 0 Then
+                    If oDataDrv.ProviderType = ProviderTypeEnum.Access Then
                         oFieldValues(0) = (iFlags And 32) <> 0                      'coll.1  AllowDBNull
                     Else
                         If bMySQL Then
@@ -469,7 +469,7 @@ Partial Public Class DataShared
         ' 3000000000 gives 2147483647.
         If lValue < 0L Then
             iResult = 0
-        ElseIf lValue > 2147483647L Then
+        ElseIf lValue > Integer.MaxValue Then
             iResult = Integer.MaxValue
         Else
             iResult = CInt(lValue)
