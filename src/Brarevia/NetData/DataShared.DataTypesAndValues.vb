@@ -141,12 +141,12 @@ Partial Public Class DataShared
 
         Dim oFieldValues As Object()
 
-        Dim bHideBinary As Boolean
-        Dim bDefault As Boolean
-        Dim bExpression As Boolean
+        Dim bBaseColumnName As Boolean
+        Dim bBaseTableName As Boolean
+        Dim bDataDefault As Boolean
         Dim bColumnExpression As Boolean
         Dim bAutoIncrement As Boolean
-        Dim bMySQL As Boolean
+        Dim bOptional As Boolean
 
         Dim oADOProperties As ADODB.Properties
         Dim iProperty As Integer
@@ -190,12 +190,12 @@ Partial Public Class DataShared
             '-----------------------------------------------------------------------------------------
             '  Identifica i DataTypeEnum corretti, in funzione delle informazioni tornate dal driver
             '-----------------------------------------------------------------------------------------
-            bHideBinary = False
-            bDefault = False
-            bExpression = False
+            bBaseColumnName = False
+            bBaseTableName = False
+            bDataDefault = False
             bColumnExpression = False
             bAutoIncrement = False
-            bMySQL = False
+            bOptional = False
 
             oADOProperties = oRecordset.Fields.Item(0).Properties
 
@@ -209,15 +209,15 @@ Partial Public Class DataShared
 
                 Select Case sProperty
                     Case "BASECOLUMNNAME"
-                        bHideBinary = True
+                        bBaseColumnName = True
                     Case "BASETABLENAME"
-                        bDefault = True
+                        bBaseTableName = True
                     Case "DATA_DEFAULT"
-                        bExpression = True
+                        bDataDefault = True
                     Case "ISAUTOINCREMENT"
                         bAutoIncrement = True
                     Case "OPTIONAL"
-                        bMySQL = True
+                        bOptional = True
                 End Select
 
             Next
@@ -249,26 +249,26 @@ Partial Public Class DataShared
                     If oDataDrv.ProviderType = ProviderTypeEnum.Access Then
                         oFieldValues(0) = (iFlags And 32) <> 0                      'coll.1  AllowDBNull
                     Else
-                        If bMySQL Then
+                        If bOptional Then
                             oFieldValues(0) = ToBooleanOrFalse(.Properties.Item("OPTIONAL").Value) 'coll.1  AllowDBNull
                         Else
                             oFieldValues(0) = (iFlags And 32) <> 0                              'coll.1  AllowDBNull
                         End If
                     End If
 
-                    If bHideBinary Then
+                    If bBaseColumnName Then
                         oFieldValues(1) = ToStringOrEmpty(.Properties.Item("BASECOLUMNNAME").Value) 'coll.2  BaseColumnName
                     Else
                         oFieldValues(1) = DBNull.Value
                     End If
 
-                    If bDefault Then
+                    If bBaseTableName Then
                         oFieldValues(2) = ToStringOrEmpty(.Properties.Item("BASETABLENAME").Value)  'coll.3  BaseTableName
                     Else
                         oFieldValues(2) = DBNull.Value
                     End If
 
-                    If bExpression Then
+                    If bDataDefault Then
                         oFieldValues(3) = ToStringOrEmpty(.Properties.Item("DATA_DEFAULT").Value) 'coll.4  Data_Default
                     Else
                         oFieldValues(3) = DBNull.Value
