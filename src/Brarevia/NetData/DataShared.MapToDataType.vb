@@ -34,9 +34,9 @@ Partial Public Class DataShared
   ''' <summary>
   ''' Gibt den Datentyp anhand des .NET Types zurück
   ''' </summary>
-  Friend Overloads Shared Function MapToDataType(ByVal TypeContainer As About.IConnectionSettings, ByVal Type As System.Type, ByVal autoinc As Integer, ByVal Size As Integer, ByVal Precision As Integer, ByVal Scale As Integer) As DataTypeEnum
+  Friend Overloads Shared Function MapToDataType(ByVal TypeContainer As About.IConnectionSettings, ByVal Type As System.Type, ByVal providerTypeCode As Integer, ByVal Size As Integer, ByVal Precision As Integer, ByVal Scale As Integer) As DataTypeEnum
 
-    ' Type.Name decides first; the provider and the autoinc, Precision and Scale values only
+    ' Type.Name decides first; the provider and the providerTypeCode, Precision and Scale values only
     ' refine Date, Decimal, integer and unmatched types.
     Select Case Type.Name
       Case "Boolean" : Return DataTypeEnum.dtBoolean
@@ -55,16 +55,16 @@ Partial Public Class DataShared
           Case ProviderTypeEnum.MSSQL
             Return DataTypeEnum.dtDate
           Case ProviderTypeEnum.Firebird
-            ' autoinc is compared with provider-specific codes; only 14 turns a Firebird date into
+            ' providerTypeCode is compared with provider-specific codes; only 14 turns a Firebird date into
             ' dtTime.
-            If autoinc = 14 Then
+            If providerTypeCode = 14 Then
               Return DataTypeEnum.dtTime
             Else
               Return DataTypeEnum.dtDate
             End If
           Case ProviderTypeEnum.PostgreSql
             ' Only code 1083 turns a PostgreSQL date into dtTime; every other code stays dtDate.
-            If autoinc = 1083 Then
+            If providerTypeCode = 1083 Then
               Return DataTypeEnum.dtTime
             Else
               Return DataTypeEnum.dtDate
@@ -126,7 +126,7 @@ Partial Public Class DataShared
           Case ProviderTypeEnum.MySQL
             ' MySQL flags booleans only through code 16 on Short; MySQL Integer columns never map
             ' to dtBoolean.
-            If autoinc = 16 Then Return DataTypeEnum.dtBoolean
+            If providerTypeCode = 16 Then Return DataTypeEnum.dtBoolean
             Return DataTypeEnum.dtShort
           Case ProviderTypeEnum.Firebird
             If Precision = 4 AndAlso Scale = 0 Then
@@ -143,7 +143,7 @@ Partial Public Class DataShared
         Select Case TypeContainer.ProviderType
           Case ProviderTypeEnum.SQLite
             ' Only SQLite code 13 rescues an unmatched type as dtSingle.
-            If autoinc = 13 Then
+            If providerTypeCode = 13 Then
               Return DataTypeEnum.dtSingle
             Else
               Return DataTypeEnum.dtBinary
