@@ -308,13 +308,13 @@ Partial Public NotInheritable Class Connection
     ' An empty name never needs quoting.
     If iArr.Length > 0 Then
 
-      If Array.IndexOf(DataShared.SplitCharsPrimary, iArr(0)) > -1 Then
+      If Array.IndexOf(DataShared.QuoteFirstChars, iArr(0)) > -1 Then
         Return True
       End If
 
       For Each ch As Char In iArr
-        ' BinarySearch is only correct while SplitCharsSecondary stays sorted by char value.
-        If Array.BinarySearch(DataShared.SplitCharsSecondary, ch) > -1 Then
+        ' BinarySearch is only correct while QuoteAnyChars stays sorted by char value.
+        If Array.BinarySearch(DataShared.QuoteAnyChars, ch) > -1 Then
           Return True
         End If
       Next
@@ -323,7 +323,7 @@ Partial Public NotInheritable Class Connection
   End Function
 
   Private Function HasInvalidChars(FieldName As String) As Boolean
-    Return (FieldName.IndexOfAny(DataShared.SplitCharsTertiary) > -1)
+    Return (FieldName.IndexOfAny(DataShared.InvalidNameChars) > -1)
   End Function
 
   Private Function RecordExists(TableName As String, IndexName As String) As Boolean

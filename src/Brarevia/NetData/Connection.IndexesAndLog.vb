@@ -380,10 +380,10 @@ Partial Public NotInheritable Class Connection
   End Function
 
   Private Function IsReservedWord(ByVal sTableName As String) As Boolean
-    ' BinarySearch only works if DataShared.Parts is sorted by the same culture-sensitive
+    ' BinarySearch only works if DataShared.ReservedWords is sorted by the same culture-sensitive
     ' comparison String.CompareTo uses and holds lower-case entries, since the name is lowered
     ' before the search.
-    IsReservedWord = (Array.BinarySearch(DataShared.Parts, sTableName.ToLower()) > -1)
+    IsReservedWord = (Array.BinarySearch(DataShared.ReservedWords, sTableName.ToLower()) > -1)
   End Function
 
   ''' <summary>

@@ -19,19 +19,19 @@ Partial Public Class DataShared
     End Function
     ''' <summary>
     ''' Each field gets its own char array built once at type initialization. Order is kept as read
-    ''' for the primary and tertiary sets; only the secondary set is reordered in the shared
+    ''' for QuoteFirstChars and InvalidNameChars; only QuoteAnyChars is reordered in the shared
     ''' constructor.
     ''' </summary>
-    Friend Shared SplitCharsPrimary As Char() = StringResources.StringTable.ReadPackedString(109603).ToCharArray
-    Friend Shared SplitCharsSecondary As Char() = StringResources.StringTable.ReadPackedString(109624).ToCharArray
-    Friend Shared SplitCharsTertiary As Char() = StringResources.StringTable.ReadPackedString(109669).ToCharArray
+    Friend Shared QuoteFirstChars As Char() = StringResources.StringTable.ReadPackedString(109603).ToCharArray
+    Friend Shared QuoteAnyChars As Char() = StringResources.StringTable.ReadPackedString(109624).ToCharArray
+    Friend Shared InvalidNameChars As Char() = StringResources.StringTable.ReadPackedString(109669).ToCharArray
     ''' <summary>
     ''' This array is sorted in place by the shared constructor, so lookups can binary search it. It
     ''' is not ReadOnly, and its elements can be changed. Any code that replaces it or writes into
     ''' it must sort it again, or binary searches may miss entries. Duplicates are kept; sorting
     ''' only places them next to each other.
     ''' </summary>
-    Friend Shared Parts As String() = New String() {
+    Friend Shared ReservedWords As String() = New String() {
         StringResources.StringTable.ReadPackedString(109686), StringResources.StringTable.ReadPackedString(109693), StringResources.StringTable.ReadPackedString(109700), StringResources.StringTable.ReadPackedString(109725),
         StringResources.StringTable.ReadPackedString(109736), StringResources.StringTable.ReadPackedString(109743), StringResources.StringTable.ReadPackedString(109750), StringResources.StringTable.ReadPackedString(109773),
         StringResources.StringTable.ReadPackedString(109778), StringResources.StringTable.ReadPackedString(109785), StringResources.StringTable.ReadPackedString(109804), StringResources.StringTable.ReadPackedString(109831),
@@ -102,13 +102,13 @@ Partial Public Class DataShared
     ''' </summary>
     Shared Sub New()
         ' Array.Sort on strings uses the default comparer, which follows the current culture at
-        ' the time the type is initialized. A BinarySearch over Parts must use the same comparer,
+        ' the time the type is initialized. A BinarySearch over ReservedWords must use the same comparer,
         ' or it can miss entries that are present. With an ordinal comparer, for example, entries
         ' that differ only in case can fall in a different order.
-        Array.Sort(Parts)
+        Array.Sort(ReservedWords)
         ' Chars are compared by their UTF-16 code value, so this order does not depend on culture.
         ' Sorting lets membership tests use Array.BinarySearch instead of a linear scan.
-        Array.Sort(SplitCharsSecondary)
+        Array.Sort(QuoteAnyChars)
     End Sub
 End Class
 End Namespace
