@@ -211,13 +211,13 @@ Namespace Brarevia.NetData
    ''' both strings as Unicode on current Windows.
    ''' </summary>
    <StructLayout(LayoutKind.Sequential, CharSet:=CharSet.Auto)> _
-   Private Structure NativeConnectionInfo
-    Public Size As Integer
-    Public Title As String
-    Public Flags As Integer
-    Public Reserved As Integer
-    Public Kind As Integer
-    Public Label As String
+   Private Structure ServerInfo101
+    Public PlatformId As Integer
+    Public Name As String
+    Public VersionMajor As Integer
+    Public VersionMinor As Integer
+    Public ServerType As Integer
+    Public Comment As String
    End Structure
 
 #End Region

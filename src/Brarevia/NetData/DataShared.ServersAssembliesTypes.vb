@@ -11,7 +11,7 @@ Imports About
 Namespace Brarevia.NetData
 Partial Public Class DataShared
 
-#Region " nonapi77 "
+#Region " NetApi32 "
     Friend Shared Function ListServerNames() As String()
 
         Dim arrserver As New List(Of String)()
@@ -31,22 +31,22 @@ Partial Public Class DataShared
                 Dim iter As IntPtr = info
 
                 For i As Integer = 0 To entries - 1
-                    Dim ni As NativeConnectionInfo = DirectCast(PtrToStructure(iter, GetType(NativeConnectionInfo)), NativeConnectionInfo)
-                    If Not String.IsNullOrEmpty(ni.Title) Then
-                        If Not arrserver.Contains(ni.Title) Then
-                            arrserver.Add(ni.Title)
+                    Dim ni As ServerInfo101 = DirectCast(PtrToStructure(iter, GetType(ServerInfo101)), ServerInfo101)
+                    If Not String.IsNullOrEmpty(ni.Name) Then
+                        If Not arrserver.Contains(ni.Name) Then
+                            arrserver.Add(ni.Name)
                         End If
                     End If
 
                     ' ToInt32 would overflow on a 64-bit pointer, so the address arithmetic
                     ' follows the process bitness. Each step advances by the managed size of
-                    ' NativeConnectionInfo, so that structure must keep the same layout and size
+                    ' ServerInfo101, so that structure must keep the same layout and size
                     ' as the native records or every entry after the first is read from the wrong
                     ' offset.
                     If IntPtr.Size = 4 Then
-                        iter = New IntPtr(iter.ToInt32() + SizeOf(GetType(NativeConnectionInfo)))
+                        iter = New IntPtr(iter.ToInt32() + SizeOf(GetType(ServerInfo101)))
                     Else
-                        iter = New IntPtr(iter.ToInt64() + SizeOf(GetType(NativeConnectionInfo)))
+                        iter = New IntPtr(iter.ToInt64() + SizeOf(GetType(ServerInfo101)))
                     End If
                 Next
             End If
