@@ -269,7 +269,7 @@ Partial Public NotInheritable Class Connection
         If Not isFunction Then
             ' Functions skip column-length formatting. Plain queries are formatted with a length
             ' of 1.
-            sqlText = DataShared.ApplyColumnLength(sqlText, Me.ProviderType, 1)
+            sqlText = DataShared.ApplyRowLimit(sqlText, Me.ProviderType, 1)
         End If
 
 

@@ -34,7 +34,7 @@ Partial Public NotInheritable Class Connection
             Dim sSQL As String
 
             sSQL = StringTable.ReadPackedString(83661) & FormatSQL(TableName, False)
-            sSQL = DataShared.ApplyColumnLength(sSQL, ProviderType, 1)
+            sSQL = DataShared.ApplyRowLimit(sSQL, ProviderType, 1)
             cmd = CreateCommand(sSQL, True)
             dtb = DataTable(cmd)
             ' Only the columns of the result are checked, not its rows, so a table with no records
@@ -157,7 +157,7 @@ Partial Public NotInheritable Class Connection
 
                 Else
 
-                    sSQL = DataShared.ApplyColumnLength(StringTable.ReadPackedString(83549) + FormatSQL(FieldName, False) + StringTable.ReadPackedString(83564) + FormatSQL(TableName, False), _driver.ProviderType, 1)
+                    sSQL = DataShared.ApplyRowLimit(StringTable.ReadPackedString(83549) + FormatSQL(FieldName, False) + StringTable.ReadPackedString(83564) + FormatSQL(TableName, False), _driver.ProviderType, 1)
 
                     rs = New ADODB.Recordset()
 
@@ -238,7 +238,7 @@ Partial Public NotInheritable Class Connection
 
                 Else
 
-                    cmd.CommandText = DataShared.ApplyColumnLength(StringTable.ReadPackedString(83549) + FormatSQL(FieldName, False) + StringTable.ReadPackedString(83564) + FormatSQL(TableName, False), _driver.ProviderType, 1)
+                    cmd.CommandText = DataShared.ApplyRowLimit(StringTable.ReadPackedString(83549) + FormatSQL(FieldName, False) + StringTable.ReadPackedString(83564) + FormatSQL(TableName, False), _driver.ProviderType, 1)
 
                 End If
 
@@ -451,7 +451,7 @@ Partial Public NotInheritable Class Connection
 
                 Else
 
-                    sSQL = DataShared.ApplyColumnLength(StringTable.ReadPackedString(83661) & If(NoLock, SqlNoLock(TableName), FormatSQL(TableName, False)), _driver.ProviderType, 1)
+                    sSQL = DataShared.ApplyRowLimit(StringTable.ReadPackedString(83661) & If(NoLock, SqlNoLock(TableName), FormatSQL(TableName, False)), _driver.ProviderType, 1)
 
                     rs = New ADODB.Recordset()
 
@@ -524,7 +524,7 @@ Partial Public NotInheritable Class Connection
                 If ProviderType = ProviderTypeEnum.Access Then
                     cmd.CommandText = StringTable.ReadPackedString(83661) & If(NoLock, SqlNoLock(TableName), FormatSQL(TableName, False))
                 Else
-                    cmd.CommandText = DataShared.ApplyColumnLength(StringTable.ReadPackedString(83661) & If(NoLock, SqlNoLock(TableName), FormatSQL(TableName, False)), _driver.ProviderType, 1)
+                    cmd.CommandText = DataShared.ApplyRowLimit(StringTable.ReadPackedString(83661) & If(NoLock, SqlNoLock(TableName), FormatSQL(TableName, False)), _driver.ProviderType, 1)
                 End If
 
                 If (Me._commandTimeoutSeconds <> -1) Then

@@ -509,7 +509,7 @@ Partial Public Class DataShared
     ''' <param name="iMaxRows">numero massimo di righe</param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Friend Shared Function ApplyColumnLength(ByVal sQuery As String, ByVal ProviderType As ProviderTypeEnum, ByVal iMaxRows As Integer) As String
+    Friend Shared Function ApplyRowLimit(ByVal sQuery As String, ByVal ProviderType As ProviderTypeEnum, ByVal iMaxRows As Integer) As String
 
         Dim sResult As String = sQuery
 
