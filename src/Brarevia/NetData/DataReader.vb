@@ -140,8 +140,7 @@ Namespace Brarevia.NetData
             If _bIsADO Then
                 Return Me._rsAdo.Fields.Item(Name).Value
             End If
-            Dim i As Integer = Me._odrData.GetOrdinal(Name)
-            Dim vRet As Object = Me._odrData.GetValue(i)
+            Dim vRet As Object = Me._odrData.GetValue(Me._odrData.GetOrdinal(Name))
             If Information.IsDBNull(vRet) = False Then
                 If DataShared.IsValueMySqlDateTime(Me._oComand.OwnerConnection, vRet) Then
                     Dim dtVal As DateTime = CDate(vRet)
@@ -168,7 +167,7 @@ Namespace Brarevia.NetData
                     oRet(i) = Me._rsAdo.Fields.Item(i).Value
                 Next
             Else
-                Dim i As Integer = Me._odrData.GetValues(oRet)
+                Me._odrData.GetValues(oRet)
             End If
             Return oRet
         End Function
@@ -184,8 +183,7 @@ Namespace Brarevia.NetData
             If _bIsADO Then
                 Return Information.IsDBNull(Me._rsAdo.Fields.Item(Name).Value)
             End If
-            Dim iIndex As Integer = Me._odrData.GetOrdinal(Name)
-            Return Me._odrData.IsDBNull(iIndex)
+            Return Me._odrData.IsDBNull(Me._odrData.GetOrdinal(Name))
         End Function
 
         Public Function NextResult() As Boolean

@@ -22,7 +22,7 @@ Partial Public Class DataShared
                 Case DataTypeEnum.dtBoolean
                     ' Val returns 0 for text that does not start with a number, so such text gives
                     ' the second value, the same as zero.
-                    If Not bStringIsEmpty AndAlso CType(Val(value), Double) <> 0 Then
+                    If Not bStringIsEmpty AndAlso Val(value) <> 0 Then
                         strReturn = About.StringTable.ReadPackedString(2378)
                     Else
                         strReturn = About.StringTable.ReadPackedString(2384)
@@ -79,8 +79,7 @@ Partial Public Class DataShared
                         ' A Date value is turned into current-culture text and checked with
                         ' IsDate. If that text does not read back as a date, the result is empty.
                         If TypeName(value) = About.StringTable.ReadPackedString(102976) Then
-                            Dim d As Date = CType(value, Date)
-                            value = d.ToString()
+                            value = CType(value, Date).ToString()
                             If Not IsDate(value) Then
                                 strReturn = String.Empty
                                 Exit Select
@@ -136,7 +135,7 @@ Partial Public Class DataShared
                             ' Text that does not parse leaves parsedTime at zero, so it gives 00
                             ' in every part.
                             Dim parsedTime As TimeSpan = TimeSpan.Zero
-                            Dim isParsed As Boolean = TimeSpan.TryParse(NormalizeTimeSeparator(value.ToString()), parsedTime)
+                            TimeSpan.TryParse(NormalizeTimeSeparator(value.ToString()), parsedTime)
                             strReturn = parsedTime.Hours.ToString().PadLeft(2, "0"c) & About.StringTable.ReadPackedString(103020) &
                              parsedTime.Minutes.ToString().PadLeft(2, "0"c) & About.StringTable.ReadPackedString(103020) &
                              parsedTime.Seconds.ToString().PadLeft(2, "0"c)
@@ -237,9 +236,7 @@ Partial Public Class DataShared
     ''' foreign-key constraints.
     ''' </summary>
     Friend Shared Sub ClearPrimaryKeyAndConstraints(ByVal dt As DataTable)
-        Dim oP As DataColumn()
-        oP = New DataColumn(-1) {}
-        dt.PrimaryKey = oP
+        dt.PrimaryKey = New DataColumn(-1) {}
         dt.Constraints.Clear()
     End Sub
 
@@ -367,8 +364,7 @@ Partial Public Class DataShared
     Friend Shared Function GetAssemblyProduct() As String
         Dim attributes() As Object = System.Reflection.Assembly.GetExecutingAssembly().GetCustomAttributes(GetType(System.Reflection.AssemblyProductAttribute), False)
         If attributes.Length > 0 Then
-            Dim titleAttribute As System.Reflection.AssemblyProductAttribute = CType(attributes(0), System.Reflection.AssemblyProductAttribute)
-            Return titleAttribute.Product
+            Return CType(attributes(0), System.Reflection.AssemblyProductAttribute).Product
         End If
         ' Used when the assembly has no product attribute.
         Return About.StringTable.ReadPackedString(109372)
@@ -447,12 +443,12 @@ Partial Public Class DataShared
                     Finally
                         ' FinalReleaseComObject drops every runtime reference to the connection.
                         ' Any other .NET variable that still holds it can no longer be used.
-                        Dim a As Integer = System.Runtime.InteropServices.Marshal.FinalReleaseComObject(oCon) : oCon = Nothing
+                        System.Runtime.InteropServices.Marshal.FinalReleaseComObject(oCon) : oCon = Nothing
                     End Try
                 End If
             End If
             Try
-                Dim a As Integer = System.Runtime.InteropServices.Marshal.FinalReleaseComObject(oRs)
+                System.Runtime.InteropServices.Marshal.FinalReleaseComObject(oRs)
             Catch ex As Exception
             Finally
                 oRs = Nothing

@@ -225,9 +225,8 @@ Partial Public Class DataShared
     ''' date part. Under any other separator the text is returned unchanged.
     ''' </summary>
     Friend Shared Function NormalizeTimeSeparator(ByVal Data As String) As String
-        Dim dFormat As String = DateTimeFormatInfo.CurrentInfo.TimeSeparator
         Dim sResult As String
-        If dFormat = ":" Then
+        If DateTimeFormatInfo.CurrentInfo.TimeSeparator = ":" Then
             sResult = Data.Replace(".", ":")
         Else
             sResult = Data
@@ -263,8 +262,7 @@ Partial Public Class DataShared
         If TimeSpanString.Length > 0 Then
             Dim dtResult As TimeSpan = New TimeSpan
             ' Text that TryParse cannot read throws FormatException instead of giving zero.
-            Dim iresult As Boolean = System.TimeSpan.TryParse(TimeSpanString, dtResult)
-            If Not iresult Then Throw New FormatException()
+            If Not System.TimeSpan.TryParse(TimeSpanString, dtResult) Then Throw New FormatException()
             ' Only the Hours, Minutes and Seconds components are written. Days and fractions are
             ' dropped, so "1.02:03:04" gives hours 2, minutes 3 and seconds 4, and the day is
             ' lost.

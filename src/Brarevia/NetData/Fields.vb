@@ -191,9 +191,7 @@ Public NotInheritable Class Fields
         Get
             Dim sN As String = Name.ToUpper
             If _FieldsHash.ContainsKey(sN) = False Then Throw New System.IndexOutOfRangeException("No column named '" & Name)
-            Dim ii As Integer = _FieldsHash.Item(sN)
-            Dim f As Field = _Fields.Item(ii)
-            Return f
+            Return _Fields.Item(_FieldsHash.Item(sN))
         End Get
     End Property
 
