@@ -235,24 +235,24 @@ Partial Public Class DataShared
     End Function
     Friend Shared Function FormatDateValue(ByVal dateString As String) As String
         If Not String.IsNullOrEmpty(dateString) Then
-            Dim dNow As Date
+            Dim dDate As Date
             ' CDate parses with the current culture, so the same text can give different dates on
             ' differently configured machines. Only the output below is culture-independent. Text
             ' that cannot be parsed throws InvalidCastException. Where the culture writes dates
             ' with dots, the dots stay, as they belong to the date.
-            dNow = CDate(If(DateTimeFormatInfo.CurrentInfo.DateSeparator = ".", dateString, NormalizeTimeSeparator(dateString)))
+            dDate = CDate(If(DateTimeFormatInfo.CurrentInfo.DateSeparator = ".", dateString, NormalizeTimeSeparator(dateString)))
 
             ' The invariant culture keeps the output separators independent of user settings.
-            Return dNow.ToString(StringTable.ReadPackedString(93171), CultureInfo.InvariantCulture)
+            Return dDate.ToString(StringTable.ReadPackedString(93171), CultureInfo.InvariantCulture)
         Else
             Return String.Empty
         End If
     End Function
     Friend Shared Function FormatDateTimeValue(ByVal dateString As String) As String
         If Not String.IsNullOrEmpty(dateString) Then
-            Dim dNow As Date
-            dNow = CDate(If(DateTimeFormatInfo.CurrentInfo.DateSeparator = ".", dateString, NormalizeTimeSeparator(dateString)))
-            Return dNow.ToString(StringTable.ReadPackedString(92934), CultureInfo.InvariantCulture)
+            Dim dDate As Date
+            dDate = CDate(If(DateTimeFormatInfo.CurrentInfo.DateSeparator = ".", dateString, NormalizeTimeSeparator(dateString)))
+            Return dDate.ToString(StringTable.ReadPackedString(92934), CultureInfo.InvariantCulture)
         Else
             Return String.Empty
         End If

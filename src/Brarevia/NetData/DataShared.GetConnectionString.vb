@@ -77,7 +77,7 @@ Namespace Brarevia.NetData
    Public Shared Function GetConnectionString(ByVal eProviderType As ProviderTypeEnum, ByVal sServerName As String, ByVal sDatabaseName As String, ByVal bSystemDatabase As Boolean, ByVal sUserName As String, ByVal sPassword As String, ByVal bOSAuthentication As Boolean) As String
     Dim sConnectionString As String = String.Empty
     Dim sProgID As String = String.Empty
-    Dim eConnection As Connection
+    Dim oConnection As Connection
 
     ' /// *******************************************
     ' /// Select possible provider type
@@ -117,11 +117,11 @@ Namespace Brarevia.NetData
     ' /// *******************************************
     ' /// Create a new instance of the connection
     ' /// *******************************************
-    eConnection = New Connection()
+    oConnection = New Connection()
     ' The Try starts after construction, so the Finally block disposes the connection even when
     ' DriverInit or ConnectionString throws.
     Try
-     With eConnection
+     With oConnection
 
       ' /// *******************************************
       ' /// Initialize connection
@@ -188,9 +188,9 @@ Namespace Brarevia.NetData
      ' /// *******************************************
      ' /// Deallocate the connection
      ' /// *******************************************
-     If Not eConnection Is Nothing Then
-      eConnection.Dispose()
-      eConnection = Nothing
+     If Not oConnection Is Nothing Then
+      oConnection.Dispose()
+      oConnection = Nothing
      End If
 
     End Try

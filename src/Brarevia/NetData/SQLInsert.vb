@@ -240,8 +240,8 @@ Public NotInheritable Class SQLInsert
 
                             If _ReplaceSingleQuoteWithCompatibleChar Then
                                 If DataShared.IsNullOrEmptyValue(.Value) = False Then
-                                    Dim a As String = CStr(.Value).Replace("'"c, Chr(146))
-                                    mySB.Append(_Connection.SqlValue(a, .DataType))
+                                    Dim sValue As String = CStr(.Value).Replace("'"c, Chr(146))
+                                    mySB.Append(_Connection.SqlValue(sValue, .DataType))
                                 Else
                                     mySB.Append(_Connection.SqlValue(.Value, .DataType))
                                 End If

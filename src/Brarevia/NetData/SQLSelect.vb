@@ -449,11 +449,10 @@ Namespace Brarevia.NetData
 
         Public Property Fields() As String
             Get
-                ' VB identifiers are case-insensitive, so this is the same field as m_sFields.
-                Return m_Sfields
+                Return m_sFields
             End Get
             Set(ByVal Value As String)
-                m_Sfields = Value
+                m_sFields = Value
             End Set
         End Property
 
