@@ -8,7 +8,7 @@ Namespace Brarevia.NetData
         Friend Const APEX_TYPE_DATE As String = "'::date"
         Friend Const NULLS As String = "NULL"
         Friend Const QUOTATION As String = """"
-        Friend Const UNDERSCORE As String = "#"
+        Friend Const HASH As String = "#"
         Friend Const NOW_QC As String = "NOW"
         Friend Const SQL_WORD_COLUMN_NAME As String = "$exp0"
 

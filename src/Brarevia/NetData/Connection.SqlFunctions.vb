@@ -168,8 +168,8 @@ Namespace Brarevia.NetData
                     If sret.Length = 0 OrElse sret.ToUpper = NULLS Then sret = "0"
                 Case DataTypeEnum.dtSingle, DataTypeEnum.dtDouble, DataTypeEnum.dtDecimal
                     If sret.Length = 0 OrElse sret.ToUpper = NULLS Then sret = "0"
-                    ' A number beginning with UNDERSCORE gets a leading "0" in front of it.
-                    If sret.StartsWith(UNDERSCORE) Then sret = "0" & sret
+                    ' A number beginning with HASH gets a leading "0" in front of it.
+                    If sret.StartsWith(HASH) Then sret = "0" & sret
                 Case DataTypeEnum.dtBoolean
                     If sret.Length = 0 OrElse sret.ToUpper = NULLS Then
                         sret = "0"
@@ -186,7 +186,7 @@ Namespace Brarevia.NetData
                         If FullDateTime Then
                             Select Case ProviderType
                                 Case ProviderTypeEnum.Access
-                                    sret = UNDERSCORE & CDate(sret).ToString(_driver.format_date_sql, System.Globalization.CultureInfo.InvariantCulture) & UNDERSCORE
+                                    sret = HASH & CDate(sret).ToString(_driver.format_date_sql, System.Globalization.CultureInfo.InvariantCulture) & HASH
                                 Case ProviderTypeEnum.MSSQL
                                     sret = QUOTATION & CDate(sret).ToString(_driver.format_ts_sql, System.Globalization.CultureInfo.InvariantCulture) & QUOTATION
                                 Case ProviderTypeEnum.PostgreSql
@@ -204,7 +204,7 @@ Namespace Brarevia.NetData
                         Else
                             Select Case ProviderType
                                 Case ProviderTypeEnum.Access
-                                    sret = UNDERSCORE & CDate(sret).ToString(_driver.format_dt, System.Globalization.CultureInfo.InvariantCulture) & UNDERSCORE
+                                    sret = HASH & CDate(sret).ToString(_driver.format_dt, System.Globalization.CultureInfo.InvariantCulture) & HASH
                                 Case ProviderTypeEnum.MSSQL
                                     sret = QUOTATION & CDate(sret).ToString(_driver.format_dt_sql, System.Globalization.CultureInfo.InvariantCulture) & QUOTATION
                                 Case ProviderTypeEnum.SQLite
@@ -228,7 +228,7 @@ Namespace Brarevia.NetData
                     Else
                         Select Case ProviderType
                             Case ProviderTypeEnum.Access
-                                sret = UNDERSCORE & DataShared.FormatTimeValue(sret) & UNDERSCORE
+                                sret = HASH & DataShared.FormatTimeValue(sret) & HASH
                             Case ProviderTypeEnum.MSSQL
                                 ' For MSSQL the raw value gets ".000" appended and does not go
                                 ' through FormatTimeValue.
