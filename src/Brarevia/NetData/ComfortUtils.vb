@@ -16,7 +16,7 @@ Namespace Brarevia.NetData
         ''' Turns a numbered placeholder of the SQL helpers into the driver template form: "%1" gives
         ''' "$exp0", "%2" gives "$exp1".
         ''' </summary>
-        Friend Function BF(ByVal sPlaceholder As String) As String
+        Friend Function TemplatePlaceholder(ByVal sPlaceholder As String) As String
             Return "$exp" & (CInt(sPlaceholder.Substring(1)) - 1).ToString
         End Function
     End Module

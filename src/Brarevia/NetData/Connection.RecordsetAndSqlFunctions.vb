@@ -358,10 +358,10 @@ Partial Public NotInheritable Class Connection : Implements IDisposable
 	''' <returns>sql string</returns>
 	Public Function SqlAbs(ByVal sExpression As String) As String
 
-		' Every SQL helper below takes a template string from _driver and replaces the BF("%1")
+		' Every SQL helper below takes a template string from _driver and replaces the TemplatePlaceholder("%1")
 		' placeholder with the formatted expression. The template sets the provider syntax, and a
 		' template without the placeholder is returned unchanged.
-		Return _driver.DeleteRule.Replace(BF("%1"), FormatSQL(sExpression, True))
+		Return _driver.DeleteRule.Replace(TemplatePlaceholder("%1"), FormatSQL(sExpression, True))
 
 	End Function
 
@@ -377,29 +377,29 @@ Partial Public NotInheritable Class Connection : Implements IDisposable
 		Select Case FieldType
 
 			Case DataTypeEnum.dtBoolean
-				sRet = _driver.CatalogName.Replace(BF("%1"), FormatSQL(sExpression, True))
+				sRet = _driver.CatalogName.Replace(TemplatePlaceholder("%1"), FormatSQL(sExpression, True))
 			Case DataTypeEnum.dtDate
-				sRet = _driver.ForeignKeyName.Replace(BF("%1"), FormatSQL(sExpression, True))
+				sRet = _driver.ForeignKeyName.Replace(TemplatePlaceholder("%1"), FormatSQL(sExpression, True))
 			Case DataTypeEnum.dtDecimal
-				sRet = _driver.ColumnDefault.Replace(BF("%1"), FormatSQL(sExpression, True))
+				sRet = _driver.ColumnDefault.Replace(TemplatePlaceholder("%1"), FormatSQL(sExpression, True))
 			Case DataTypeEnum.dtDouble
-				sRet = _driver.IndexName.Replace(BF("%1"), FormatSQL(sExpression, True))
+				sRet = _driver.IndexName.Replace(TemplatePlaceholder("%1"), FormatSQL(sExpression, True))
 			Case DataTypeEnum.dtInteger
-				sRet = _driver.TableOwner.Replace(BF("%1"), FormatSQL(sExpression, True))
+				sRet = _driver.TableOwner.Replace(TemplatePlaceholder("%1"), FormatSQL(sExpression, True))
 			Case DataTypeEnum.dtLong
-				sRet = _driver.ColumnName.Replace(BF("%1"), FormatSQL(sExpression, True))
+				sRet = _driver.ColumnName.Replace(TemplatePlaceholder("%1"), FormatSQL(sExpression, True))
 			Case DataTypeEnum.dtShort
-				sRet = _driver.SchemaName.Replace(BF("%1"), FormatSQL(sExpression, True))
+				sRet = _driver.SchemaName.Replace(TemplatePlaceholder("%1"), FormatSQL(sExpression, True))
 			Case DataTypeEnum.dtSingle
-				sRet = _driver.ColumnType.Replace(BF("%1"), FormatSQL(sExpression, True))
+				sRet = _driver.ColumnType.Replace(TemplatePlaceholder("%1"), FormatSQL(sExpression, True))
 			Case DataTypeEnum.dtTime
-				sRet = _driver.ReferencedTable.Replace(BF("%1"), FormatSQL(sExpression, True))
+				sRet = _driver.ReferencedTable.Replace(TemplatePlaceholder("%1"), FormatSQL(sExpression, True))
 			Case DataTypeEnum.dtGuid
-				sRet = _driver.UpdateRule.Replace(BF("%1"), FormatSQL(sExpression, True))
+				sRet = _driver.UpdateRule.Replace(TemplatePlaceholder("%1"), FormatSQL(sExpression, True))
 			Case DataTypeEnum.dtText, DataTypeEnum.dtMemo
-				sRet = _driver.KeyName.Replace(BF("%1"), FormatSQL(sExpression, True))
+				sRet = _driver.KeyName.Replace(TemplatePlaceholder("%1"), FormatSQL(sExpression, True))
 			Case Else
-				sRet = _driver.ReferencedColumn.Replace(BF("%1"), FormatSQL(sExpression, True))
+				sRet = _driver.ReferencedColumn.Replace(TemplatePlaceholder("%1"), FormatSQL(sExpression, True))
 		End Select
 		Return sRet
 	End Function
@@ -431,12 +431,12 @@ Partial Public NotInheritable Class Connection : Implements IDisposable
 		If ExpressionC.Length > 0 Then
 			' Placeholders are replaced in order, so text already inserted for %1 is searched
 			' again when %2 and %3 are replaced.
-			sSQL = _driver.FilterExpression.Replace(BF("%1"), FormatSQL(ExpressionA, True))
-			sSQL = sSQL.Replace(BF("%2"), FormatSQL(ExpressionB, True))
-			sSQL = sSQL.Replace(BF("%3"), FormatSQL(ExpressionC, True))
+			sSQL = _driver.FilterExpression.Replace(TemplatePlaceholder("%1"), FormatSQL(ExpressionA, True))
+			sSQL = sSQL.Replace(TemplatePlaceholder("%2"), FormatSQL(ExpressionB, True))
+			sSQL = sSQL.Replace(TemplatePlaceholder("%3"), FormatSQL(ExpressionC, True))
 		Else
-			sSQL = _driver.SortOrder.Replace(BF("%1"), FormatSQL(ExpressionA, True))
-			sSQL = sSQL.Replace(BF("%2"), FormatSQL(ExpressionB, True))
+			sSQL = _driver.SortOrder.Replace(TemplatePlaceholder("%1"), FormatSQL(ExpressionA, True))
+			sSQL = sSQL.Replace(TemplatePlaceholder("%2"), FormatSQL(ExpressionB, True))
 		End If
 		Return sSQL
 
@@ -449,7 +449,7 @@ Partial Public NotInheritable Class Connection : Implements IDisposable
 	''' <returns>sql string</returns>
 	Public Function SqlDay(ByVal sExpression As String) As String
 
-		Return _driver.ViewDefinition.Replace(BF("%1"), FormatSQL(sExpression, True))
+		Return _driver.ViewDefinition.Replace(TemplatePlaceholder("%1"), FormatSQL(sExpression, True))
 
 	End Function
 
@@ -460,7 +460,7 @@ Partial Public NotInheritable Class Connection : Implements IDisposable
 	''' <returns>sql string</returns>
 	Public Function SqlHour(ByVal sExpression As String) As String
 
-		Return _driver.CollationName.Replace(BF("%1"), FormatSQL(sExpression, True))
+		Return _driver.CollationName.Replace(TemplatePlaceholder("%1"), FormatSQL(sExpression, True))
 
 	End Function
 
@@ -487,24 +487,24 @@ Partial Public NotInheritable Class Connection : Implements IDisposable
 
 		' sReturnValue must not be Nothing, because its Length is read below.
 		Dim sSQL As String = _driver.DateTimeStyle
-		sSQL = sSQL.Replace(BF("%1"), FormatSQL(sExpression, True))
+		sSQL = sSQL.Replace(TemplatePlaceholder("%1"), FormatSQL(sExpression, True))
 
 		' A non-empty replacement value always wins. Otherwise the second slot is filled according
 		' to iType.
 		If sReturnValue.Length > 0 Then
-			sSQL = sSQL.Replace(BF("%2"), FormatSQL(sReturnValue, True))
+			sSQL = sSQL.Replace(TemplatePlaceholder("%2"), FormatSQL(sReturnValue, True))
 		Else
 			Select Case iType
 				Case DataTypeEnum.dtShort, DataTypeEnum.dtInteger, DataTypeEnum.dtSingle, DataTypeEnum.dtDouble, DataTypeEnum.dtDecimal, DataTypeEnum.dtLong
 					' Numeric types get 0, text types and dtGuid get two single quotes. Every
 					' other type gets an empty string, which leaves the second slot blank.
-					sSQL = sSQL.Replace(BF("%2"), "0")
+					sSQL = sSQL.Replace(TemplatePlaceholder("%2"), "0")
 				Case DataTypeEnum.dtText, DataTypeEnum.dtMemo
-					sSQL = sSQL.Replace(BF("%2"), "''")
+					sSQL = sSQL.Replace(TemplatePlaceholder("%2"), "''")
 				Case DataTypeEnum.dtGuid
-					sSQL = sSQL.Replace(BF("%2"), "''")
+					sSQL = sSQL.Replace(TemplatePlaceholder("%2"), "''")
 				Case Else
-					sSQL = sSQL.Replace(BF("%2"), "")
+					sSQL = sSQL.Replace(TemplatePlaceholder("%2"), "")
 			End Select
 		End If
 
