@@ -110,13 +110,13 @@ Public NotInheritable Class Command
         If moNetCommand IsNot Nothing Then
             Return moNetCommand.ExecuteNonQuery()
         Else
-            Dim y As [Object] = -1
+            Dim oRecordsAffected As [Object] = -1
 
             ' RecordsAffected is passed by reference and read back below. adExecuteNoRecords stops
             ' ADO from building a recordset that would then need closing and releasing.
-            moCommand.Execute(y, Type.Missing, CInt(moCommand.CommandType) Or CInt(ADODB.ExecuteOptionEnum.adExecuteNoRecords))
+            moCommand.Execute(oRecordsAffected, Type.Missing, CInt(moCommand.CommandType) Or CInt(ADODB.ExecuteOptionEnum.adExecuteNoRecords))
 
-            Return CInt(y)
+            Return CInt(oRecordsAffected)
         End If
     End Function
 
@@ -430,7 +430,7 @@ Public NotInheritable Class Parameters
 
     'Internal .NET Command Property
 
-    Private ReadOnly Property oADOParameters() As System.Data.Common.DbCommand
+    Private ReadOnly Property oNetCommand() As System.Data.Common.DbCommand
         Get
             Return CType(moCommand.UnderlyingCommand, System.Data.Common.DbCommand)
         End Get
@@ -441,11 +441,9 @@ Public NotInheritable Class Parameters
         If moCommand.OwnerConnection.ProviderType = ProviderTypeEnum.Access Then
             ' For Access, oParameter must be an ADO parameter. For other providers it must be a
             ' parameter the DbCommand's collection accepts.
-            CType(oADOCommand, ADODB._Command).Parameters.Append(oParameter)
+            oADOCommand.Parameters.Append(oParameter)
         Else
-            Dim k As Integer
-
-            k = oADOParameters.Parameters.Add(oParameter)
+            oNetCommand.Parameters.Add(oParameter)
         End If
     End Sub
 
@@ -472,14 +470,14 @@ Public NotInheritable Class Parameters
             ' The ADO collection has no Clear, so the first item is deleted until Count reaches 0.
             ' Count is reread on each pass because it shrinks.
             Do
-                If CType(oADOCommand, ADODB._Command).Parameters.Count = 0 Then
+                If oADOCommand.Parameters.Count = 0 Then
                     Exit Do
                 Else
-                    CType(oADOCommand, ADODB._Command).Parameters.Delete(0)
+                    oADOCommand.Parameters.Delete(0)
                 End If
             Loop
         Else
-            oADOParameters.Parameters.Clear()
+            oNetCommand.Parameters.Clear()
         End If
     End Sub
 
@@ -487,25 +485,25 @@ Public NotInheritable Class Parameters
         If moCommand.OwnerConnection.ProviderType = ProviderTypeEnum.Access Then
             ' Asks the ADO provider to fill the collection from the command text. For other
             ' providers this does nothing.
-            CType(oADOCommand, ADODB._Command).Parameters.Refresh()
+            oADOCommand.Parameters.Refresh()
         End If
     End Sub
 
     'Remove Sub method
     Public Sub Remove(ByVal Index As Int32)
         If moCommand.OwnerConnection.ProviderType = ProviderTypeEnum.Access Then
-            CType(oADOCommand, ADODB._Command).Parameters.Delete(CInt(Index))
+            oADOCommand.Parameters.Delete(Index)
         Else
-            oADOParameters.Parameters.RemoveAt(CInt(Index))
+            oNetCommand.Parameters.RemoveAt(Index)
         End If
     End Sub
 
     'Remove Sub method
     Public Sub Remove(ByVal Name As String)
         If moCommand.OwnerConnection.ProviderType = ProviderTypeEnum.Access Then
-            CType(oADOCommand, ADODB._Command).Parameters.Delete(Name)
+            oADOCommand.Parameters.Delete(Name)
         Else
-            oADOParameters.Parameters.RemoveAt(Name)
+            oNetCommand.Parameters.RemoveAt(Name)
         End If
     End Sub
 
@@ -513,9 +511,9 @@ Public NotInheritable Class Parameters
     Public ReadOnly Property Count() As Int32
         Get
             If Me.moCommand.OwnerConnection.ProviderType = ProviderTypeEnum.Access Then
-                Return CType(oADOCommand, ADODB._Command).Parameters.Count
+                Return oADOCommand.Parameters.Count
             Else
-                Return oADOParameters.Parameters.Count
+                Return oNetCommand.Parameters.Count
             End If
         End Get
     End Property
@@ -542,9 +540,9 @@ Public NotInheritable Class Parameters
             'Branch to ADO or .NET on
             'which object we have available
             If moCommand.OwnerConnection.ProviderType = ProviderTypeEnum.Access Then
-                Return CType(oADOCommand, ADODB._Command).Parameters(CInt(Index))
+                Return oADOCommand.Parameters(Index)
             Else
-                Return oADOParameters.Parameters(Index)
+                Return oNetCommand.Parameters(Index)
             End If
         End Get
     End Property
@@ -555,9 +553,9 @@ Public NotInheritable Class Parameters
             'Branch to ADO or .NET on
             'which object we have available
             If moCommand.OwnerConnection.ProviderType = ProviderTypeEnum.Access Then
-                Return CType(oADOCommand, ADODB._Command).Parameters(Name)
+                Return oADOCommand.Parameters(Name)
             Else
-                Return oADOParameters.Parameters(Name)
+                Return oNetCommand.Parameters(Name)
             End If
         End Get
     End Property

@@ -225,9 +225,8 @@ Partial Public Class DataShared
     ''' date part. Under any other separator the text is returned unchanged.
     ''' </summary>
     Friend Shared Function NormalizeTimeSeparator(ByVal Data As String) As String
-        Dim dFormat As String = DateTimeFormatInfo.CurrentInfo.TimeSeparator
         Dim sResult As String
-        If dFormat = ":" Then
+        If DateTimeFormatInfo.CurrentInfo.TimeSeparator = ":" Then
             sResult = Data.Replace(".", ":")
         Else
             sResult = Data
@@ -236,24 +235,24 @@ Partial Public Class DataShared
     End Function
     Friend Shared Function FormatDateValue(ByVal dateString As String) As String
         If Not String.IsNullOrEmpty(dateString) Then
-            Dim dNow As Date
+            Dim dDate As Date
             ' CDate parses with the current culture, so the same text can give different dates on
             ' differently configured machines. Only the output below is culture-independent. Text
             ' that cannot be parsed throws InvalidCastException. Where the culture writes dates
             ' with dots, the dots stay, as they belong to the date.
-            dNow = CDate(If(DateTimeFormatInfo.CurrentInfo.DateSeparator = ".", dateString, NormalizeTimeSeparator(dateString)))
+            dDate = CDate(If(DateTimeFormatInfo.CurrentInfo.DateSeparator = ".", dateString, NormalizeTimeSeparator(dateString)))
 
             ' The invariant culture keeps the output separators independent of user settings.
-            Return dNow.ToString(StringTable.ReadPackedString(93171), CultureInfo.InvariantCulture)
+            Return dDate.ToString(StringTable.ReadPackedString(93171), CultureInfo.InvariantCulture)
         Else
             Return String.Empty
         End If
     End Function
     Friend Shared Function FormatDateTimeValue(ByVal dateString As String) As String
         If Not String.IsNullOrEmpty(dateString) Then
-            Dim dNow As Date
-            dNow = CDate(If(DateTimeFormatInfo.CurrentInfo.DateSeparator = ".", dateString, NormalizeTimeSeparator(dateString)))
-            Return dNow.ToString(StringTable.ReadPackedString(92934), CultureInfo.InvariantCulture)
+            Dim dDate As Date
+            dDate = CDate(If(DateTimeFormatInfo.CurrentInfo.DateSeparator = ".", dateString, NormalizeTimeSeparator(dateString)))
+            Return dDate.ToString(StringTable.ReadPackedString(92934), CultureInfo.InvariantCulture)
         Else
             Return String.Empty
         End If
@@ -263,8 +262,7 @@ Partial Public Class DataShared
         If TimeSpanString.Length > 0 Then
             Dim dtResult As TimeSpan = New TimeSpan
             ' Text that TryParse cannot read throws FormatException instead of giving zero.
-            Dim iresult As Boolean = System.TimeSpan.TryParse(TimeSpanString, dtResult)
-            If Not iresult Then Throw New FormatException()
+            If Not System.TimeSpan.TryParse(TimeSpanString, dtResult) Then Throw New FormatException()
             ' Only the Hours, Minutes and Seconds components are written. Days and fractions are
             ' dropped, so "1.02:03:04" gives hours 2, minutes 3 and seconds 4, and the day is
             ' lost.

@@ -141,12 +141,12 @@ Partial Public Class DataShared
 
         Dim oFieldValues As Object()
 
-        Dim bHideBinary As Boolean
-        Dim bDefault As Boolean
-        Dim bExpression As Boolean
+        Dim bBaseColumnName As Boolean
+        Dim bBaseTableName As Boolean
+        Dim bDataDefault As Boolean
         Dim bColumnExpression As Boolean
         Dim bAutoIncrement As Boolean
-        Dim bMySQL As Boolean
+        Dim bOptional As Boolean
 
         Dim oADOProperties As ADODB.Properties
         Dim iProperty As Integer
@@ -190,12 +190,12 @@ Partial Public Class DataShared
             '-----------------------------------------------------------------------------------------
             '  Identifica i DataTypeEnum corretti, in funzione delle informazioni tornate dal driver
             '-----------------------------------------------------------------------------------------
-            bHideBinary = False
-            bDefault = False
-            bExpression = False
+            bBaseColumnName = False
+            bBaseTableName = False
+            bDataDefault = False
             bColumnExpression = False
             bAutoIncrement = False
-            bMySQL = False
+            bOptional = False
 
             oADOProperties = oRecordset.Fields.Item(0).Properties
 
@@ -209,15 +209,15 @@ Partial Public Class DataShared
 
                 Select Case sProperty
                     Case "BASECOLUMNNAME"
-                        bHideBinary = True
+                        bBaseColumnName = True
                     Case "BASETABLENAME"
-                        bDefault = True
+                        bBaseTableName = True
                     Case "DATA_DEFAULT"
-                        bExpression = True
+                        bDataDefault = True
                     Case "ISAUTOINCREMENT"
                         bAutoIncrement = True
                     Case "OPTIONAL"
-                        bMySQL = True
+                        bOptional = True
                 End Select
 
             Next
@@ -246,29 +246,29 @@ Partial Public Class DataShared
 
                     ' Provider type 0 always takes nullability from the COLUMN_FLAGS bit 0x20
                     ' (ISNULLABLE). Other providers use the OPTIONAL property when it exists.
-                    If CInt(oDataDrv.ProviderType) = 0 Then
+                    If oDataDrv.ProviderType = ProviderTypeEnum.Access Then
                         oFieldValues(0) = (iFlags And 32) <> 0                      'coll.1  AllowDBNull
                     Else
-                        If bMySQL Then
+                        If bOptional Then
                             oFieldValues(0) = ToBooleanOrFalse(.Properties.Item("OPTIONAL").Value) 'coll.1  AllowDBNull
                         Else
                             oFieldValues(0) = (iFlags And 32) <> 0                              'coll.1  AllowDBNull
                         End If
                     End If
 
-                    If bHideBinary Then
+                    If bBaseColumnName Then
                         oFieldValues(1) = ToStringOrEmpty(.Properties.Item("BASECOLUMNNAME").Value) 'coll.2  BaseColumnName
                     Else
                         oFieldValues(1) = DBNull.Value
                     End If
 
-                    If bDefault Then
+                    If bBaseTableName Then
                         oFieldValues(2) = ToStringOrEmpty(.Properties.Item("BASETABLENAME").Value)  'coll.3  BaseTableName
                     Else
                         oFieldValues(2) = DBNull.Value
                     End If
 
-                    If bExpression Then
+                    If bDataDefault Then
                         oFieldValues(3) = ToStringOrEmpty(.Properties.Item("DATA_DEFAULT").Value) 'coll.4  Data_Default
                     Else
                         oFieldValues(3) = DBNull.Value
@@ -469,7 +469,7 @@ Partial Public Class DataShared
         ' 3000000000 gives 2147483647.
         If lValue < 0L Then
             iResult = 0
-        ElseIf lValue > 2147483647L Then
+        ElseIf lValue > Integer.MaxValue Then
             iResult = Integer.MaxValue
         Else
             iResult = CInt(lValue)
@@ -509,7 +509,7 @@ Partial Public Class DataShared
     ''' <param name="iMaxRows">numero massimo di righe</param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Friend Shared Function ApplyColumnLength(ByVal sQuery As String, ByVal ProviderType As ProviderTypeEnum, ByVal iMaxRows As Integer) As String
+    Friend Shared Function ApplyRowLimit(ByVal sQuery As String, ByVal ProviderType As ProviderTypeEnum, ByVal iMaxRows As Integer) As String
 
         Dim sResult As String = sQuery
 
