@@ -377,7 +377,7 @@ Partial Friend Class ConnectionDialog
 
 			With _connection.ProviderDriver
 				'Display windows components
-				If (Not .SupportsIndexes) Then
+				If (Not .RequiresServer) Then
 					If (.ProviderType = ProviderTypeEnum.Access) OrElse (.ProviderType = ProviderTypeEnum.SQLite) Then
 						cmbDataSource.Enabled = False
 						cmbDataSource.Visible = False
@@ -402,16 +402,16 @@ Partial Friend Class ConnectionDialog
 						cmbDataSource.Enabled = False
 					End If
 				Else
-					LabDataSource.Enabled = connection.ProviderDriver.SupportsIndexes
-					cmbDataSource.Enabled = connection.ProviderDriver.SupportsIndexes
+					LabDataSource.Enabled = connection.ProviderDriver.RequiresServer
+					cmbDataSource.Enabled = connection.ProviderDriver.RequiresServer
 				End If
-				LabDatabaseName.Enabled = connection.ProviderDriver.SupportsViews
-				txtDatabaseName.Enabled = connection.ProviderDriver.SupportsViews
+				LabDatabaseName.Enabled = connection.ProviderDriver.RequiresDatabaseName
+				txtDatabaseName.Enabled = connection.ProviderDriver.RequiresDatabaseName
 				BtnBrowseDatabase.Enabled = connection.ProviderDriver.BrowseDatabase
 
-				LabSystemDatabase.Enabled = connection.ProviderDriver.SupportsForeignKeys
-				txtSystemDatabase.Enabled = connection.ProviderDriver.SupportsForeignKeys
-				BtnBrowseSystem.Enabled = connection.ProviderDriver.SupportsForeignKeys
+				LabSystemDatabase.Enabled = connection.ProviderDriver.RequiresSystemDatabase
+				txtSystemDatabase.Enabled = connection.ProviderDriver.RequiresSystemDatabase
+				BtnBrowseSystem.Enabled = connection.ProviderDriver.RequiresSystemDatabase
 
 				If connection.Supports(Brarevia.NetData.SupportsEnum.Authentication) Then
                     LabUserName.Enabled = True
@@ -438,11 +438,11 @@ Partial Friend Class ConnectionDialog
                     txtUserPassword.Width = cmbDataSource.Width
                 End If
 
-                ChkOSAuthentication.Enabled = .IsEncrypted
-                ChkOSAuthentication.Checked = (.IsEncrypted AndAlso .AutoCommit)
+                ChkOSAuthentication.Enabled = .SupportsOSAuthentication
+                ChkOSAuthentication.Checked = (.SupportsOSAuthentication AndAlso .OSAuthentication)
 
 				If (connection.ProviderDriver.BrowseDatabase) Then
-					Extensions = Split(connection.ProviderDriver.ParameterPrefix, ",")
+					Extensions = Split(connection.ProviderDriver.FileExtension, ",")
 					With DialogOpenDb
 						.CheckFileExists = True
 						.CheckPathExists = True
@@ -469,8 +469,8 @@ Partial Friend Class ConnectionDialog
 					End With
                 End If
 
-                If (connection.ProviderDriver.SupportsForeignKeys = True) Then
-					Extensions = Split(connection.ProviderDriver.ParameterPrefix, ",")
+                If (connection.ProviderDriver.RequiresSystemDatabase = True) Then
+					Extensions = Split(connection.ProviderDriver.FileExtension, ",")
 					With DialogOpenSystemDb
 						.CheckFileExists = True
 						.CheckPathExists = True

@@ -31,7 +31,7 @@ Friend Class FirebirdProviderSettings
     ''' Unspecified until a caller sets it. This class never changes the value on its own.
     ''' </summary>
     Private transactionIsolationValue As System.Data.IsolationLevel = System.Data.IsolationLevel.Unspecified
-    Private autoCommitValue As Boolean = False
+    Private osAuthenticationValue As Boolean = False
     ''' <summary>
     ''' Only SetConnectionOption assigns this, and only after a matching driver has been found.
     ''' </summary>
@@ -320,7 +320,7 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property ParameterPrefix() As String Implements IConnectionSettings.ParameterPrefix
+    Public ReadOnly Property FileExtension() As String Implements IConnectionSettings.FileExtension
         Get
             Return "fdb"
         End Get
@@ -563,20 +563,20 @@ Friend Class FirebirdProviderSettings
         End Set
     End Property
 
-    Public Property AutoCommit() As Boolean Implements IConnectionSettings.AutoCommit
+    Public Property OSAuthentication() As Boolean Implements IConnectionSettings.OSAuthentication
         Get
 
-            ' IsEncrypted always returns False in this class. The getter therefore always returns
-            ' False and the setter drops whatever value it is given. If IsEncrypted changes,
-            ' autoCommitValue starts from its initial False.
-            Return If(IsEncrypted, autoCommitValue, False)
+            ' SupportsOSAuthentication always returns False in this class. The getter therefore always returns
+            ' False and the setter drops whatever value it is given. If SupportsOSAuthentication changes,
+            ' osAuthenticationValue starts from its initial False.
+            Return If(SupportsOSAuthentication, osAuthenticationValue, False)
 
         End Get
         Set(ByVal value As Boolean)
 
-            If IsEncrypted Then
+            If SupportsOSAuthentication Then
 
-                autoCommitValue = value
+                osAuthenticationValue = value
 
             End If
 
@@ -844,19 +844,19 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property SupportsViews() As Boolean Implements IConnectionSettings.SupportsViews
+    Public ReadOnly Property RequiresDatabaseName() As Boolean Implements IConnectionSettings.RequiresDatabaseName
         Get
             Return True
         End Get
     End Property
 
-    Public ReadOnly Property SupportsIndexes() As Boolean Implements IConnectionSettings.SupportsIndexes
+    Public ReadOnly Property RequiresServer() As Boolean Implements IConnectionSettings.RequiresServer
         Get
             Return True
         End Get
     End Property
 
-    Public ReadOnly Property SupportsForeignKeys() As Boolean Implements IConnectionSettings.SupportsForeignKeys
+    Public ReadOnly Property RequiresSystemDatabase() As Boolean Implements IConnectionSettings.RequiresSystemDatabase
         Get
             Return False
         End Get
@@ -1217,7 +1217,7 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property IsEncrypted() As Boolean Implements IConnectionSettings.IsEncrypted
+    Public ReadOnly Property SupportsOSAuthentication() As Boolean Implements IConnectionSettings.SupportsOSAuthentication
         Get
             Return False
         End Get

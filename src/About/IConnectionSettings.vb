@@ -6,7 +6,7 @@ Namespace About
  ''' <summary>
  ''' Friend, so only this assembly can implement or call it, and members can change without
  ''' affecting outside callers. Most members are read-only; only ConnectionTail,
- ''' TransactionIsolation, AutoCommit and ExtraOptions can be set, besides SetConnectionOption.
+ ''' TransactionIsolation, OSAuthentication and ExtraOptions can be set, besides SetConnectionOption.
  ''' </summary>
  Friend Interface IConnectionSettings
 
@@ -31,13 +31,13 @@ Namespace About
   Property ConnectionTail As String
   ReadOnly Property IdentifierPrefix As String
   ReadOnly Property IdentifierSuffix As String
-  ReadOnly Property ParameterPrefix As String
+  ReadOnly Property FileExtension As String
   ''' <summary>
-  ''' Settable together with AutoCommit, so callers may change transaction behaviour after the
+  ''' Settable together with OSAuthentication, so callers may change transaction behaviour after the
   ''' settings object is created.
   ''' </summary>
   Property TransactionIsolation As IsolationLevel
-  Property AutoCommit As Boolean
+  Property OSAuthentication As Boolean
   ReadOnly Property DateFormat As String
   ReadOnly Property TimeFormat As String
   ''' <summary>
@@ -48,10 +48,10 @@ Namespace About
   ReadOnly Property BooleanTrueText As String
   ReadOnly Property SupportsTransactions As Boolean
   ReadOnly Property SupportsSchemas As Boolean
-  ReadOnly Property SupportsIndexes As Boolean
-  ReadOnly Property SupportsViews As Boolean
+  ReadOnly Property RequiresServer As Boolean
+  ReadOnly Property RequiresDatabaseName As Boolean
   ReadOnly Property SupportsStoredProcedures As Boolean
-  ReadOnly Property SupportsForeignKeys As Boolean
+  ReadOnly Property RequiresSystemDatabase As Boolean
   ReadOnly Property EscapeSequence As String
   ReadOnly Property SupportsUnicode As Boolean
   ReadOnly Property ServerVersion As String
@@ -64,7 +64,7 @@ Namespace About
   ReadOnly Property SplitLines(ByVal sourceCode As String) As String()
   ReadOnly Property RequiredAssemblies(ByVal sourceCode As String) As String()
   ReadOnly Property IsReadOnly As Boolean
-  ReadOnly Property IsEncrypted As Boolean
+  ReadOnly Property SupportsOSAuthentication As Boolean
   ReadOnly Property HasPassword As Boolean
   ReadOnly Property IsConnected As Boolean
   ReadOnly Property IsPooled As Boolean

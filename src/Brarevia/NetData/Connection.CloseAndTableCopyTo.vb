@@ -320,9 +320,9 @@ Partial Public NotInheritable Class Connection
         Dim aResultSplit() As String
 
         If String.IsNullOrEmpty(sName) Then
-            ' The default catalog is the data source when the driver has no parameter prefix, and
+            ' The default catalog is the data source when the driver has no file extension, and
             ' empty otherwise. An empty or Nothing name is returned unchanged as the object name.
-            If _driver.ParameterPrefix.Length = 0 Then
+            If _driver.FileExtension.Length = 0 Then
                 sCatalog = _dataSource
             Else
                 sCatalog = String.Empty
@@ -346,7 +346,7 @@ Partial Public NotInheritable Class Connection
                 Exit Sub
         End Select
 
-        If _driver.ParameterPrefix.Length = 0 Then
+        If _driver.FileExtension.Length = 0 Then
             sCatalog = _dataSource
         Else
             sCatalog = String.Empty
@@ -359,7 +359,7 @@ Partial Public NotInheritable Class Connection
         Dim aResultSplit() As String
 
         If String.IsNullOrEmpty(sName) Then
-            If _driver.ParameterPrefix.Length = 0 Then
+            If _driver.FileExtension.Length = 0 Then
                 sCatalog = _dataSource
             Else
                 sCatalog = String.Empty
@@ -376,7 +376,7 @@ Partial Public NotInheritable Class Connection
             Exit Sub
         End If
 
-        If _driver.ParameterPrefix.Length = 0 Then
+        If _driver.FileExtension.Length = 0 Then
             sCatalog = _dataSource
         Else
             sCatalog = String.Empty

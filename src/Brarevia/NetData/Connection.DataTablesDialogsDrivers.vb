@@ -251,11 +251,11 @@ Namespace Brarevia.NetData
                         sPath &= "\"
                     End If
 
-                    ' ParameterPrefix is read as a semicolon-separated list of extensions, e.g.
+                    ' FileExtension is read as a semicolon-separated list of extensions, e.g.
                     ' "mdb;accdb" searches *.mdb and *.accdb. Full paths are returned, and with no
                     ' extensions the list is empty.
-                    If Not String.IsNullOrEmpty(_driver.ParameterPrefix) Then
-                        Dim sDatabasesCopyFilters As String() = Split(_driver.ParameterPrefix, ";")
+                    If Not String.IsNullOrEmpty(_driver.FileExtension) Then
+                        Dim sDatabasesCopyFilters As String() = Split(_driver.FileExtension, ";")
                         Dim lstFolders As New List(Of String)
                         For Each sFilterfile In sDatabasesCopyFilters
                             For Each sFile In IO.Directory.GetFiles(sPath, "*." & sFilterfile)

@@ -375,7 +375,7 @@ Partial Public NotInheritable Class Connection
 
 
 	Public Function FileExtension() As String
-		Return _driver.ParameterPrefix
+		Return _driver.FileExtension
 	End Function
 
 

@@ -449,7 +449,7 @@ Namespace Brarevia.NetData
         ''' <remarks></remarks>
         Public Property OSAuthentication() As Boolean  'bc
             Get
-                Return _driver.AutoCommit
+                Return _driver.OSAuthentication
             End Get
             Set(ByVal Value As Boolean)
 
@@ -459,7 +459,7 @@ Namespace Brarevia.NetData
                     Throw New Exception(About.StringTable.ReadPackedString(100817))
                 End If
 
-                _driver.AutoCommit = Value
+                _driver.OSAuthentication = Value
 
             End Set
         End Property

@@ -280,11 +280,11 @@ Partial Public NotInheritable Class Connection : Implements IDisposable
 		' than throwing.
 		Select Case eRequire
 			Case RequireEnum.ServerDNS
-				Return _driver.SupportsIndexes
+				Return _driver.RequiresServer
 			Case RequireEnum.DatabaseName
-				Return _driver.SupportsViews
+				Return _driver.RequiresDatabaseName
 			Case RequireEnum.SystemDatabase
-				Return _driver.SupportsForeignKeys
+				Return _driver.RequiresSystemDatabase
 			Case Else
 				Return False
 		End Select

@@ -50,7 +50,7 @@ Partial Public NotInheritable Class Connection : Implements IDisposable
 			Case SupportsEnum.Groups : Return _driver.DropTriggerText.Length > 0 OrElse _driver.ProviderType = ProviderTypeEnum.Access
 			Case SupportsEnum.GroupUsers : Return _driver.PrimaryKeyColumns.Length > 0 OrElse _driver.ProviderType = ProviderTypeEnum.Access
 			Case SupportsEnum.OpenMode : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite
-			Case SupportsEnum.OSAuthentication : Return _driver.IsEncrypted
+			Case SupportsEnum.OSAuthentication : Return _driver.SupportsOSAuthentication
 			Case SupportsEnum.Procedures : Return _driver.WarningPrefix.Length > 0
 			Case SupportsEnum.Schemas : Return _driver.IsConnected
 			Case SupportsEnum.Triggers : Return _driver.TabText.Length > 0

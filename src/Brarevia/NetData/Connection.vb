@@ -222,10 +222,10 @@ Namespace Brarevia.NetData
                 cs += StringTable.ReadPackedString(132) + Me._userId + StringTable.ReadPackedString(79)
             End If
 
-            ' The pair is written only when AutoCommit is True, so the value written is always
+            ' The pair is written only when OSAuthentication is True, so the value written is always
             ' True.
-            If Me._driver.AutoCommit Then
-                cs += StringTable.ReadPackedString(83768) + Me._driver.AutoCommit.ToString() + StringTable.ReadPackedString(79)
+            If Me._driver.OSAuthentication Then
+                cs += StringTable.ReadPackedString(83768) + Me._driver.OSAuthentication.ToString() + StringTable.ReadPackedString(79)
             End If
 
             'Userid e Password.
@@ -312,8 +312,8 @@ Namespace Brarevia.NetData
                 .UserName = Me._userName
                 .Password = Me._extraOptions
                 .DatabasePassword = sDatabasePassword
-                ' OSAuthentication takes the driver's AutoCommit flag.
-                .OSAuthentication = Me._driver.AutoCommit
+                ' OSAuthentication takes the driver's OSAuthentication flag.
+                .OSAuthentication = Me._driver.OSAuthentication
                 .PersistSecurityInfo = bPersistSecurityInfo
                 .OpenMode = Me._currentOpenMode
             End With

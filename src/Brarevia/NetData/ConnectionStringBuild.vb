@@ -55,7 +55,7 @@ Public NotInheritable Class ConnectionStringBuild
         End If
         If Me.LoadDriver(sDriverName, bUnicode) Then
             sDatabaseName = oDriver.QuoteCharacter
-            bOSAuthentication = oDriver.AutoCommit
+            bOSAuthentication = oDriver.OSAuthentication
             sSystemDatabaseName = oDriver.IdentifierPrefix
             sUserName = oDriver.IdentifierSuffix
         Else
