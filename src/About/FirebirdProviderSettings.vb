@@ -8,15 +8,15 @@ Namespace About
 ''' <summary>
 ''' Supplies per-database constants and a small amount of state for the data access layer. Most
 ''' members return fixed literals. The mutable state is the selected driver index, the Unicode flag,
-''' and the settable ConnectionTail, TransactionIsolation and ExtraOptions values.
+''' and the settable DefaultSchemaName, TransactionIsolation and ExtraOptions values.
 ''' </summary>
 Friend Class FirebirdProviderSettings
     Implements IConnectionSettings
 
     ''' <summary>
-    ''' Starting value returned by ConnectionTail until the setter replaces it.
+    ''' Starting value returned by DefaultSchemaName until the setter replaces it.
     ''' </summary>
-    Private connectionTailValue As String = String.Empty
+    Private defaultSchemaNameValue As String = String.Empty
     ''' <summary>
     ''' Holds only drivers added by the constructor. Its order decides which entry wins when several
     ''' share a name in SetConnectionOption.
@@ -269,7 +269,7 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property QuoteCharacter() As String Implements IConnectionSettings.QuoteCharacter
+    Public ReadOnly Property DefaultDatabaseName() As String Implements IConnectionSettings.DefaultDatabaseName
         Get
             Return String.Empty
         End Get
@@ -279,24 +279,24 @@ Friend Class FirebirdProviderSettings
     ''' The setter stores the value as given, including Nothing or an empty string, with no
     ''' validation.
     ''' </summary>
-    Public Property ConnectionTail() As String Implements IConnectionSettings.ConnectionTail
+    Public Property DefaultSchemaName() As String Implements IConnectionSettings.DefaultSchemaName
         Get
-            Return connectionTailValue
+            Return defaultSchemaNameValue
         End Get
         Set(ByVal value As String)
 
-            connectionTailValue = value
+            defaultSchemaNameValue = value
 
         End Set
     End Property
 
-    Public ReadOnly Property IdentifierPrefix() As String Implements IConnectionSettings.IdentifierPrefix
+    Public ReadOnly Property DefaultSystemDatabaseName() As String Implements IConnectionSettings.DefaultSystemDatabaseName
         Get
             Return String.Empty
         End Get
     End Property
 
-    Public ReadOnly Property IdentifierSuffix() As String Implements IConnectionSettings.IdentifierSuffix
+    Public ReadOnly Property DefaultUserName() As String Implements IConnectionSettings.DefaultUserName
         Get
             Return "SYSDBA"
         End Get
@@ -583,7 +583,7 @@ Friend Class FirebirdProviderSettings
         End Set
     End Property
 
-    Public ReadOnly Property DateFormat() As String Implements IConnectionSettings.DateFormat
+    Public ReadOnly Property ParameterChar() As String Implements IConnectionSettings.ParameterChar
         Get
 
             ' Maps the selected driver's provider name to its parameter marker, or for the two
@@ -729,7 +729,7 @@ Friend Class FirebirdProviderSettings
         Get
             ' Indexes the list with driverIndex as it stands, so SetConnectionOption must have
             ' succeeded first. With driverIndex at -1 the List indexer throws
-            ' ArgumentOutOfRangeException. DateFormat, IsPooled, UniqueColumns, IndexColumns,
+            ' ArgumentOutOfRangeException. ParameterChar, IsPooled, UniqueColumns, IndexColumns,
             ' ViewColumns, NullableText and ClientVersion all read this property, so the same
             ' precondition holds for each of them.
             Return drivers.Item(driverIndex).ProviderName()
@@ -742,13 +742,13 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property NullValueText() As String Implements IConnectionSettings.NullValueText
+    Public ReadOnly Property QuotePrefix() As String Implements IConnectionSettings.QuotePrefix
         Get
             Return """"
         End Get
     End Property
 
-    Public ReadOnly Property BooleanTrueText() As String Implements IConnectionSettings.BooleanTrueText
+    Public ReadOnly Property QuoteSuffix() As String Implements IConnectionSettings.QuoteSuffix
         Get
             Return """"
         End Get
@@ -1180,13 +1180,13 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property SupportsTransactions() As Boolean Implements IConnectionSettings.SupportsTransactions
+    Public ReadOnly Property StandardJoins() As Boolean Implements IConnectionSettings.StandardJoins
         Get
             Return True
         End Get
     End Property
 
-    Public ReadOnly Property SupportsSchemas() As Boolean Implements IConnectionSettings.SupportsSchemas
+    Public ReadOnly Property StandardUnionAll() As Boolean Implements IConnectionSettings.StandardUnionAll
         Get
             Return True
         End Get
@@ -1229,7 +1229,7 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property EscapeSequence() As String Implements IConnectionSettings.EscapeSequence
+    Public ReadOnly Property TableAliasPrefix() As String Implements IConnectionSettings.TableAliasPrefix
         Get
             Return " AS "
         End Get

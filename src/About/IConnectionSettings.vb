@@ -5,7 +5,7 @@ Namespace About
 
  ''' <summary>
  ''' Friend, so only this assembly can implement or call it, and members can change without
- ''' affecting outside callers. Most members are read-only; only ConnectionTail,
+ ''' affecting outside callers. Most members are read-only; only DefaultSchemaName,
  ''' TransactionIsolation, OSAuthentication and ExtraOptions can be set, besides SetConnectionOption.
  ''' </summary>
  Friend Interface IConnectionSettings
@@ -27,10 +27,10 @@ Namespace About
   ReadOnly Property DriverName As String
   ReadOnly Property CommandClassName As String
   ReadOnly Property NameCasing As ConvertCaseEnum
-  ReadOnly Property QuoteCharacter As String
-  Property ConnectionTail As String
-  ReadOnly Property IdentifierPrefix As String
-  ReadOnly Property IdentifierSuffix As String
+  ReadOnly Property DefaultDatabaseName As String
+  Property DefaultSchemaName As String
+  ReadOnly Property DefaultSystemDatabaseName As String
+  ReadOnly Property DefaultUserName As String
   ReadOnly Property FileExtension As String
   ''' <summary>
   ''' Settable together with OSAuthentication, so callers may change transaction behaviour after the
@@ -38,21 +38,21 @@ Namespace About
   ''' </summary>
   Property TransactionIsolation As IsolationLevel
   Property OSAuthentication As Boolean
-  ReadOnly Property DateFormat As String
+  ReadOnly Property ParameterChar As String
   ReadOnly Property TimeFormat As String
   ''' <summary>
   ''' ProviderTypeEnum is the same enum that DataShared.GetConnectionString switches on.
   ''' </summary>
   ReadOnly Property ProviderType As ProviderTypeEnum
-  ReadOnly Property NullValueText As String
-  ReadOnly Property BooleanTrueText As String
-  ReadOnly Property SupportsTransactions As Boolean
-  ReadOnly Property SupportsSchemas As Boolean
+  ReadOnly Property QuotePrefix As String
+  ReadOnly Property QuoteSuffix As String
+  ReadOnly Property StandardJoins As Boolean
+  ReadOnly Property StandardUnionAll As Boolean
   ReadOnly Property RequiresServer As Boolean
   ReadOnly Property RequiresDatabaseName As Boolean
   ReadOnly Property SupportsStoredProcedures As Boolean
   ReadOnly Property RequiresSystemDatabase As Boolean
-  ReadOnly Property EscapeSequence As String
+  ReadOnly Property TableAliasPrefix As String
   ReadOnly Property SupportsUnicode As Boolean
   ReadOnly Property ServerVersion As String
   ReadOnly Property ClientVersion As String

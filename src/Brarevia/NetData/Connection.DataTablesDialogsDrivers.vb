@@ -660,7 +660,7 @@ Namespace Brarevia.NetData
                 Throw New Exception("Unable to implements Driver interface for '" & Me.DriverName & "' not exists.")
             End If
             ' _userName is taken from the new driver on every init, replacing any earlier value.
-            _userName = _driver.IdentifierSuffix
+            _userName = _driver.DefaultUserName
 
             ' Returns True or throws; it never returns False.
             Return True

@@ -452,10 +452,10 @@ Namespace Brarevia.NetData
                     'Verifica se tem SQL a ser executado
                     If tSql.Length > 0 Then
 
-                        ' _dataSource takes the driver's QuoteCharacter value as the base to
+                        ' _dataSource takes the driver's DefaultDatabaseName value as the base to
                         ' connect to while the database is created. An empty value skips opening.
                         ' The saved value is restored afterwards.
-                        _dataSource = _driver.QuoteCharacter
+                        _dataSource = _driver.DefaultDatabaseName
 
                         '
                         'Verifica se foi definida uma base para a conexão

@@ -30,7 +30,7 @@ Partial Public NotInheritable Class Connection
 		' The catalog column is read only when _driver.IsConnected is true. Otherwise every row
 		' gets an empty catalog and passes the catalog filter below.
 		Dim bTableInfoFailure As Boolean = _driver.IsConnected
-		Dim sCatalogName As String = _driver.ConnectionTail
+		Dim sCatalogName As String = _driver.DefaultSchemaName
 
 		Dim cmdSchema As Command = Nothing
 		Dim dtForeignKeys As DataTable = Nothing
@@ -343,7 +343,7 @@ Partial Public NotInheritable Class Connection
 		' Catalog filtering and prefixing apply only when the provider supports schemas.
 		Dim bUseCatalog As Boolean = Supports(SupportsEnum.Schemas)
 		Dim tableCatalogRow As String = String.Empty
-		Dim tableCatalog2 As String = _driver.ConnectionTail
+		Dim tableCatalog2 As String = _driver.DefaultSchemaName
 
 		Dim bFind As Boolean = False
 		Dim bFind2 As Boolean

@@ -173,7 +173,7 @@ Namespace Brarevia.NetData
         ''' <remarks></remarks>
         Public ReadOnly Property DefaultDatabaseName() As String  'bc
             Get
-                Return _driver.QuoteCharacter
+                Return _driver.DefaultDatabaseName
             End Get
         End Property
 
@@ -185,10 +185,10 @@ Namespace Brarevia.NetData
         ''' <remarks></remarks>
         Public Property DefaultSchemaName() As String  'bc
             Get
-                Return _driver.ConnectionTail
+                Return _driver.DefaultSchemaName
             End Get
             Set(ByVal Value As String)
-                _driver.ConnectionTail = Value
+                _driver.DefaultSchemaName = Value
             End Set
         End Property
 
@@ -200,7 +200,7 @@ Namespace Brarevia.NetData
         ''' <remarks></remarks>
         Public ReadOnly Property DefaultSystemDatabaseName() As String  'bc
             Get
-                Return _driver.IdentifierPrefix
+                Return _driver.DefaultSystemDatabaseName
             End Get
         End Property
 
@@ -212,7 +212,7 @@ Namespace Brarevia.NetData
         ''' <remarks></remarks>
         Public ReadOnly Property DefaultUserName() As String  'bc
             Get
-                Return _driver.IdentifierSuffix
+                Return _driver.DefaultUserName
             End Get
         End Property
 
@@ -472,7 +472,7 @@ Namespace Brarevia.NetData
         ''' <remarks></remarks>
         Public ReadOnly Property ParameterChar() As String  'bc
             Get
-                Return _driver.DateFormat
+                Return _driver.ParameterChar
             End Get
         End Property
 
@@ -516,7 +516,7 @@ Namespace Brarevia.NetData
         ''' <remarks></remarks>
         Public ReadOnly Property QuoteIdentifierLeft() As String  'bc
             Get
-                Return _driver.NullValueText
+                Return _driver.QuotePrefix
             End Get
         End Property
 
@@ -529,19 +529,19 @@ Namespace Brarevia.NetData
         ''' <remarks></remarks>
         Public ReadOnly Property QuoteIdentifierRight() As String  'bc
             Get
-                Return _driver.BooleanTrueText
+                Return _driver.QuoteSuffix
             End Get
         End Property
 
         Public ReadOnly Property StandardJoins() As Boolean  'bc
             Get
-                Return _driver.SupportsTransactions
+                Return _driver.StandardJoins
             End Get
         End Property
 
         Public ReadOnly Property StandardUnionAll() As Boolean  'bc
             Get
-                Return _driver.SupportsSchemas
+                Return _driver.StandardUnionAll
             End Get
         End Property
 
@@ -573,7 +573,7 @@ Namespace Brarevia.NetData
 
         Public ReadOnly Property TableAliasPrefix() As String  'bc
             Get
-                Return _driver.EscapeSequence
+                Return _driver.TableAliasPrefix
             End Get
         End Property
 

@@ -165,8 +165,8 @@ Namespace Brarevia.NetData
         Public Function CommandBuilder(ByVal oDataAdapter As DbDataAdapter) As DbCommandBuilder
             Dim builder As DbCommandBuilder = DirectCast(CreateProviderInstance(Me._driver.UserName), DbCommandBuilder)
             builder.DataAdapter = oDataAdapter
-            builder.QuotePrefix = Me._driver.NullValueText
-            builder.QuoteSuffix = Me._driver.BooleanTrueText
+            builder.QuotePrefix = Me._driver.QuotePrefix
+            builder.QuoteSuffix = Me._driver.QuoteSuffix
 
             ' For PostgreSql, generated UPDATE statements set every column, not only the changed
             ' ones.

@@ -54,10 +54,10 @@ Public NotInheritable Class ConnectionStringBuild
             Exit Sub
         End If
         If Me.LoadDriver(sDriverName, bUnicode) Then
-            sDatabaseName = oDriver.QuoteCharacter
+            sDatabaseName = oDriver.DefaultDatabaseName
             bOSAuthentication = oDriver.OSAuthentication
-            sSystemDatabaseName = oDriver.IdentifierPrefix
-            sUserName = oDriver.IdentifierSuffix
+            sSystemDatabaseName = oDriver.DefaultSystemDatabaseName
+            sUserName = oDriver.DefaultUserName
         Else
             Throw New System.Exception(StringTable.ReadPackedString(2387) & sDriverName & StringTable.ReadPackedString(1562))
         End If
