@@ -100,37 +100,37 @@ Friend Class FirebirdProviderSettings
 
     End Property
 
-    Public ReadOnly Property DataSource() As String Implements IConnectionSettings.DataSource
+    Public ReadOnly Property ProviderCommandClassName() As String Implements IConnectionSettings.ProviderCommandClassName
         Get
             Return "FirebirdSql.Data.FirebirdClient.FbCommand"
         End Get
     End Property
 
-    Public ReadOnly Property UserName() As String Implements IConnectionSettings.UserName
+    Public ReadOnly Property CommandBuilderClassName() As String Implements IConnectionSettings.CommandBuilderClassName
         Get
             Return "FirebirdSql.Data.FirebirdClient.FbCommandBuilder"
         End Get
     End Property
 
-    Public ReadOnly Property UserPassword() As String Implements IConnectionSettings.UserPassword
+    Public ReadOnly Property ConnectionClassName() As String Implements IConnectionSettings.ConnectionClassName
         Get
             Return "FirebirdSql.Data.FirebirdClient.FbConnection"
         End Get
     End Property
 
-    Public ReadOnly Property SystemDatabaseName() As String Implements IConnectionSettings.SystemDatabaseName
+    Public ReadOnly Property ConnectionStringBuilderClassName() As String Implements IConnectionSettings.ConnectionStringBuilderClassName
         Get
             Return "FirebirdSql.Data.FirebirdClient.FbConnectionStringBuilder"
         End Get
     End Property
 
-    Public ReadOnly Property DriverName() As String Implements IConnectionSettings.DriverName
+    Public ReadOnly Property DataAdapterClassName() As String Implements IConnectionSettings.DataAdapterClassName
         Get
             Return "FirebirdSql.Data.FirebirdClient.FbDataAdapter"
         End Get
     End Property
 
-    Public ReadOnly Property ConnectionPrefix() As String Implements IConnectionSettings.ConnectionPrefix
+    Public ReadOnly Property ParameterClassName() As String Implements IConnectionSettings.ParameterClassName
         Get
             Return "FirebirdSql.Data.FirebirdClient.FbParameter"
         End Get
@@ -302,9 +302,9 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property ProviderName() As String Implements IConnectionSettings.ProviderName
+    Public ReadOnly Property DriverName() As String Implements IConnectionSettings.DriverName
         Get
-            ' Same precondition as TimeFormat. Until a successful SetConnectionOption call,
+            ' Same precondition as ProviderName. Until a successful SetConnectionOption call,
             ' driverIndex is -1 and this indexer throws.
             Return drivers(driverIndex).DriverName()
         End Get
@@ -589,7 +589,7 @@ Friend Class FirebirdProviderSettings
             ' Maps the selected driver's provider name to its parameter marker, or for the two
             ' OleDb-style names to a connection-string provider fragment. Any other name gives an
             ' empty string.
-            Select Case TimeFormat()
+            Select Case ProviderName()
 
                 Case "FirebirdSql.Data.FirebirdClient" : Return "@"
 
@@ -725,7 +725,7 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property TimeFormat() As String Implements IConnectionSettings.TimeFormat
+    Public ReadOnly Property ProviderName() As String Implements IConnectionSettings.ProviderName
         Get
             ' Indexes the list with driverIndex as it stands, so SetConnectionOption must have
             ' succeeded first. With driverIndex at -1 the List indexer throws
@@ -1210,7 +1210,7 @@ Friend Class FirebirdProviderSettings
     ''' </summary>
     Public ReadOnly Property IsPooled() As Boolean Implements IConnectionSettings.IsPooled
         Get
-            Select Case TimeFormat()
+            Select Case ProviderName()
                 Case "FirebirdSql.Data.FirebirdClient" : Return True
                 Case Else : Return False
             End Select
@@ -1428,7 +1428,7 @@ Friend Class FirebirdProviderSettings
         Get
             ' Returns an empty array, not Nothing, for providers other than "OleDb". Callers can
             ' therefore iterate the result without a null check.
-            Select Case TimeFormat()
+            Select Case ProviderName()
                 Case "OleDb" : Return New String() {"Mid"}
                 Case Else : Return New String() {}
             End Select
@@ -1444,7 +1444,7 @@ Friend Class FirebirdProviderSettings
     Public ReadOnly Property IndexColumns() As String() Implements IConnectionSettings.IndexColumns
         Get
             ' Like UniqueColumns, this returns an empty array for providers other than "OleDb".
-            Select Case TimeFormat()
+            Select Case ProviderName()
                 Case "OleDb" : Return New String() {"Format"}
                 Case Else : Return New String() {}
             End Select
@@ -1454,7 +1454,7 @@ Friend Class FirebirdProviderSettings
     Public ReadOnly Property ViewColumns() As String() Implements IConnectionSettings.ViewColumns
         Get
             ' Like UniqueColumns, this returns an empty array for providers other than "OleDb".
-            Select Case TimeFormat()
+            Select Case ProviderName()
                 Case "OleDb" : Return New String() {"CreateDir"}
                 Case Else : Return New String() {}
             End Select
@@ -1496,7 +1496,7 @@ Friend Class FirebirdProviderSettings
 
             ' The empty result for providers other than "OleDb" means no fragment should be added
             ' for those drivers.
-            Select Case TimeFormat()
+            Select Case ProviderName()
                 Case "OleDb" : Return "JET OLEDB:Database Locking Mode="
                 Case Else : Return String.Empty
             End Select
@@ -1515,7 +1515,7 @@ Friend Class FirebirdProviderSettings
 
             ' Same provider test as NullableText. Other providers get an empty string so no
             ' fragment is added.
-            Select Case TimeFormat()
+            Select Case ProviderName()
                 Case "OleDb" : Return "JET OLEDB:Authentication="
                 Case Else : Return String.Empty
             End Select

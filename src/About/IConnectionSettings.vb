@@ -14,17 +14,13 @@ Namespace About
   ''' Switches a named option on or off; the interface fixes no list of valid names.
   ''' </summary>
   Sub SetConnectionOption(ByVal optionName As String, ByVal enabled As Boolean)
-  ReadOnly Property ProviderName As String
-  ''' <summary>
-  ''' DataSource, UserName, UserPassword and SystemDatabaseName share their names with the
-  ''' Connection members set in DataShared.GetConnectionString.
-  ''' </summary>
-  ReadOnly Property DataSource As String
-  ReadOnly Property UserName As String
-  ReadOnly Property UserPassword As String
-  ReadOnly Property SystemDatabaseName As String
-  ReadOnly Property ConnectionPrefix As String
   ReadOnly Property DriverName As String
+  ReadOnly Property ProviderCommandClassName As String
+  ReadOnly Property CommandBuilderClassName As String
+  ReadOnly Property ConnectionClassName As String
+  ReadOnly Property ConnectionStringBuilderClassName As String
+  ReadOnly Property ParameterClassName As String
+  ReadOnly Property DataAdapterClassName As String
   ReadOnly Property CommandClassName As String
   ReadOnly Property NameCasing As ConvertCaseEnum
   ReadOnly Property DefaultDatabaseName As String
@@ -39,7 +35,7 @@ Namespace About
   Property TransactionIsolation As IsolationLevel
   Property OSAuthentication As Boolean
   ReadOnly Property ParameterChar As String
-  ReadOnly Property TimeFormat As String
+  ReadOnly Property ProviderName As String
   ''' <summary>
   ''' ProviderTypeEnum is the same enum that DataShared.GetConnectionString switches on.
   ''' </summary>

@@ -34,12 +34,12 @@ Partial Public NotInheritable Class Connection
 
         ' Non-pooled providers always end at the final Throw.
         If oDataDriver.IsPooled Then
-            oAssemblyGdStudio = oDataDriver(oDataDriver.TimeFormat)
+            oAssemblyGdStudio = oDataDriver(oDataDriver.ProviderName)
             If oAssemblyGdStudio Is Nothing Then
                 Throw New Exception(StringTable.ReadPackedString(98981) + sDriverName + StringTable.ReadPackedString(1562))
             End If
 
-            oType = oAssemblyGdStudio.GetType(oDataDriver.UserPassword, False, False)
+            oType = oAssemblyGdStudio.GetType(oDataDriver.ConnectionClassName, False, False)
             If oType IsNot Nothing Then
                 oMethodInfo = oType.GetMethod(StringTable.ReadPackedString(99094))
                 If oMethodInfo IsNot Nothing Then

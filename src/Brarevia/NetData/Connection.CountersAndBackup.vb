@@ -197,8 +197,8 @@ Namespace Brarevia.NetData
                 Return NewParameter
             Else
                 ' The parameter class is created by reflection from _providerAssembly, using
-                ' _driver.ConnectionPrefix as the class name.
-                Dim NewParameter As System.Data.Common.DbParameter = DirectCast(CreateProviderInstance(_driver.ConnectionPrefix), DbParameter)
+                ' _driver.ParameterClassName as the class name.
+                Dim NewParameter As System.Data.Common.DbParameter = DirectCast(CreateProviderInstance(_driver.ParameterClassName), DbParameter)
                 NewParameter.ParameterName = sParameterName
                 NewParameter.Direction = iParameterDirection
                 NewParameter.DbType = oParameterType
@@ -228,7 +228,7 @@ Namespace Brarevia.NetData
         ''' On OleDb only the command text is passed to a new OleDbDataAdapter with its own
         ''' connection string, so parameters set on the Command are not carried over. Other
         ''' providers reuse the underlying DbCommand as SelectCommand. There the adapter class is
-        ''' the one named by _driver.DriverName.
+        ''' the one named by _driver.DataAdapterClassName.
         ''' </summary>
         Public Function DataAdapter(ByVal oCommand As Command) As System.Data.Common.DbDataAdapter
             Dim O As DbDataAdapter = Nothing
@@ -236,7 +236,7 @@ Namespace Brarevia.NetData
             If (Me.ProviderType = ProviderTypeEnum.Access) Then
                 O = New OleDb.OleDbDataAdapter(oCommand.CommandText, ConnectionStringDriver(True))
             Else
-                O = DirectCast(CreateProviderInstance(_driver.DriverName), DbDataAdapter)
+                O = DirectCast(CreateProviderInstance(_driver.DataAdapterClassName), DbDataAdapter)
                 O.SelectCommand = DirectCast(oCommand.UnderlyingCommand, DbCommand)
             End If
             Return O

@@ -655,7 +655,7 @@ Namespace Brarevia.NetData
             'Assign the selected Driver Name
             _driver.SetConnectionOption(sDriverName, bUnicode)
             'Create and store a reference to the Driver routines
-            _providerAssembly = _driver(_driver.TimeFormat)
+            _providerAssembly = _driver(_driver.ProviderName)
             If _providerAssembly Is Nothing Then
                 Throw New Exception("Unable to implements Driver interface for '" & Me.DriverName & "' not exists.")
             End If

@@ -411,7 +411,7 @@ Namespace Brarevia.NetData
                     ' connection is what creates the file.
                     tConStr = ConnectionStringBuild.RemoveParameter(tConStr, StringTable.ReadPackedString(85294))
 
-                    tConSqlite = DirectCast(CreateProviderInstance(ProviderDriver.UserPassword), System.Data.Common.DbConnection)
+                    tConSqlite = DirectCast(CreateProviderInstance(ProviderDriver.ConnectionClassName), System.Data.Common.DbConnection)
                     '
                     tConSqlite.ConnectionString = tConStr
                     tConSqlite.Open()
@@ -466,7 +466,7 @@ Namespace Brarevia.NetData
 
                                 ' A failed Open records this error, but the statement still runs.
                                 ' A later failure in this block replaces pEx.
-                                pEx = New Exception(StringTable.ReadPackedString(85321) & _driver.TimeFormat & StringTable.ReadPackedString(85376) & DBName)
+                                pEx = New Exception(StringTable.ReadPackedString(85321) & _driver.ProviderName & StringTable.ReadPackedString(85376) & DBName)
 
                             End If
 
@@ -506,7 +506,7 @@ Namespace Brarevia.NetData
 
                             '
                             'Trata os erros ocorridos na execução do SQL
-                            pEx = New Exception(StringTable.ReadPackedString(85321) & _driver.TimeFormat & StringTable.ReadPackedString(85376) & DBName)
+                            pEx = New Exception(StringTable.ReadPackedString(85321) & _driver.ProviderName & StringTable.ReadPackedString(85376) & DBName)
                             ' A code statement that returns Nothing or False is reported with the
                             ' same error as a failed SQL command.
                             Exit Try
@@ -517,7 +517,7 @@ Namespace Brarevia.NetData
                         'Cria a base de dados
                         If Not ExecuteSqlCommand(tSql, True) Then
 
-                            pEx = New Exception(StringTable.ReadPackedString(85321) & _driver.TimeFormat & StringTable.ReadPackedString(85376) & DBName)
+                            pEx = New Exception(StringTable.ReadPackedString(85321) & _driver.ProviderName & StringTable.ReadPackedString(85376) & DBName)
 
                         End If
 

@@ -207,7 +207,7 @@ Partial Public NotInheritable Class Connection
 
 				' The command type is created from the provider assembly by the name the driver
 				' gives. The cast fails if that type is not a DbCommand.
-				Using command As DbCommand = DirectCast(Me._providerAssembly.CreateInstance(_driver.DataSource), DbCommand)
+				Using command As DbCommand = DirectCast(Me._providerAssembly.CreateInstance(_driver.ProviderCommandClassName), DbCommand)
 
 					command.Connection = GetDbConnection()
 
@@ -310,7 +310,7 @@ Partial Public NotInheritable Class Connection
 
 		Try
 
-			Using command As DbCommand = DirectCast(Me._providerAssembly.CreateInstance(_driver.DataSource), DbCommand)
+			Using command As DbCommand = DirectCast(Me._providerAssembly.CreateInstance(_driver.ProviderCommandClassName), DbCommand)
 
 				command.Connection = GetDbConnection()
 

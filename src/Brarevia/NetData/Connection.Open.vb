@@ -22,7 +22,7 @@ Namespace Brarevia.NetData
                 oAdoConnection.IsolationLevel = DataShared.ToAdoIsolationLevel(_driver.TransactionIsolation)
                 oAdoConnection.Open(ConnectionStringDriver())
             Else
-                Dim oDbConnection As DbConnection = DirectCast(CreateProviderInstance(_driver.UserPassword), DbConnection)
+                Dim oDbConnection As DbConnection = DirectCast(CreateProviderInstance(_driver.ConnectionClassName), DbConnection)
                 _activeConnection = oDbConnection
                 oDbConnection.ConnectionString = ConnectionStringDriver()
                 oDbConnection.Open()

@@ -240,7 +240,7 @@ Namespace Brarevia.NetData
                 If (_driver Is Nothing) Then
                     Return String.Empty
                 End If
-                Return _driver.ProviderName
+                Return _driver.DriverName
             End Get
         End Property
 
@@ -491,7 +491,7 @@ Namespace Brarevia.NetData
                 If (_driver Is Nothing) Then
                     Return String.Empty
                 End If
-                Return _driver.TimeFormat
+                Return _driver.ProviderName
             End Get
         End Property
 

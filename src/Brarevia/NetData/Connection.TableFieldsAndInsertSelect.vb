@@ -215,7 +215,7 @@ Partial Public NotInheritable Class Connection
             Try
                 ' The command type is instantiated by name from the provider assembly. DirectCast
                 ' throws if that type is not a DbCommand.
-                cmd = DirectCast(_providerAssembly.CreateInstance(_driver.DataSource), System.Data.Common.DbCommand)
+                cmd = DirectCast(_providerAssembly.CreateInstance(_driver.ProviderCommandClassName), System.Data.Common.DbCommand)
 
                 cmd.Connection = GetDbConnection()
 
@@ -511,7 +511,7 @@ Partial Public NotInheritable Class Connection
             Dim dtb As DataTable = Nothing
 
             Try
-                cmd = DirectCast(_providerAssembly.CreateInstance(_driver.DataSource), System.Data.Common.DbCommand)
+                cmd = DirectCast(_providerAssembly.CreateInstance(_driver.ProviderCommandClassName), System.Data.Common.DbCommand)
 
                 cmd.Connection = GetDbConnection()
 

@@ -472,13 +472,13 @@ Partial Public NotInheritable Class Connection
         settings.SetConnectionOption(sDriverName, False)
         ' A driver without pooling throws instead of returning quietly.
         If settings.IsPooled Then
-            Dim providerAssembly As System.Reflection.Assembly = settings(settings.TimeFormat)
+            Dim providerAssembly As System.Reflection.Assembly = settings(settings.ProviderName)
             If providerAssembly Is Nothing Then
                 Throw New Exception(StringTable.ReadPackedString(98380) & sDriverName & StringTable.ReadPackedString(1562))
             End If
             ' The lookup is case-sensitive and returns Nothing instead of throwing when the type
             ' is missing.
-            Dim factoryType As Type = providerAssembly.GetType(settings.UserPassword, False, False)
+            Dim factoryType As Type = providerAssembly.GetType(settings.ConnectionClassName, False, False)
             If factoryType IsNot Nothing Then
                 ' GetMethod throws AmbiguousMatchException if the method name is overloaded.
                 Dim method As System.Reflection.MethodInfo = factoryType.GetMethod(StringTable.ReadPackedString(98501))

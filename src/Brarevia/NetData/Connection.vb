@@ -163,7 +163,7 @@ Namespace Brarevia.NetData
         ''' </summary>
         ''' <param name="oDataAdapter">Il DataAdapter associato</param>
         Public Function CommandBuilder(ByVal oDataAdapter As DbDataAdapter) As DbCommandBuilder
-            Dim builder As DbCommandBuilder = DirectCast(CreateProviderInstance(Me._driver.UserName), DbCommandBuilder)
+            Dim builder As DbCommandBuilder = DirectCast(CreateProviderInstance(Me._driver.CommandBuilderClassName), DbCommandBuilder)
             builder.DataAdapter = oDataAdapter
             builder.QuotePrefix = Me._driver.QuotePrefix
             builder.QuoteSuffix = Me._driver.QuoteSuffix
@@ -209,7 +209,7 @@ Namespace Brarevia.NetData
             Dim cs As String = String.Empty
 
             'Provider.
-            cs += StringTable.ReadPackedString(56) + _driver.ProviderName + StringTable.ReadPackedString(79)
+            cs += StringTable.ReadPackedString(56) + _driver.DriverName + StringTable.ReadPackedString(79)
             cs += StringTable.ReadPackedString(83739) + _driver.SupportsUnicode.ToString() + StringTable.ReadPackedString(79)
 
             cs += StringTable.ReadPackedString(82) + Me._dataSource2 + StringTable.ReadPackedString(79)
@@ -302,7 +302,7 @@ Namespace Brarevia.NetData
                                           ByVal sSysDatabase As String, _
                                           ByVal sDatabasePassword As String, _
                                           ByVal bPersistSecurityInfo As Boolean) As String
-            Dim cBuilder As New ConnectionStringBuild(_driver.ProviderName, _driver.SupportsUnicode)
+            Dim cBuilder As New ConnectionStringBuild(_driver.DriverName, _driver.SupportsUnicode)
             With cBuilder
                 .CommandTimeout = Me._commandTimeoutSeconds
                 .ConnectionTimeout = Me._connectionTimeout

@@ -170,13 +170,13 @@ Public NotInheritable Class ConnectionStringBuild
         If (oDriver Is Nothing) Then
             Throw New System.Exception(StringTable.ReadPackedString(610))
         End If
-        If (oDriver.SystemDatabaseName.Length > 0) Then
+        If (oDriver.ConnectionStringBuilderClassName.Length > 0) Then
             ' If the created object is not a DbConnectionStringBuilder, CType throws
             ' InvalidCastException. If creation returns Nothing, the check below throws with the
             ' type name.
-            oConnectionBuildString = CType(oDriver(oDriver.TimeFormat).CreateInstance(oDriver.SystemDatabaseName), System.Data.Common.DbConnectionStringBuilder)
+            oConnectionBuildString = CType(oDriver(oDriver.ProviderName).CreateInstance(oDriver.ConnectionStringBuilderClassName), System.Data.Common.DbConnectionStringBuilder)
             If (oConnectionBuildString Is Nothing) Then
-                Throw New System.Exception(StringTable.ReadPackedString(689) & oDriver.SystemDatabaseName)
+                Throw New System.Exception(StringTable.ReadPackedString(689) & oDriver.ConnectionStringBuilderClassName)
             End If
             For index = 0 To listProperties.Count - 1
                 sValue = Me.ToText(listProperties(index))
@@ -205,10 +205,10 @@ Public NotInheritable Class ConnectionStringBuild
                     End Select
                 End If
             Next
-            ' The extra entry is added for every driver except the one whose TimeFormat equals the
+            ' The extra entry is added for every driver except the one whose ProviderName equals the
             ' compared value.
             If (bPersistSecurityInfo) Then
-                If (oDriver.TimeFormat <> StringTable.ReadPackedString(834)) Then
+                If (oDriver.ProviderName <> StringTable.ReadPackedString(834)) Then
                     oConnectionBuildString.Add(StringTable.ReadPackedString(847), StringTable.ReadPackedString(890))
                 End If
             End If
@@ -430,7 +430,7 @@ Public NotInheritable Class ConnectionStringBuild
                         sValue = iConnectionTimeout.ToString
                     End If
                 Case StringTable.ReadPackedString(1960)
-                    sValue = oDriver.TimeFormat
+                    sValue = oDriver.ProviderName
                 Case StringTable.ReadPackedString(1981)
                     sValue = sDataSource
                 Case StringTable.ReadPackedString(2006)
