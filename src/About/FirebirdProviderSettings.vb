@@ -729,7 +729,7 @@ Friend Class FirebirdProviderSettings
         Get
             ' Indexes the list with driverIndex as it stands, so SetConnectionOption must have
             ' succeeded first. With driverIndex at -1 the List indexer throws
-            ' ArgumentOutOfRangeException. ParameterChar, IsPooled, UniqueColumns, IndexColumns,
+            ' ArgumentOutOfRangeException. ParameterChar, IsPooled, UserAddQueries, UserDeleteQueries,
             ' ViewColumns, NullableText and ClientVersion all read this property, so the same
             ' precondition holds for each of them.
             Return drivers.Item(driverIndex).ProviderName()
@@ -1300,97 +1300,97 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property MultiLineCommentEnd() As String Implements IConnectionSettings.MultiLineCommentEnd
+    Public ReadOnly Property TableRenameQuery() As String Implements IConnectionSettings.TableRenameQuery
         Get
             Return String.Empty
         End Get
     End Property
 
-    Public ReadOnly Property NewLineText() As String Implements IConnectionSettings.NewLineText
+    Public ReadOnly Property TableRenameSequenceQuery() As String Implements IConnectionSettings.TableRenameSequenceQuery
         Get
             Return String.Empty
         End Get
     End Property
 
-    Public ReadOnly Property PlaceholderText() As String Implements IConnectionSettings.PlaceholderText
+    Public ReadOnly Property TablesListQuery() As String Implements IConnectionSettings.TablesListQuery
         Get
             Return "key_generator"
         End Get
     End Property
 
-    Public ReadOnly Property MultiLineCommentStart() As String Implements IConnectionSettings.MultiLineCommentStart
+    Public ReadOnly Property TablesCatalogColumn() As String Implements IConnectionSettings.TablesCatalogColumn
         Get
             Return "User="
         End Get
     End Property
 
-    Public ReadOnly Property CommentText() As String Implements IConnectionSettings.CommentText
+    Public ReadOnly Property TablesNameColumn() As String Implements IConnectionSettings.TablesNameColumn
         Get
             Return "Password="
         End Get
     End Property
 
-    Public ReadOnly Property TabText() As String Implements IConnectionSettings.TabText
+    Public ReadOnly Property TriggerCreateQuery() As String Implements IConnectionSettings.TriggerCreateQuery
         Get
             Return "DB2 database connection"
         End Get
     End Property
 
-    Public ReadOnly Property CommaText() As String Implements IConnectionSettings.CommaText
+    Public ReadOnly Property TriggerAfterText() As String Implements IConnectionSettings.TriggerAfterText
         Get
             Return "DB2 Database path"
         End Get
     End Property
 
-    Public ReadOnly Property SemicolonText() As String Implements IConnectionSettings.SemicolonText
+    Public ReadOnly Property TriggerBeforeText() As String Implements IConnectionSettings.TriggerBeforeText
         Get
             Return "path\database.ext"
         End Get
     End Property
 
-    Public ReadOnly Property ParenOpenText() As String Implements IConnectionSettings.ParenOpenText
+    Public ReadOnly Property TriggerEventSeparator() As String Implements IConnectionSettings.TriggerEventSeparator
         Get
             Return "DB2 database password"
         End Get
     End Property
 
-    Public ReadOnly Property DotText() As String Implements IConnectionSettings.DotText
+    Public ReadOnly Property TriggerInsteadOfText() As String Implements IConnectionSettings.TriggerInsteadOfText
         Get
             Return String.Empty
         End Get
     End Property
 
-    Public ReadOnly Property SpaceText() As String Implements IConnectionSettings.SpaceText
+    Public ReadOnly Property TriggerProcedureText() As String Implements IConnectionSettings.TriggerProcedureText
         Get
             Return "DB2 server"
         End Get
     End Property
 
-    Public ReadOnly Property ParenCloseText() As String Implements IConnectionSettings.ParenCloseText
+    Public ReadOnly Property TriggerDeleteQuery() As String Implements IConnectionSettings.TriggerDeleteQuery
         Get
             Return "Extended dynamic information"
         End Get
     End Property
 
-    Public ReadOnly Property StarText() As String Implements IConnectionSettings.StarText
+    Public ReadOnly Property TriggersListQuery() As String Implements IConnectionSettings.TriggersListQuery
         Get
             Return "Index=;OmitIDNTYPEMaps=;"
         End Get
     End Property
 
-    Public ReadOnly Property MinusText() As String Implements IConnectionSettings.MinusText
+    Public ReadOnly Property TriggersCatalogColumn() As String Implements IConnectionSettings.TriggersCatalogColumn
         Get
             Return String.Empty
         End Get
     End Property
 
-    Public ReadOnly Property EqualsText() As String Implements IConnectionSettings.EqualsText
+    Public ReadOnly Property TriggersTableColumn() As String Implements IConnectionSettings.TriggersTableColumn
         Get
             Return "Password="
         End Get
     End Property
 
-    Public ReadOnly Property PlusText() As String Implements IConnectionSettings.PlusText
+    Public ReadOnly Property TriggersNameColumn() As String Implements IConnectionSettings.TriggersNameColumn
         Get
             Return " IN ("
         End Get
@@ -1412,19 +1412,19 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property SequenceStart() As String Implements IConnectionSettings.SequenceStart
+    Public ReadOnly Property DefaultUserPassword() As String Implements IConnectionSettings.DefaultUserPassword
         Get
             Return String.Empty
         End Get
     End Property
 
-    Public ReadOnly Property PrimaryKeyColumns() As String() Implements IConnectionSettings.PrimaryKeyColumns
+    Public ReadOnly Property UserAddToGroupQueries() As String() Implements IConnectionSettings.UserAddToGroupQueries
         Get
             Return New String() {"SUBSTRING"}
         End Get
     End Property
 
-    Public ReadOnly Property UniqueColumns() As String() Implements IConnectionSettings.UniqueColumns
+    Public ReadOnly Property UserAddQueries() As String() Implements IConnectionSettings.UserAddQueries
         Get
             ' Returns an empty array, not Nothing, for providers other than "OleDb". Callers can
             ' therefore iterate the result without a null check.
@@ -1435,15 +1435,15 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property ForeignKeyColumns() As String() Implements IConnectionSettings.ForeignKeyColumns
+    Public ReadOnly Property UserDeleteFromGroupQueries() As String() Implements IConnectionSettings.UserDeleteFromGroupQueries
         Get
             Return New String() {"Chr"}
         End Get
     End Property
 
-    Public ReadOnly Property IndexColumns() As String() Implements IConnectionSettings.IndexColumns
+    Public ReadOnly Property UserDeleteQueries() As String() Implements IConnectionSettings.UserDeleteQueries
         Get
-            ' Like UniqueColumns, this returns an empty array for providers other than "OleDb".
+            ' Like UserAddQueries, this returns an empty array for providers other than "OleDb".
             Select Case ProviderName()
                 Case "OleDb" : Return New String() {"Format"}
                 Case Else : Return New String() {}
@@ -1453,7 +1453,7 @@ Friend Class FirebirdProviderSettings
 
     Public ReadOnly Property ViewColumns() As String() Implements IConnectionSettings.ViewColumns
         Get
-            ' Like UniqueColumns, this returns an empty array for providers other than "OleDb".
+            ' Like UserAddQueries, this returns an empty array for providers other than "OleDb".
             Select Case ProviderName()
                 Case "OleDb" : Return New String() {"CreateDir"}
                 Case Else : Return New String() {}
@@ -1567,7 +1567,7 @@ Friend Class FirebirdProviderSettings
     ''' Produces exactly the same text as FormattedValue for the same arguments. Change both
     ''' together if either template changes.
     ''' </summary>
-    Public ReadOnly Property FormattedName(ByVal procedureName As String, ByVal databasePath As String) As String Implements IConnectionSettings.FormattedName
+    Public ReadOnly Property TableExistQuery(ByVal procedureName As String, ByVal databasePath As String) As String Implements IConnectionSettings.TableExistQuery
         Get
 
             Dim query As String = "SELECT * FROM SQLPROC('SELECT * FROM SHOW PROCEDURES " & procedureName.ToUpper()

@@ -202,46 +202,46 @@ Namespace About
   ReadOnly Property LogKeywords As String()
   ReadOnly Property LogFilters As String()
   ''' <summary>
-  ''' Takes value text and a type name and returns text; the type name format is not fixed by this
-  ''' contract.
+  ''' Takes a procedure name and a database path and returns text; the path format is not fixed by
+  ''' this contract.
   ''' </summary>
-  ReadOnly Property FormattedValue(ByVal valueText As String, ByVal typeName As String) As String
+  ReadOnly Property FormattedValue(ByVal procedureName As String, ByVal databasePath As String) As String
   ReadOnly Property RowLimitText As String
   ReadOnly Property RowOffsetText As String
   ReadOnly Property AllowedValues As String()
   ReadOnly Property DefaultValues As String()
-  ReadOnly Property PlaceholderText As String
-  ReadOnly Property CommentText As String
-  ReadOnly Property MultiLineCommentStart As String
-  ReadOnly Property MultiLineCommentEnd As String
-  ReadOnly Property NewLineText As String
-  ReadOnly Property TabText As String
-  ReadOnly Property SemicolonText As String
-  ReadOnly Property CommaText As String
-  ReadOnly Property DotText As String
-  ReadOnly Property SpaceText As String
-  ReadOnly Property ParenOpenText As String
-  ReadOnly Property ParenCloseText As String
-  ReadOnly Property StarText As String
-  ReadOnly Property EqualsText As String
-  ReadOnly Property PlusText As String
-  ReadOnly Property MinusText As String
+  ReadOnly Property TablesListQuery As String
+  ReadOnly Property TablesNameColumn As String
+  ReadOnly Property TablesCatalogColumn As String
+  ReadOnly Property TableRenameQuery As String
+  ReadOnly Property TableRenameSequenceQuery As String
+  ReadOnly Property TriggerCreateQuery As String
+  ReadOnly Property TriggerBeforeText As String
+  ReadOnly Property TriggerAfterText As String
+  ReadOnly Property TriggerInsteadOfText As String
+  ReadOnly Property TriggerProcedureText As String
+  ReadOnly Property TriggerEventSeparator As String
+  ReadOnly Property TriggerDeleteQuery As String
+  ReadOnly Property TriggersListQuery As String
+  ReadOnly Property TriggersTableColumn As String
+  ReadOnly Property TriggersNameColumn As String
+  ReadOnly Property TriggersCatalogColumn As String
   ReadOnly Property SlashText As String
   ReadOnly Property PercentText As String
   ReadOnly Property AmpersandText As String
   ''' <summary>
-  ''' Counterpart of FormattedValue for names, taking the name and a type name.
+  ''' Counterpart of FormattedValue for TableExist, taking the table name and the owner name.
   ''' </summary>
-  ReadOnly Property FormattedName(ByVal name As String, ByVal typeName As String) As String
+  ReadOnly Property TableExistQuery(ByVal tableName As String, ByVal ownerName As String) As String
   ReadOnly Property QueryPrefix As String
   ReadOnly Property QuerySuffix As String
   ReadOnly Property ValueSeparator As String
   ReadOnly Property KeyValueSeparator As String
-  ReadOnly Property PrimaryKeyColumns As String()
-  ReadOnly Property UniqueColumns As String()
-  ReadOnly Property SequenceStart As String
-  ReadOnly Property ForeignKeyColumns As String()
-  ReadOnly Property IndexColumns As String()
+  ReadOnly Property UserAddToGroupQueries As String()
+  ReadOnly Property UserAddQueries As String()
+  ReadOnly Property DefaultUserPassword As String
+  ReadOnly Property UserDeleteFromGroupQueries As String()
+  ReadOnly Property UserDeleteQueries As String()
   ReadOnly Property ViewColumns As String()
   ReadOnly Property DefaultCharacter As String
   ReadOnly Property CaseSensitiveText As String

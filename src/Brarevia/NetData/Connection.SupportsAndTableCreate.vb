@@ -48,13 +48,13 @@ Partial Public NotInheritable Class Connection : Implements IDisposable
 			Case SupportsEnum.DatabasesList : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite OrElse _driver.RollbackText.Length > 0
 			Case SupportsEnum.ForeignKeys : Return _driver.ShowTablesText.Length > 0
 			Case SupportsEnum.Groups : Return _driver.DropTriggerText.Length > 0 OrElse _driver.ProviderType = ProviderTypeEnum.Access
-			Case SupportsEnum.GroupUsers : Return _driver.PrimaryKeyColumns.Length > 0 OrElse _driver.ProviderType = ProviderTypeEnum.Access
+			Case SupportsEnum.GroupUsers : Return _driver.UserAddToGroupQueries.Length > 0 OrElse _driver.ProviderType = ProviderTypeEnum.Access
 			Case SupportsEnum.OpenMode : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite
 			Case SupportsEnum.OSAuthentication : Return _driver.SupportsOSAuthentication
 			Case SupportsEnum.Procedures : Return _driver.WarningPrefix.Length > 0
 			Case SupportsEnum.Schemas : Return _driver.IsConnected
-			Case SupportsEnum.Triggers : Return _driver.TabText.Length > 0
-			Case SupportsEnum.Users : Return _driver.UniqueColumns.Length > 0 OrElse _driver.ProviderType = ProviderTypeEnum.Access
+			Case SupportsEnum.Triggers : Return _driver.TriggerCreateQuery.Length > 0
+			Case SupportsEnum.Users : Return _driver.UserAddQueries.Length > 0 OrElse _driver.ProviderType = ProviderTypeEnum.Access
 			' A Nothing or empty column list counts as unsupported.
 			Case SupportsEnum.UserPasswordChange : Dim asColumns() As String = _driver.ViewColumns : Return Not (IsNothing(asColumns) OrElse asColumns.Length = 0)
 			Case SupportsEnum.Views : Return _driver.SlashText.Length > 0

@@ -98,10 +98,10 @@ Partial Public NotInheritable Class Connection
             Dim psh As New Specialized.ListDictionary
             psh.Add("OWNER NAME", sTableName)
             psh.Add("ESCAPE OWNER NAME", sOwnerLike)
-            sNomeTabella = ApplyParameters(_driver.CommentText, psh)
-            sCommand = ApplyOptionalParameters(_driver.MultiLineCommentStart, psh)
+            sNomeTabella = ApplyParameters(_driver.TablesNameColumn, psh)
+            sCommand = ApplyOptionalParameters(_driver.TablesCatalogColumn, psh)
             'Prendo il nome della Tabella
-            sDatabaseName = _driver.FormattedName(TableName, sOwnerLike)
+            sDatabaseName = _driver.TableExistQuery(TableName, sOwnerLike)
 
             ' A leading "%" selects a schema-rowset lookup. The rest must hold at least two
             ' ';'-separated parts: the schema to open, then its restrictions with placeholders

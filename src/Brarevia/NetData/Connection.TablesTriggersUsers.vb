@@ -16,8 +16,8 @@ Partial Public NotInheritable Class Connection
 		If (Me.TableExist(OldTableName) = False) Then
 			Throw New Exception(StringTable.ReadPackedString(95974) & OldTableName & StringTable.ReadPackedString(1562))
 		End If
-		If (Me._driver.MultiLineCommentEnd.Length > 0) Then
-			Dim lSentenciaSQL As String = Me._driver.NewLineText
+		If (Me._driver.TableRenameQuery.Length > 0) Then
+			Dim lSentenciaSQL As String = Me._driver.TableRenameSequenceQuery
 			If (lSentenciaSQL.Length > 0) Then
 				If (Me._driver.ProcedureParameter.Length > 0) Then
 					Dim lFields As Fields = Me.TableFieldsList(OldTableName, True, True)
@@ -35,7 +35,7 @@ Partial Public NotInheritable Class Connection
 								lDiccionario.Add(StringTable.ReadPackedString(95945), NewTableName)
 								lDiccionario.Add(StringTable.ReadPackedString(96152), Me.FormatSQL(OldTableName, False) & StringTable.ReadPackedString(81420) & Me.FormatSQL(lField.Name & StringTable.ReadPackedString(96187), False))
 								lDiccionario.Add(StringTable.ReadPackedString(96196), Me.FormatSQL(NewTableName, False) & StringTable.ReadPackedString(81420) & Me.FormatSQL(lField.Name & StringTable.ReadPackedString(96187), False))
-								lSentenciaSQL = Me.ApplyParameterValues(Me._driver.NewLineText, lDiccionario)
+								lSentenciaSQL = Me.ApplyParameterValues(Me._driver.TableRenameSequenceQuery, lDiccionario)
 								If (Me.ExecuteSqlCommand(lSentenciaSQL, True) = False) Then
 									Return False
 								End If
@@ -45,7 +45,7 @@ Partial Public NotInheritable Class Connection
 				End If
 			End If
 			' --- Renombramos
-			lSentenciaSQL = Me.ApplyParameterList(Me._driver.MultiLineCommentEnd, lDiccionario)
+			lSentenciaSQL = Me.ApplyParameterList(Me._driver.TableRenameQuery, lDiccionario)
 			If (Me.ExecuteSqlCommand(lSentenciaSQL, True) = True) Then
 				Return True
 			End If
@@ -113,12 +113,12 @@ Partial Public NotInheritable Class Connection
             Dim lDicionario = New ListDictionary()
             lDicionario.Add(StringTable.ReadPackedString(84272), MySchema)
             lDicionario.Add(StringTable.ReadPackedString(87820), MyTableName)
-            MySchemaCode = Me.ApplyParameters(Me._driver.CommentText, lDicionario)
-            myFilter = Me.ApplyOptionalParameters(Me._driver.MultiLineCommentStart, lDicionario)
+            MySchemaCode = Me.ApplyParameters(Me._driver.TablesNameColumn, lDicionario)
+            myFilter = Me.ApplyOptionalParameters(Me._driver.TablesCatalogColumn, lDicionario)
             If Me.ProviderType = ProviderTypeEnum.SQLite Then
                 Excludes = New String() {StringTable.ReadPackedString(96322)}
             End If
-            lCodigoSentencaSQL = Me._driver.PlaceholderText
+            lCodigoSentencaSQL = Me._driver.TablesListQuery
             If (lCodigoSentencaSQL.StartsWith(StringTable.ReadPackedString(83876))) Then
                 Dim lCodigoTabla As String() = Split(lCodigoSentencaSQL.Substring(1), StringTable.ReadPackedString(86124))
                 Dim lParameters As Object() = New Object(-1) {}
@@ -156,18 +156,18 @@ Partial Public NotInheritable Class Connection
         lDiccionario.Add(StringTable.ReadPackedString(84212), TableName)
         lDiccionario.Add(StringTable.ReadPackedString(96434), TriggerName)
         lDiccionario.Add(StringTable.ReadPackedString(96461), TriggerProc)
-        lSentenciaSQL = Me.ApplyParameterList(Me._driver.TabText, lDiccionario)
+        lSentenciaSQL = Me.ApplyParameterList(Me._driver.TriggerCreateQuery, lDiccionario)
         Select Case TriggerAction
             Case TriggerActionEnum.Before
-                lSentenciaSQL &= StringTable.ReadPackedString(87661) & Me._driver.SemicolonText & StringTable.ReadPackedString(87661)
+                lSentenciaSQL &= StringTable.ReadPackedString(87661) & Me._driver.TriggerBeforeText & StringTable.ReadPackedString(87661)
             Case TriggerActionEnum.After
-                lSentenciaSQL &= StringTable.ReadPackedString(87661) & Me._driver.CommaText & StringTable.ReadPackedString(87661)
+                lSentenciaSQL &= StringTable.ReadPackedString(87661) & Me._driver.TriggerAfterText & StringTable.ReadPackedString(87661)
             Case TriggerActionEnum.InsteadOf
-                lSentenciaSQL &= StringTable.ReadPackedString(87661) & Me._driver.DotText & StringTable.ReadPackedString(87661)
+                lSentenciaSQL &= StringTable.ReadPackedString(87661) & Me._driver.TriggerInsteadOfText & StringTable.ReadPackedString(87661)
             Case Else
                 lSentenciaSQL &= StringTable.ReadPackedString(87661)
         End Select
-        Dim lOnTrigger As String = Me._driver.ParenOpenText
+        Dim lOnTrigger As String = Me._driver.TriggerEventSeparator
         Dim lComas As String = String.Empty
         If (InsertEvent = True) Then
             If (lComas.Length = 0) Then
@@ -190,7 +190,7 @@ Partial Public NotInheritable Class Connection
                 lComas &= StringTable.ReadPackedString(87661) & lOnTrigger & StringTable.ReadPackedString(96557)
             End If
         End If
-        lSentenciaSQL &= lComas & StringTable.ReadPackedString(87661) & Me.ApplyParameterList(Me._driver.SpaceText, lDiccionario, True)
+        lSentenciaSQL &= lComas & StringTable.ReadPackedString(87661) & Me.ApplyParameterList(Me._driver.TriggerProcedureText, lDiccionario, True)
         Return Me.ExecuteSqlCommand(lSentenciaSQL, True)
     End Function
 #End Region
@@ -203,7 +203,7 @@ Partial Public NotInheritable Class Connection
         Dim lDiccionario As New ListDictionary
         lDiccionario.Add(StringTable.ReadPackedString(84212), TableName)
         lDiccionario.Add(StringTable.ReadPackedString(96434), TriggerName)
-        Dim lSentenciaSQL = Me.ApplyParameterList(Me._driver.ParenCloseText, lDiccionario)
+        Dim lSentenciaSQL = Me.ApplyParameterList(Me._driver.TriggerDeleteQuery, lDiccionario)
         Return Me.ExecuteSqlCommand(lSentenciaSQL, True)
     End Function
 #End Region
@@ -226,16 +226,16 @@ Partial Public NotInheritable Class Connection
         Dim MyTable_Column As String = String.Empty
         Dim lSentencia As String = String.Empty
         Try
-            lSentencia = Me._driver.StarText
+            lSentencia = Me._driver.TriggersListQuery
             If (lSentencia.Length > 0) Then
                 Me.ParseThreePartName(TableName, MySchema, MyCatalog, lTableName)
                 Dim lDiccionario = New ListDictionary()
                 lDiccionario.Add(StringTable.ReadPackedString(84272), MySchema)
                 lDiccionario.Add(StringTable.ReadPackedString(84212), lTableName)
                 lDiccionario.Add(StringTable.ReadPackedString(87820), MyCatalog)
-                MyTable_Catalog = Me._driver.PlusText
-                MyTable_Trigger = Me._driver.EqualsText
-                MyTable_Column = Me._driver.MinusText
+                MyTable_Catalog = Me._driver.TriggersNameColumn
+                MyTable_Trigger = Me._driver.TriggersTableColumn
+                MyTable_Column = Me._driver.TriggersCatalogColumn
                 If (lSentencia.StartsWith(StringTable.ReadPackedString(83876))) Then
                     Dim lCodigoTabla As String() = Split(lSentencia.Substring(1), StringTable.ReadPackedString(86124))
                     Dim lParameters As Object() = New Object(-1) {}
@@ -285,7 +285,7 @@ Partial Public NotInheritable Class Connection
         End If
         Dim lUserPasword As String = sUserPassword
         If (lUserPasword.Length = 0) Then
-            lUserPasword = Me._driver.SequenceStart
+            lUserPasword = Me._driver.DefaultUserPassword
         End If
         Dim lPBinaryString As String = Me.BuildDriverConnectionString(Me._dataSource, Me._userId, Me._databasePassword, False)
         Dim lDiccionario As ListDictionary = New ListDictionary
@@ -302,9 +302,9 @@ Partial Public NotInheritable Class Connection
         Dim Result As String = String.Empty
         Dim sCodiSQL As String()
         If (sGroupName.Length > 0) Then
-            sCodiSQL = Me._driver.PrimaryKeyColumns
+            sCodiSQL = Me._driver.UserAddToGroupQueries
         Else
-            sCodiSQL = Me._driver.UniqueColumns
+            sCodiSQL = Me._driver.UserAddQueries
         End If
         For MyIndex = 0 To sCodiSQL.Length - 1
             Result = Me.ApplyParameters2(sCodiSQL(MyIndex), lDiccionario)
@@ -371,9 +371,9 @@ Partial Public NotInheritable Class Connection
 		Dim Result As String = String.Empty
 		Dim sCodiSQL As String()
 		If (sGroupName.Length > 0) Then
-			sCodiSQL = Me._driver.ForeignKeyColumns
+			sCodiSQL = Me._driver.UserDeleteFromGroupQueries
 		Else
-			sCodiSQL = Me._driver.IndexColumns
+			sCodiSQL = Me._driver.UserDeleteQueries
 		End If
 		For MyIndex = 0 To sCodiSQL.Length - 1
 			Result = Me.ApplyParameters2(sCodiSQL(MyIndex), lDiccionario)
