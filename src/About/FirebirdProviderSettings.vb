@@ -730,7 +730,7 @@ Friend Class FirebirdProviderSettings
             ' Indexes the list with driverIndex as it stands, so SetConnectionOption must have
             ' succeeded first. With driverIndex at -1 the List indexer throws
             ' ArgumentOutOfRangeException. ParameterChar, IsPooled, UserAddQueries, UserDeleteQueries,
-            ' ViewColumns, NullableText and ClientVersion all read this property, so the same
+            ' UserPasswordChangeQueries, UsersListQuery and ClientVersion all read this property, so the same
             ' precondition holds for each of them.
             Return drivers.Item(driverIndex).ProviderName()
         End Get
@@ -1451,7 +1451,7 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property ViewColumns() As String() Implements IConnectionSettings.ViewColumns
+    Public ReadOnly Property UserPasswordChangeQueries() As String() Implements IConnectionSettings.UserPasswordChangeQueries
         Get
             ' Like UserAddQueries, this returns an empty array for providers other than "OleDb".
             Select Case ProviderName()
@@ -1461,37 +1461,37 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property DefaultCharacter() As String Implements IConnectionSettings.DefaultCharacter
+    Public ReadOnly Property UserPasswordChangeDefault() As String Implements IConnectionSettings.UserPasswordChangeDefault
         Get
             Return String.Empty
         End Get
     End Property
 
-    Public ReadOnly Property UniqueText() As String Implements IConnectionSettings.UniqueText
+    Public ReadOnly Property UsersListExcludes() As String Implements IConnectionSettings.UsersListExcludes
         Get
             Return String.Empty
         End Get
     End Property
 
-    Public ReadOnly Property CaseSensitiveText() As String Implements IConnectionSettings.CaseSensitiveText
+    Public ReadOnly Property GroupUsersListQuery() As String Implements IConnectionSettings.GroupUsersListQuery
         Get
             Return "DB2 directory path"
         End Get
     End Property
 
-    Public ReadOnly Property AutoIncrementText() As String Implements IConnectionSettings.AutoIncrementText
+    Public ReadOnly Property GroupUsersGroupColumn() As String Implements IConnectionSettings.GroupUsersGroupColumn
         Get
             Return "ReadOnly=SI;"
         End Get
     End Property
 
-    Public ReadOnly Property IdentityText() As String Implements IConnectionSettings.IdentityText
+    Public ReadOnly Property GroupUsersUserColumn() As String Implements IConnectionSettings.GroupUsersUserColumn
         Get
             Return "JAVA"
         End Get
     End Property
 
-    Public ReadOnly Property NullableText() As String Implements IConnectionSettings.NullableText
+    Public ReadOnly Property UsersListQuery() As String Implements IConnectionSettings.UsersListQuery
         Get
 
             ' The empty result for providers other than "OleDb" means no fragment should be added
@@ -1504,7 +1504,7 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property NotNullText() As String Implements IConnectionSettings.NotNullText
+    Public ReadOnly Property UsersListUserColumn() As String Implements IConnectionSettings.UsersListUserColumn
         Get
             Return String.Empty
         End Get
@@ -1513,7 +1513,7 @@ Friend Class FirebirdProviderSettings
     Public ReadOnly Property ClientVersion() As String Implements IConnectionSettings.ClientVersion
         Get
 
-            ' Same provider test as NullableText. Other providers get an empty string so no
+            ' Same provider test as UsersListQuery. Other providers get an empty string so no
             ' fragment is added.
             Select Case ProviderName()
                 Case "OleDb" : Return "JET OLEDB:Authentication="
@@ -1537,27 +1537,27 @@ Friend Class FirebirdProviderSettings
         End Set
     End Property
 
-    Public ReadOnly Property SlashText() As String Implements IConnectionSettings.SlashText
+    Public ReadOnly Property ViewCreateQuery() As String Implements IConnectionSettings.ViewCreateQuery
         Get
             ' The four-quote literal is a single double-quote character.
             Return """"
         End Get
     End Property
 
-    Public ReadOnly Property PercentText() As String Implements IConnectionSettings.PercentText
+    Public ReadOnly Property ViewCreateParameters() As String Implements IConnectionSettings.ViewCreateParameters
         Get
-            ' Also a single double-quote character, the same value as SlashText.
+            ' Also a single double-quote character, the same value as ViewCreateQuery.
             Return """"
         End Get
     End Property
 
-    Public ReadOnly Property AmpersandText() As String Implements IConnectionSettings.AmpersandText
+    Public ReadOnly Property ViewCreateBody() As String Implements IConnectionSettings.ViewCreateBody
         Get
             Return " IS NULL"
         End Get
     End Property
 
-    Public ReadOnly Property QueryPrefix() As String Implements IConnectionSettings.QueryPrefix
+    Public ReadOnly Property ViewDeleteQuery() As String Implements IConnectionSettings.ViewDeleteQuery
         Get
             Return "Firebird database connection"
         End Get
@@ -1584,19 +1584,19 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property QuerySuffix() As String Implements IConnectionSettings.QuerySuffix
+    Public ReadOnly Property ViewsListQuery() As String Implements IConnectionSettings.ViewsListQuery
         Get
             Return "AUTOINC NOT NULL,UNIQUE ("
         End Get
     End Property
 
-    Public ReadOnly Property KeyValueSeparator() As String Implements IConnectionSettings.KeyValueSeparator
+    Public ReadOnly Property ViewsCatalogColumn() As String Implements IConnectionSettings.ViewsCatalogColumn
         Get
             Return "User="
         End Get
     End Property
 
-    Public ReadOnly Property ValueSeparator() As String Implements IConnectionSettings.ValueSeparator
+    Public ReadOnly Property ViewsNameColumn() As String Implements IConnectionSettings.ViewsNameColumn
         Get
             Return "User Profile="
         End Get

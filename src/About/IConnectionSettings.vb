@@ -226,30 +226,30 @@ Namespace About
   ReadOnly Property TriggersTableColumn As String
   ReadOnly Property TriggersNameColumn As String
   ReadOnly Property TriggersCatalogColumn As String
-  ReadOnly Property SlashText As String
-  ReadOnly Property PercentText As String
-  ReadOnly Property AmpersandText As String
+  ReadOnly Property ViewCreateQuery As String
+  ReadOnly Property ViewCreateParameters As String
+  ReadOnly Property ViewCreateBody As String
   ''' <summary>
   ''' Counterpart of FormattedValue for TableExist, taking the table name and the owner name.
   ''' </summary>
   ReadOnly Property TableExistQuery(ByVal tableName As String, ByVal ownerName As String) As String
-  ReadOnly Property QueryPrefix As String
-  ReadOnly Property QuerySuffix As String
-  ReadOnly Property ValueSeparator As String
-  ReadOnly Property KeyValueSeparator As String
+  ReadOnly Property ViewDeleteQuery As String
+  ReadOnly Property ViewsListQuery As String
+  ReadOnly Property ViewsNameColumn As String
+  ReadOnly Property ViewsCatalogColumn As String
   ReadOnly Property UserAddToGroupQueries As String()
   ReadOnly Property UserAddQueries As String()
   ReadOnly Property DefaultUserPassword As String
   ReadOnly Property UserDeleteFromGroupQueries As String()
   ReadOnly Property UserDeleteQueries As String()
-  ReadOnly Property ViewColumns As String()
-  ReadOnly Property DefaultCharacter As String
-  ReadOnly Property CaseSensitiveText As String
-  ReadOnly Property AutoIncrementText As String
-  ReadOnly Property IdentityText As String
-  ReadOnly Property NullableText As String
-  ReadOnly Property NotNullText As String
-  ReadOnly Property UniqueText As String
+  ReadOnly Property UserPasswordChangeQueries As String()
+  ReadOnly Property UserPasswordChangeDefault As String
+  ReadOnly Property GroupUsersListQuery As String
+  ReadOnly Property GroupUsersGroupColumn As String
+  ReadOnly Property GroupUsersUserColumn As String
+  ReadOnly Property UsersListQuery As String
+  ReadOnly Property UsersListUserColumn As String
+  ReadOnly Property UsersListExcludes As String
   ''' <summary>
   ''' Read-only collection, so callers can enumerate the drivers but not add or remove them through
   ''' this property.

@@ -56,8 +56,8 @@ Partial Public NotInheritable Class Connection : Implements IDisposable
 			Case SupportsEnum.Triggers : Return _driver.TriggerCreateQuery.Length > 0
 			Case SupportsEnum.Users : Return _driver.UserAddQueries.Length > 0 OrElse _driver.ProviderType = ProviderTypeEnum.Access
 			' A Nothing or empty column list counts as unsupported.
-			Case SupportsEnum.UserPasswordChange : Dim asColumns() As String = _driver.ViewColumns : Return Not (IsNothing(asColumns) OrElse asColumns.Length = 0)
-			Case SupportsEnum.Views : Return _driver.SlashText.Length > 0
+			Case SupportsEnum.UserPasswordChange : Dim asColumns() As String = _driver.UserPasswordChangeQueries : Return Not (IsNothing(asColumns) OrElse asColumns.Length = 0)
+			Case SupportsEnum.Views : Return _driver.ViewCreateQuery.Length > 0
 			' Any option not listed reports False.
 			Case Else : Return False
 		End Select

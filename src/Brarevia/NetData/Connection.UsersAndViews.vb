@@ -30,13 +30,13 @@ Partial Public NotInheritable Class Connection
         ' An empty password is replaced by the driver's default character, so the templates never
         ' get an empty value for this placeholder.
         If NewUPassword.Length = 0 Then
-            newPassword = _driver.DefaultCharacter
+            newPassword = _driver.UserPasswordChangeDefault
         Else
             newPassword = NewUPassword
         End If
         Dim oldPassword As String = String.Empty
         If OldUPassword.Length = 0 Then
-            oldPassword = _driver.DefaultCharacter
+            oldPassword = _driver.UserPasswordChangeDefault
         Else
             oldPassword = OldUPassword
         End If
@@ -53,7 +53,7 @@ Partial Public NotInheritable Class Connection
         parameters.Add(StringTable.ReadPackedString(87093), _databasePassword)
         parameters.Add(StringTable.ReadPackedString(84235), connectionString)
         Dim sql As String = String.Empty
-        Dim statements As String() = _driver.ViewColumns
+        Dim statements As String() = _driver.UserPasswordChangeQueries
         ' Statements run one by one and are not undone. If a later one fails, the earlier ones
         ' stay applied and the method returns False.
         For index As Integer = 0 To statements.Length - 1
@@ -132,7 +132,7 @@ Partial Public NotInheritable Class Connection
                 End If
             End If
             ' The exclusion patterns come from one driver string, split on a separator.
-            excluded = Split(_driver.UniqueText, StringTable.ReadPackedString(2381))
+            excluded = Split(_driver.UsersListExcludes, StringTable.ReadPackedString(2381))
             ' Access reads users and groups through the ADOX catalog, not through SQL.
             If ProviderType = ProviderTypeEnum.Access Then
                 catalog = New ADOX.Catalog()
@@ -201,13 +201,13 @@ Partial Public NotInheritable Class Connection
             parameters.Add(StringTable.ReadPackedString(87093), _databasePassword)
             parameters.Add(StringTable.ReadPackedString(84235), connectionString)
             If sGroupName.Length > 0 Then
-                sql = ApplyParameters2(_driver.CaseSensitiveText, parameters)
-                groupColumn = _driver.AutoIncrementText
-                userColumn = _driver.IdentityText
+                sql = ApplyParameters2(_driver.GroupUsersListQuery, parameters)
+                groupColumn = _driver.GroupUsersGroupColumn
+                userColumn = _driver.GroupUsersUserColumn
             Else
-                sql = ApplyParameters2(_driver.NullableText, parameters)
+                sql = ApplyParameters2(_driver.UsersListQuery, parameters)
                 groupColumn = String.Empty
-                userColumn = _driver.NotNullText
+                userColumn = _driver.UsersListUserColumn
             End If
             ' A marked template is compiled and run, and it must return a string array, or the
             ' cast throws. Its names skip the exclusion and duplicate filtering below but are
@@ -300,8 +300,8 @@ Partial Public NotInheritable Class Connection
         Dim parameters As New ListDictionary()
         parameters.Add(StringTable.ReadPackedString(98027), ViewName)
         parameters.Add(StringTable.ReadPackedString(25576), ViewParameters)
-        Dim sql As String = ApplyParameterList(_driver.SlashText, parameters)
-        Dim parameterText As String = ApplyParameters(_driver.PercentText, parameters)
+        Dim sql As String = ApplyParameterList(_driver.ViewCreateQuery, parameters)
+        Dim parameterText As String = ApplyParameters(_driver.ViewCreateParameters, parameters)
         If parameterText.Length > 0 Then
             ' Parameter text that neither starts with the opening marker nor ends with the closing
             ' one is wrapped in them. If either marker is already there, the text is appended as
@@ -321,7 +321,7 @@ Partial Public NotInheritable Class Connection
         ' The body is added only after the header and parameter templates are applied, so those
         ' templates never get the body text.
         parameters.Add(StringTable.ReadPackedString(45153), viewText)
-        sql = sql & StringTable.ReadPackedString(87661) & ApplyParameters(_driver.AmpersandText, parameters)
+        sql = sql & StringTable.ReadPackedString(87661) & ApplyParameters(_driver.ViewCreateBody, parameters)
         Return ExecuteSqlCommand(sql, True)
     End Function
 
@@ -331,7 +331,7 @@ Partial Public NotInheritable Class Connection
         End If
         Dim parameters As New ListDictionary()
         parameters.Add(StringTable.ReadPackedString(98027), ViewName)
-        Dim sql As String = ApplyParameterList(_driver.QueryPrefix, parameters)
+        Dim sql As String = ApplyParameterList(_driver.ViewDeleteQuery, parameters)
         Return ExecuteSqlCommand(sql, True)
     End Function
 
@@ -354,15 +354,15 @@ Partial Public NotInheritable Class Connection
         Dim query As String = String.Empty
         result = False
         Try
-            query = _driver.QuerySuffix
+            query = _driver.ViewsListQuery
             ' An empty query template means the driver cannot list views, and the method throws.
             If query.Length > 0 Then
                 ParseTwoPartName(SchemaName, qualifier, owner)
                 Dim parameters As New ListDictionary()
                 parameters.Add(StringTable.ReadPackedString(84272), qualifier)
                 parameters.Add(StringTable.ReadPackedString(87820), owner)
-                columnName = ApplyParameters(_driver.ValueSeparator, parameters)
-                filterText = ApplyOptionalParameters(_driver.KeyValueSeparator, parameters)
+                columnName = ApplyParameters(_driver.ViewsNameColumn, parameters)
+                filterText = ApplyOptionalParameters(_driver.ViewsCatalogColumn, parameters)
                 ' A marked template names a schema collection and a restriction record, split by a
                 ' separator. The separator must be there, or reading parts(1) throws.
                 If query.StartsWith(StringTable.ReadPackedString(83876)) Then
@@ -418,14 +418,14 @@ Partial Public NotInheritable Class Connection
         Dim query As String = String.Empty
         result = names
         Try
-            query = _driver.QuerySuffix
+            query = _driver.ViewsListQuery
             If query.Length > 0 Then
                 ParseTwoPartName(SchemaName, qualifier, owner)
                 Dim parameters As New ListDictionary()
                 parameters.Add(StringTable.ReadPackedString(84272), qualifier)
                 parameters.Add(StringTable.ReadPackedString(87820), owner)
-                columnName = ApplyParameters(_driver.ValueSeparator, parameters)
-                filterText = ApplyOptionalParameters(_driver.KeyValueSeparator, parameters)
+                columnName = ApplyParameters(_driver.ViewsNameColumn, parameters)
+                filterText = ApplyOptionalParameters(_driver.ViewsCatalogColumn, parameters)
                 If query.StartsWith(StringTable.ReadPackedString(83876)) Then
                     Dim parts As String() = Split(query.Substring(1), StringTable.ReadPackedString(86124))
                     Dim restrictions As Object() = New Object() {}
