@@ -862,97 +862,97 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property DeleteRule() As String Implements IConnectionSettings.DeleteRule
+    Public ReadOnly Property SqlAbs() As String Implements IConnectionSettings.SqlAbs
         Get
             Return "ABS($exp0)"
         End Get
     End Property
 
-    Public ReadOnly Property ReferencedColumn() As String Implements IConnectionSettings.ReferencedColumn
+    Public ReadOnly Property SqlCastOther() As String Implements IConnectionSettings.SqlCastOther
         Get
             Return "CAST($exp0 AS BLOB)"
         End Get
     End Property
 
-    Public ReadOnly Property CatalogName() As String Implements IConnectionSettings.CatalogName
+    Public ReadOnly Property SqlCastBoolean() As String Implements IConnectionSettings.SqlCastBoolean
         Get
             Return "CAST($exp0 AS SMALLINT)"
         End Get
     End Property
 
-    Public ReadOnly Property ForeignKeyName() As String Implements IConnectionSettings.ForeignKeyName
+    Public ReadOnly Property SqlCastDate() As String Implements IConnectionSettings.SqlCastDate
         Get
             Return "CAST($exp0 AS TIMESTAMP)"
         End Get
     End Property
 
-    Public ReadOnly Property ColumnDefault() As String Implements IConnectionSettings.ColumnDefault
+    Public ReadOnly Property SqlCastDecimal() As String Implements IConnectionSettings.SqlCastDecimal
         Get
             Return "CAST($exp0 AS DECIMAL(18,4))"
         End Get
     End Property
 
-    Public ReadOnly Property IndexName() As String Implements IConnectionSettings.IndexName
+    Public ReadOnly Property SqlCastDouble() As String Implements IConnectionSettings.SqlCastDouble
         Get
             Return "CAST($exp0 AS DOUBLE PRECISION)"
         End Get
     End Property
 
-    Public ReadOnly Property UpdateRule() As String Implements IConnectionSettings.UpdateRule
+    Public ReadOnly Property SqlCastGuid() As String Implements IConnectionSettings.SqlCastGuid
         Get
             Return "CAST($exp0 AS CHAR(38))"
         End Get
     End Property
 
-    Public ReadOnly Property TableOwner() As String Implements IConnectionSettings.TableOwner
+    Public ReadOnly Property SqlCastInteger() As String Implements IConnectionSettings.SqlCastInteger
         Get
             Return "CAST($exp0 AS INTEGER)"
         End Get
     End Property
 
-    Public ReadOnly Property ColumnName() As String Implements IConnectionSettings.ColumnName
+    Public ReadOnly Property SqlCastLong() As String Implements IConnectionSettings.SqlCastLong
         Get
             Return "CAST($exp0 AS BIGINT)"
         End Get
     End Property
 
-    Public ReadOnly Property SchemaName() As String Implements IConnectionSettings.SchemaName
+    Public ReadOnly Property SqlCastShort() As String Implements IConnectionSettings.SqlCastShort
         Get
             Return "CAST($exp0 AS SMALLINT)"
         End Get
     End Property
 
-    Public ReadOnly Property ColumnType() As String Implements IConnectionSettings.ColumnType
+    Public ReadOnly Property SqlCastSingle() As String Implements IConnectionSettings.SqlCastSingle
         Get
             Return "CAST($exp0 AS FLOAT)"
         End Get
     End Property
 
-    Public ReadOnly Property KeyName() As String Implements IConnectionSettings.KeyName
+    Public ReadOnly Property SqlCastText() As String Implements IConnectionSettings.SqlCastText
         Get
             Return "CAST($exp0 AS VARCHAR(8000))"
         End Get
     End Property
 
-    Public ReadOnly Property ReferencedTable() As String Implements IConnectionSettings.ReferencedTable
+    Public ReadOnly Property SqlCastTime() As String Implements IConnectionSettings.SqlCastTime
         Get
             Return "CAST($exp0 AS TIME)"
         End Get
     End Property
 
-    Public ReadOnly Property SortOrder() As String Implements IConnectionSettings.SortOrder
+    Public ReadOnly Property SqlConcatenate2() As String Implements IConnectionSettings.SqlConcatenate2
         Get
             Return "$exp0 || $exp1"
         End Get
     End Property
 
-    Public ReadOnly Property FilterExpression() As String Implements IConnectionSettings.FilterExpression
+    Public ReadOnly Property SqlConcatenate3() As String Implements IConnectionSettings.SqlConcatenate3
         Get
             Return "$exp0 || $exp1 || $exp2"
         End Get
     End Property
 
-    Public ReadOnly Property ViewDefinition() As String Implements IConnectionSettings.ViewDefinition
+    Public ReadOnly Property SqlDay() As String Implements IConnectionSettings.SqlDay
         Get
             Return "EXTRACT(DAY FROM $exp0)"
         End Get
@@ -970,7 +970,7 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property CollationName() As String Implements IConnectionSettings.CollationName
+    Public ReadOnly Property SqlHour() As String Implements IConnectionSettings.SqlHour
         Get
             Return "EXTRACT(HOUR FROM $exp0)"
         End Get
@@ -988,55 +988,55 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property DateTimeStyle() As String Implements IConnectionSettings.DateTimeStyle
+    Public ReadOnly Property SqlIfNull() As String Implements IConnectionSettings.SqlIfNull
         Get
             Return "COALESCE($exp0, $exp1)"
         End Get
     End Property
 
-    Public ReadOnly Property NumericScale() As String Implements IConnectionSettings.NumericScale
+    Public ReadOnly Property SqlIif() As String Implements IConnectionSettings.SqlIif
         Get
             Return "IIF($exp0, $exp1, $exp2)"
         End Get
     End Property
 
-    Public ReadOnly Property BinaryPrefix() As String Implements IConnectionSettings.BinaryPrefix
+    Public ReadOnly Property SqlInstr() As String Implements IConnectionSettings.SqlInstr
         Get
             Return "POSITION($exp1 IN $exp0)"
         End Get
     End Property
 
-    Public ReadOnly Property GuidFormat() As String Implements IConnectionSettings.GuidFormat
+    Public ReadOnly Property SqlLcase() As String Implements IConnectionSettings.SqlLcase
         Get
             Return "LOWER($exp0)"
         End Get
     End Property
 
-    Public ReadOnly Property ConcatOperator() As String Implements IConnectionSettings.ConcatOperator
+    Public ReadOnly Property SqlLeft() As String Implements IConnectionSettings.SqlLeft
         Get
             Return "LEFT($exp0, $exp1)"
         End Get
     End Property
 
-    Public ReadOnly Property NotEqualOperator() As String Implements IConnectionSettings.NotEqualOperator
+    Public ReadOnly Property SqlLen() As String Implements IConnectionSettings.SqlLen
         Get
             Return "CHAR_LENGTH($exp0)"
         End Get
     End Property
 
-    Public ReadOnly Property LessThanOperator() As String Implements IConnectionSettings.LessThanOperator
+    Public ReadOnly Property SqlMid() As String Implements IConnectionSettings.SqlMid
         Get
             Return "SUBSTRING($exp0 FROM $exp1 FOR $exp2)"
         End Get
     End Property
 
-    Public ReadOnly Property CharacterSet() As String Implements IConnectionSettings.CharacterSet
+    Public ReadOnly Property SqlMinute() As String Implements IConnectionSettings.SqlMinute
         Get
             Return "EXTRACT(MINUTE FROM $exp0)"
         End Get
     End Property
 
-    Public ReadOnly Property TriggerTiming() As String Implements IConnectionSettings.TriggerTiming
+    Public ReadOnly Property SqlMonth() As String Implements IConnectionSettings.SqlMonth
         Get
             Return "EXTRACT(MONTH FROM $exp0)"
         End Get
@@ -1048,19 +1048,19 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property GreaterThanOperator() As String Implements IConnectionSettings.GreaterThanOperator
+    Public ReadOnly Property SqlReplace() As String Implements IConnectionSettings.SqlReplace
         Get
             Return "REPLACE($exp0, $exp1, $exp2)"
         End Get
     End Property
 
-    Public ReadOnly Property LimitClause() As String Implements IConnectionSettings.LimitClause
+    Public ReadOnly Property SqlRight() As String Implements IConnectionSettings.SqlRight
         Get
             Return "RIGHT($exp0, $exp1)"
         End Get
     End Property
 
-    Public ReadOnly Property NumericPrecision() As String Implements IConnectionSettings.NumericPrecision
+    Public ReadOnly Property SqlSecond() As String Implements IConnectionSettings.SqlSecond
         Get
             Return "EXTRACT(SECOND FROM $exp0)"
         End Get
@@ -1162,19 +1162,19 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property LikeOperator() As String Implements IConnectionSettings.LikeOperator
+    Public ReadOnly Property SqlUcase() As String Implements IConnectionSettings.SqlUcase
         Get
             Return "UPPER($exp0)"
         End Get
     End Property
 
-    Public ReadOnly Property TriggerEvent() As String Implements IConnectionSettings.TriggerEvent
+    Public ReadOnly Property SqlWeek() As String Implements IConnectionSettings.SqlWeek
         Get
             Return "EXTRACT(WEEK FROM $exp0)"
         End Get
     End Property
 
-    Public ReadOnly Property DefaultSchema() As String Implements IConnectionSettings.DefaultSchema
+    Public ReadOnly Property SqlYear() As String Implements IConnectionSettings.SqlYear
         Get
             Return "EXTRACT(YEAR FROM $exp0)"
         End Get
@@ -1602,19 +1602,19 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property OffsetClause() As String Implements IConnectionSettings.OffsetClause
+    Public ReadOnly Property SqlTrim() As String Implements IConnectionSettings.SqlTrim
         Get
             Return "TRIM($exp0)"
         End Get
     End Property
 
-    Public ReadOnly Property TopClause() As String Implements IConnectionSettings.TopClause
+    Public ReadOnly Property SqlTrimLeft() As String Implements IConnectionSettings.SqlTrimLeft
         Get
             Return "TRIM(LEADING FROM $exp0)"
         End Get
     End Property
 
-    Public ReadOnly Property TrueLiteral() As String Implements IConnectionSettings.TrueLiteral
+    Public ReadOnly Property SqlTrimRight() As String Implements IConnectionSettings.SqlTrimRight
         Get
             Return "TRIM(TRAILING FROM $exp0)"
         End Get

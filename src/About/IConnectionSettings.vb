@@ -70,46 +70,46 @@ Namespace About
   ''' Returns one String, unlike the String() of TableNames and ViewNames.
   ''' </summary>
   ReadOnly Property ProcedureNames As String
-  ReadOnly Property CatalogName As String
-  ReadOnly Property SchemaName As String
-  ReadOnly Property TableOwner As String
-  ReadOnly Property ColumnName As String
-  ReadOnly Property ColumnType As String
-  ReadOnly Property ColumnDefault As String
-  ReadOnly Property IndexName As String
-  ReadOnly Property KeyName As String
-  ReadOnly Property ForeignKeyName As String
-  ReadOnly Property ReferencedTable As String
-  ReadOnly Property ReferencedColumn As String
-  ReadOnly Property UpdateRule As String
-  ReadOnly Property DeleteRule As String
-  ReadOnly Property SortOrder As String
-  ReadOnly Property FilterExpression As String
+  ReadOnly Property SqlCastBoolean As String
+  ReadOnly Property SqlCastShort As String
+  ReadOnly Property SqlCastInteger As String
+  ReadOnly Property SqlCastLong As String
+  ReadOnly Property SqlCastSingle As String
+  ReadOnly Property SqlCastDecimal As String
+  ReadOnly Property SqlCastDouble As String
+  ReadOnly Property SqlCastText As String
+  ReadOnly Property SqlCastDate As String
+  ReadOnly Property SqlCastTime As String
+  ReadOnly Property SqlCastOther As String
+  ReadOnly Property SqlCastGuid As String
+  ReadOnly Property SqlAbs As String
+  ReadOnly Property SqlConcatenate2 As String
+  ReadOnly Property SqlConcatenate3 As String
   ReadOnly Property GroupExpression As String
   ReadOnly Property AggregateName As String
   ReadOnly Property ProcedureParameter As String
   ReadOnly Property ParameterDirection As String
-  ReadOnly Property ViewDefinition As String
-  ReadOnly Property TriggerEvent As String
-  ReadOnly Property TriggerTiming As String
+  ReadOnly Property SqlDay As String
+  ReadOnly Property SqlWeek As String
+  ReadOnly Property SqlMonth As String
   ReadOnly Property SequenceName As String
-  ReadOnly Property DefaultSchema As String
-  ReadOnly Property CollationName As String
-  ReadOnly Property CharacterSet As String
-  ReadOnly Property NumericPrecision As String
-  ReadOnly Property NumericScale As String
-  ReadOnly Property DateTimeStyle As String
-  ReadOnly Property BinaryPrefix As String
-  ReadOnly Property GuidFormat As String
-  ReadOnly Property LikeOperator As String
-  ReadOnly Property ConcatOperator As String
-  ReadOnly Property NotEqualOperator As String
-  ReadOnly Property LessThanOperator As String
-  ReadOnly Property GreaterThanOperator As String
-  ReadOnly Property LimitClause As String
-  ReadOnly Property OffsetClause As String
-  ReadOnly Property TopClause As String
-  ReadOnly Property TrueLiteral As String
+  ReadOnly Property SqlYear As String
+  ReadOnly Property SqlHour As String
+  ReadOnly Property SqlMinute As String
+  ReadOnly Property SqlSecond As String
+  ReadOnly Property SqlIif As String
+  ReadOnly Property SqlIfNull As String
+  ReadOnly Property SqlInstr As String
+  ReadOnly Property SqlLcase As String
+  ReadOnly Property SqlUcase As String
+  ReadOnly Property SqlLeft As String
+  ReadOnly Property SqlLen As String
+  ReadOnly Property SqlMid As String
+  ReadOnly Property SqlReplace As String
+  ReadOnly Property SqlRight As String
+  ReadOnly Property SqlTrim As String
+  ReadOnly Property SqlTrimLeft As String
+  ReadOnly Property SqlTrimRight As String
   ReadOnly Property FalseLiteral As String
   ReadOnly Property NullLiteral As String
   ReadOnly Property CurrentDateFunction As String

@@ -361,7 +361,7 @@ Partial Public NotInheritable Class Connection : Implements IDisposable
 		' Every SQL helper below takes a template string from _driver and replaces the BF("%1")
 		' placeholder with the formatted expression. The template sets the provider syntax, and a
 		' template without the placeholder is returned unchanged.
-		Return _driver.DeleteRule.Replace(BF("%1"), FormatSQL(sExpression, True))
+		Return _driver.SqlAbs.Replace(BF("%1"), FormatSQL(sExpression, True))
 
 	End Function
 
@@ -377,29 +377,29 @@ Partial Public NotInheritable Class Connection : Implements IDisposable
 		Select Case FieldType
 
 			Case DataTypeEnum.dtBoolean
-				sRet = _driver.CatalogName.Replace(BF("%1"), FormatSQL(sExpression, True))
+				sRet = _driver.SqlCastBoolean.Replace(BF("%1"), FormatSQL(sExpression, True))
 			Case DataTypeEnum.dtDate
-				sRet = _driver.ForeignKeyName.Replace(BF("%1"), FormatSQL(sExpression, True))
+				sRet = _driver.SqlCastDate.Replace(BF("%1"), FormatSQL(sExpression, True))
 			Case DataTypeEnum.dtDecimal
-				sRet = _driver.ColumnDefault.Replace(BF("%1"), FormatSQL(sExpression, True))
+				sRet = _driver.SqlCastDecimal.Replace(BF("%1"), FormatSQL(sExpression, True))
 			Case DataTypeEnum.dtDouble
-				sRet = _driver.IndexName.Replace(BF("%1"), FormatSQL(sExpression, True))
+				sRet = _driver.SqlCastDouble.Replace(BF("%1"), FormatSQL(sExpression, True))
 			Case DataTypeEnum.dtInteger
-				sRet = _driver.TableOwner.Replace(BF("%1"), FormatSQL(sExpression, True))
+				sRet = _driver.SqlCastInteger.Replace(BF("%1"), FormatSQL(sExpression, True))
 			Case DataTypeEnum.dtLong
-				sRet = _driver.ColumnName.Replace(BF("%1"), FormatSQL(sExpression, True))
+				sRet = _driver.SqlCastLong.Replace(BF("%1"), FormatSQL(sExpression, True))
 			Case DataTypeEnum.dtShort
-				sRet = _driver.SchemaName.Replace(BF("%1"), FormatSQL(sExpression, True))
+				sRet = _driver.SqlCastShort.Replace(BF("%1"), FormatSQL(sExpression, True))
 			Case DataTypeEnum.dtSingle
-				sRet = _driver.ColumnType.Replace(BF("%1"), FormatSQL(sExpression, True))
+				sRet = _driver.SqlCastSingle.Replace(BF("%1"), FormatSQL(sExpression, True))
 			Case DataTypeEnum.dtTime
-				sRet = _driver.ReferencedTable.Replace(BF("%1"), FormatSQL(sExpression, True))
+				sRet = _driver.SqlCastTime.Replace(BF("%1"), FormatSQL(sExpression, True))
 			Case DataTypeEnum.dtGuid
-				sRet = _driver.UpdateRule.Replace(BF("%1"), FormatSQL(sExpression, True))
+				sRet = _driver.SqlCastGuid.Replace(BF("%1"), FormatSQL(sExpression, True))
 			Case DataTypeEnum.dtText, DataTypeEnum.dtMemo
-				sRet = _driver.KeyName.Replace(BF("%1"), FormatSQL(sExpression, True))
+				sRet = _driver.SqlCastText.Replace(BF("%1"), FormatSQL(sExpression, True))
 			Case Else
-				sRet = _driver.ReferencedColumn.Replace(BF("%1"), FormatSQL(sExpression, True))
+				sRet = _driver.SqlCastOther.Replace(BF("%1"), FormatSQL(sExpression, True))
 		End Select
 		Return sRet
 	End Function
@@ -431,11 +431,11 @@ Partial Public NotInheritable Class Connection : Implements IDisposable
 		If ExpressionC.Length > 0 Then
 			' Placeholders are replaced in order, so text already inserted for %1 is searched
 			' again when %2 and %3 are replaced.
-			sSQL = _driver.FilterExpression.Replace(BF("%1"), FormatSQL(ExpressionA, True))
+			sSQL = _driver.SqlConcatenate3.Replace(BF("%1"), FormatSQL(ExpressionA, True))
 			sSQL = sSQL.Replace(BF("%2"), FormatSQL(ExpressionB, True))
 			sSQL = sSQL.Replace(BF("%3"), FormatSQL(ExpressionC, True))
 		Else
-			sSQL = _driver.SortOrder.Replace(BF("%1"), FormatSQL(ExpressionA, True))
+			sSQL = _driver.SqlConcatenate2.Replace(BF("%1"), FormatSQL(ExpressionA, True))
 			sSQL = sSQL.Replace(BF("%2"), FormatSQL(ExpressionB, True))
 		End If
 		Return sSQL
@@ -449,7 +449,7 @@ Partial Public NotInheritable Class Connection : Implements IDisposable
 	''' <returns>sql string</returns>
 	Public Function SqlDay(ByVal sExpression As String) As String
 
-		Return _driver.ViewDefinition.Replace(BF("%1"), FormatSQL(sExpression, True))
+		Return _driver.SqlDay.Replace(BF("%1"), FormatSQL(sExpression, True))
 
 	End Function
 
@@ -460,7 +460,7 @@ Partial Public NotInheritable Class Connection : Implements IDisposable
 	''' <returns>sql string</returns>
 	Public Function SqlHour(ByVal sExpression As String) As String
 
-		Return _driver.CollationName.Replace(BF("%1"), FormatSQL(sExpression, True))
+		Return _driver.SqlHour.Replace(BF("%1"), FormatSQL(sExpression, True))
 
 	End Function
 
@@ -486,7 +486,7 @@ Partial Public NotInheritable Class Connection : Implements IDisposable
 	Public Function SqlIfNull(ByVal sExpression As String, ByVal iType As DataTypeEnum, ByVal sReturnValue As String) As String
 
 		' sReturnValue must not be Nothing, because its Length is read below.
-		Dim sSQL As String = _driver.DateTimeStyle
+		Dim sSQL As String = _driver.SqlIfNull
 		sSQL = sSQL.Replace(BF("%1"), FormatSQL(sExpression, True))
 
 		' A non-empty replacement value always wins. Otherwise the second slot is filled according

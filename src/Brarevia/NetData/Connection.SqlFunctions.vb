@@ -12,48 +12,48 @@ Namespace Brarevia.NetData
         Public Function SqlIif(ByVal sExpression As String, ByVal sExpressionTrue As String, ByVal sExpressionFalse As String) As String
             ' Placeholders are replaced in order $exp0, $exp1, $exp2, so any "$exp1" or "$exp2"
             ' text inside an earlier inserted argument would be replaced as well.
-            Return _driver.NumericScale.Replace("$exp0", FormatSQL(sExpression, True)).Replace("$exp1", FormatSQL(sExpressionTrue, True)).Replace("$exp2", FormatSQL(sExpressionFalse, True))
+            Return _driver.SqlIif.Replace("$exp0", FormatSQL(sExpression, True)).Replace("$exp1", FormatSQL(sExpressionTrue, True)).Replace("$exp2", FormatSQL(sExpressionFalse, True))
         End Function
 
         Public Function SqlInstr(ByVal sExpression As String, ByVal sFind As String) As String
-            Return _driver.BinaryPrefix.Replace("$exp0", FormatSQL(sExpression, True)).Replace("$exp1", FormatSQL(sFind, True))
+            Return _driver.SqlInstr.Replace("$exp0", FormatSQL(sExpression, True)).Replace("$exp1", FormatSQL(sFind, True))
         End Function
 
         Public Function SqlLcase(ByVal sExpression As String) As String
-            Return _driver.GuidFormat.Replace("$exp0", FormatSQL(sExpression, True))
+            Return _driver.SqlLcase.Replace("$exp0", FormatSQL(sExpression, True))
         End Function
 
         Public Function SqlLeft(ByVal sExpression As String, ByVal iLenght As Integer) As String
             ' The length goes in as a bare number; only the expression passes through FormatSQL.
-            Return _driver.ConcatOperator.Replace("$exp0", FormatSQL(sExpression, True)).Replace("$exp1", iLenght.ToString)
+            Return _driver.SqlLeft.Replace("$exp0", FormatSQL(sExpression, True)).Replace("$exp1", iLenght.ToString)
         End Function
 
         Public Function SqlLen(ByVal sExpression As String) As String
-            Return _driver.NotEqualOperator.Replace("$exp0", FormatSQL(sExpression, True))
+            Return _driver.SqlLen.Replace("$exp0", FormatSQL(sExpression, True))
         End Function
 
         Public Function SqlMid(ByVal sExpression As String, ByVal iStart As Integer, ByVal iLenght As Integer) As String
-            Return _driver.LessThanOperator.Replace("$exp0", FormatSQL(sExpression, True)).Replace("$exp1", iStart.ToString).Replace("$exp2", iLenght.ToString)
+            Return _driver.SqlMid.Replace("$exp0", FormatSQL(sExpression, True)).Replace("$exp1", iStart.ToString).Replace("$exp2", iLenght.ToString)
         End Function
 
         Public Function SqlMinute(ByVal sExpression As String) As String
-            Return _driver.CharacterSet.Replace("$exp0", FormatSQL(sExpression, True))
+            Return _driver.SqlMinute.Replace("$exp0", FormatSQL(sExpression, True))
         End Function
 
         Public Function SqlMonth(ByVal sExpression As String) As String
-            Return _driver.TriggerTiming.Replace("$exp0", FormatSQL(sExpression, True))
+            Return _driver.SqlMonth.Replace("$exp0", FormatSQL(sExpression, True))
         End Function
 
         Public Function SqlTrim(ByVal sExpression As String) As String
-            Return _driver.OffsetClause.Replace("$exp0", FormatSQL(sExpression, True))
+            Return _driver.SqlTrim.Replace("$exp0", FormatSQL(sExpression, True))
         End Function
 
         Public Function SqlTrimLeft(ByVal sExpression As String) As String
-            Return _driver.TopClause.Replace("$exp0", FormatSQL(sExpression, True))
+            Return _driver.SqlTrimLeft.Replace("$exp0", FormatSQL(sExpression, True))
         End Function
 
         Public Function SqlTrimRight(ByVal sExpression As String) As String
-            Return _driver.TrueLiteral.Replace("$exp0", FormatSQL(sExpression, True))
+            Return _driver.SqlTrimRight.Replace("$exp0", FormatSQL(sExpression, True))
         End Function
 
         ''' <summary>ritorna il nome della tabella che viene dichiarata come senza lock</summary>
@@ -138,19 +138,19 @@ Namespace Brarevia.NetData
         End Function
 
         Public Function SqlReplace(ByVal sExpression As String, ByVal OldValue As String, ByVal NewValue As String) As String
-            Return _driver.GreaterThanOperator.Replace("$exp0", FormatSQL(sExpression, True)).Replace("$exp1", OldValue).Replace("$exp2", NewValue)
+            Return _driver.SqlReplace.Replace("$exp0", FormatSQL(sExpression, True)).Replace("$exp1", OldValue).Replace("$exp2", NewValue)
         End Function
 
         Public Function SqlRight(ByVal sExpression As String, ByVal iLenght As Integer) As String
-            Return _driver.LimitClause.Replace("$exp0", FormatSQL(sExpression, True)).Replace("$exp1", iLenght.ToString)
+            Return _driver.SqlRight.Replace("$exp0", FormatSQL(sExpression, True)).Replace("$exp1", iLenght.ToString)
         End Function
 
         Public Function SqlSecond(ByVal sExpression As String) As String
-            Return _driver.NumericPrecision.Replace("$exp0", FormatSQL(sExpression, True))
+            Return _driver.SqlSecond.Replace("$exp0", FormatSQL(sExpression, True))
         End Function
 
         Public Function SqlUcase(ByVal sExpression As String) As String
-            Return _driver.LikeOperator.Replace("$exp0", FormatSQL(sExpression, True))
+            Return _driver.SqlUcase.Replace("$exp0", FormatSQL(sExpression, True))
         End Function
 
         Public Function SqlValue(ByVal FieldValue As Object, ByVal FieldType As DataTypeEnum) As String
@@ -278,7 +278,7 @@ Namespace Brarevia.NetData
         End Function
 
         Public Function SqlWeek(ByVal sExpression As String) As String
-            Return _driver.TriggerEvent.Replace("$exp0", FormatSQL(sExpression, True))
+            Return _driver.SqlWeek.Replace("$exp0", FormatSQL(sExpression, True))
         End Function
 
         Public Function SqlWhere(ByVal sExpression As String, ByVal FieldType As DataTypeEnum, ByVal FieldValue As Object) As String

@@ -9,7 +9,7 @@ Partial Public NotInheritable Class Connection : Implements IDisposable
 #Region "Properties"
 
 	Public Function SqlYear(ByVal sExpression As String) As String
-		Return _driver.DefaultSchema.Replace(SQL_WORD_COLUMN_NAME,
+		Return _driver.SqlYear.Replace(SQL_WORD_COLUMN_NAME,
 			FormatSQL(sExpression, True))
 	End Function
 
