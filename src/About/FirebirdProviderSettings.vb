@@ -191,7 +191,7 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property ReservedWords() As String() Implements IConnectionSettings.ReservedWords
+    Public ReadOnly Property BackupQueries() As String() Implements IConnectionSettings.BackupQueries
         Get
             Return New String() {"Firebird IB / FireBird"}
         End Get
@@ -209,7 +209,7 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property SystemTables() As String() Implements IConnectionSettings.SystemTables
+    Public ReadOnly Property CompactQueries() As String() Implements IConnectionSettings.CompactQueries
         Get
             Return New String() {"Firebird Server"}
         End Get
@@ -233,7 +233,7 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property SupportedFunctions() As String() Implements IConnectionSettings.SupportedFunctions
+    Public ReadOnly Property RestoreQueries() As String() Implements IConnectionSettings.RestoreQueries
         Get
             Return New String() {"Firebird Server Database"}
         End Get
@@ -1042,7 +1042,7 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property SequenceName() As String Implements IConnectionSettings.SequenceName
+    Public ReadOnly Property NoLockSuffix() As String Implements IConnectionSettings.NoLockSuffix
         Get
             Return String.Empty
         End Get
@@ -1192,13 +1192,13 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property IsReadOnly() As Boolean Implements IConnectionSettings.IsReadOnly
+    Public ReadOnly Property SupportsAsyncFetch() As Boolean Implements IConnectionSettings.SupportsAsyncFetch
         Get
             Return True
         End Get
     End Property
 
-    Public ReadOnly Property HasPassword() As Boolean Implements IConnectionSettings.HasPassword
+    Public ReadOnly Property SupportsAuthentication() As Boolean Implements IConnectionSettings.SupportsAuthentication
         Get
             Return True
         End Get

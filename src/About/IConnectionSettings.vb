@@ -59,9 +59,9 @@ Namespace About
   ''' </summary>
   ReadOnly Property SplitLines(ByVal sourceCode As String) As String()
   ReadOnly Property RequiredAssemblies(ByVal sourceCode As String) As String()
-  ReadOnly Property IsReadOnly As Boolean
+  ReadOnly Property SupportsAsyncFetch As Boolean
   ReadOnly Property SupportsOSAuthentication As Boolean
-  ReadOnly Property HasPassword As Boolean
+  ReadOnly Property SupportsAuthentication As Boolean
   ReadOnly Property IsConnected As Boolean
   ReadOnly Property IsPooled As Boolean
   ReadOnly Property TableNames As String()
@@ -92,7 +92,7 @@ Namespace About
   ReadOnly Property SqlDay As String
   ReadOnly Property SqlWeek As String
   ReadOnly Property SqlMonth As String
-  ReadOnly Property SequenceName As String
+  ReadOnly Property NoLockSuffix As String
   ReadOnly Property SqlYear As String
   ReadOnly Property SqlHour As String
   ReadOnly Property SqlMinute As String
@@ -128,9 +128,9 @@ Namespace About
   ReadOnly Property MinFunction As String
   ReadOnly Property SupportsBatchUpdates As Boolean
   ReadOnly Property SupportsOuterJoin As Boolean
-  ReadOnly Property ReservedWords As String()
+  ReadOnly Property BackupQueries As String()
   ReadOnly Property SupportsSubqueries As Boolean
-  ReadOnly Property SystemTables As String()
+  ReadOnly Property CompactQueries As String()
   ReadOnly Property BeginTransactionText As String
   ReadOnly Property CommitText As String
   ReadOnly Property RollbackText As String
@@ -138,7 +138,7 @@ Namespace About
   ReadOnly Property DropDatabaseText As String
   ReadOnly Property SupportsDescribe As Boolean
   ReadOnly Property SupportsExplain As Boolean
-  ReadOnly Property SupportedFunctions As String()
+  ReadOnly Property RestoreQueries As String()
   ReadOnly Property ShowTablesText As String
   ReadOnly Property ShowColumnsText As String
   ReadOnly Property ShowIndexesText As String

@@ -277,11 +277,11 @@ Namespace Brarevia.NetData
                         DatabaseBackup = False
                     End If
                 Else
-                    ' The backup statement templates come from _driver.ReservedWords.
+                    ' The backup statement templates come from _driver.BackupQueries.
                     ' _driver.SupportsBatchUpdates selects one export per table.
                     ' _driver.SupportsOuterJoin selects replacing backslashes with pipes in the
                     ' target path.
-                    Dim aBackupSql() As String = _driver.ReservedWords
+                    Dim aBackupSql() As String = _driver.BackupQueries
                     If aBackupSql IsNot Nothing AndAlso aBackupSql.Length > 0 Then
                         Dim bPerTable As Boolean = _driver.SupportsBatchUpdates
                         zipFiles = _driver.SupportsOuterJoin

@@ -48,7 +48,7 @@ Namespace Brarevia.NetData
 
             ' Entries go through ApplyParameterList in array order, once per table when the driver
             ' splits tables.
-            iRestoreQueries = _driver.SupportedFunctions
+            iRestoreQueries = _driver.RestoreQueries
             If iRestoreQueries IsNot Nothing AndAlso iRestoreQueries.Length > 0 Then
                 bSplitTables = _driver.SupportsDescribe
                 bRestoreFromDirectory = _driver.SupportsExplain

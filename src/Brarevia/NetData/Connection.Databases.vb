@@ -141,9 +141,9 @@ Namespace Brarevia.NetData
 
                 Else
 
-                    ' SystemTables supplies the compaction statements for this driver. If it is
+                    ' CompactQueries supplies the compaction statements for this driver. If it is
                     ' Nothing or empty, the method throws further down.
-                    Dim tSqlList() As String = _driver.SystemTables
+                    Dim tSqlList() As String = _driver.CompactQueries
 
                     '
                     'Se existe SQL de compactação para o driver, compacta, senão sai de cena

@@ -68,8 +68,8 @@ Namespace Brarevia.NetData
         ''' <param name="bFormatSQL">indica se la funzione deve formattare la stringa sTableName</param>
         Friend Function FormatTableName(ByVal sTableName As String, ByVal bFormatSQL As Boolean) As String
             Dim sret As String
-            ' With no driver, or an empty SequenceName, the name comes back with no suffix.
-            Dim sNoLock As String = If(_driver Is Nothing, String.Empty, _driver.SequenceName)
+            ' With no driver, or an empty NoLockSuffix, the name comes back with no suffix.
+            Dim sNoLock As String = If(_driver Is Nothing, String.Empty, _driver.NoLockSuffix)
             If Not String.IsNullOrEmpty(sNoLock) Then
                 ' The suffix follows after one space, so "orders" with suffix S gives "orders S".
                 sret = If(bFormatSQL, FormatSQL(sTableName), sTableName) & " " & sNoLock

@@ -36,15 +36,15 @@ Partial Public NotInheritable Class Connection : Implements IDisposable
 
 	Public Function Supports(ByVal SupportOptions As SupportsEnum) As Boolean
 		Select Case SupportOptions
-			Case SupportsEnum.Authentication : Return _driver.HasPassword
-			Case SupportsEnum.AsyncFetch : Return _driver.IsReadOnly
-			Case SupportsEnum.DatabaseBackup : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite OrElse _driver.ReservedWords.Length > 0
-			Case SupportsEnum.DatabaseCompact : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.SystemTables.Length > 0
+			Case SupportsEnum.Authentication : Return _driver.SupportsAuthentication
+			Case SupportsEnum.AsyncFetch : Return _driver.SupportsAsyncFetch
+			Case SupportsEnum.DatabaseBackup : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite OrElse _driver.BackupQueries.Length > 0
+			Case SupportsEnum.DatabaseCompact : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.CompactQueries.Length > 0
 			Case SupportsEnum.DatabaseCreate : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite OrElse _driver.BeginTransactionText.Length > 0
 			Case SupportsEnum.DatabaseDelete : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite OrElse _driver.CommitText.Length > 0
 			Case SupportsEnum.DatabaseExist : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite OrElse _driver.RollbackText.Length > 0
 			Case SupportsEnum.DatabasePassword : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite
-			Case SupportsEnum.DatabaseRestore : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite OrElse _driver.SupportedFunctions.Length > 0
+			Case SupportsEnum.DatabaseRestore : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite OrElse _driver.RestoreQueries.Length > 0
 			Case SupportsEnum.DatabasesList : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite OrElse _driver.RollbackText.Length > 0
 			Case SupportsEnum.ForeignKeys : Return _driver.ShowTablesText.Length > 0
 			Case SupportsEnum.Groups : Return _driver.DropTriggerText.Length > 0 OrElse _driver.ProviderType = ProviderTypeEnum.Access

@@ -229,7 +229,7 @@ Namespace Brarevia.NetData
             End If
 
             'Userid e Password.
-            If Me._driver.HasPassword Then
+            If Me._driver.SupportsAuthentication Then
                 ' The user name and _extraOptions are written only when the driver has a password
                 ' and bPersistSecurityInfo is True.
                 If bPersistSecurityInfo Then
