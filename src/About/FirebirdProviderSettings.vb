@@ -8,15 +8,15 @@ Namespace About
 ''' <summary>
 ''' Supplies per-database constants and a small amount of state for the data access layer. Most
 ''' members return fixed literals. The mutable state is the selected driver index, the Unicode flag,
-''' and the settable ConnectionTail, TransactionIsolation and ExtraOptions values.
+''' and the settable DefaultSchemaName, TransactionIsolation and ExtraOptions values.
 ''' </summary>
 Friend Class FirebirdProviderSettings
     Implements IConnectionSettings
 
     ''' <summary>
-    ''' Starting value returned by ConnectionTail until the setter replaces it.
+    ''' Starting value returned by DefaultSchemaName until the setter replaces it.
     ''' </summary>
-    Private connectionTailValue As String = String.Empty
+    Private defaultSchemaNameValue As String = String.Empty
     ''' <summary>
     ''' Holds only drivers added by the constructor. Its order decides which entry wins when several
     ''' share a name in SetConnectionOption.
@@ -31,7 +31,7 @@ Friend Class FirebirdProviderSettings
     ''' Unspecified until a caller sets it. This class never changes the value on its own.
     ''' </summary>
     Private transactionIsolationValue As System.Data.IsolationLevel = System.Data.IsolationLevel.Unspecified
-    Private autoCommitValue As Boolean = False
+    Private osAuthenticationValue As Boolean = False
     ''' <summary>
     ''' Only SetConnectionOption assigns this, and only after a matching driver has been found.
     ''' </summary>
@@ -100,37 +100,37 @@ Friend Class FirebirdProviderSettings
 
     End Property
 
-    Public ReadOnly Property DataSource() As String Implements IConnectionSettings.DataSource
+    Public ReadOnly Property ProviderCommandClassName() As String Implements IConnectionSettings.ProviderCommandClassName
         Get
             Return "FirebirdSql.Data.FirebirdClient.FbCommand"
         End Get
     End Property
 
-    Public ReadOnly Property UserName() As String Implements IConnectionSettings.UserName
+    Public ReadOnly Property CommandBuilderClassName() As String Implements IConnectionSettings.CommandBuilderClassName
         Get
             Return "FirebirdSql.Data.FirebirdClient.FbCommandBuilder"
         End Get
     End Property
 
-    Public ReadOnly Property UserPassword() As String Implements IConnectionSettings.UserPassword
+    Public ReadOnly Property ConnectionClassName() As String Implements IConnectionSettings.ConnectionClassName
         Get
             Return "FirebirdSql.Data.FirebirdClient.FbConnection"
         End Get
     End Property
 
-    Public ReadOnly Property SystemDatabaseName() As String Implements IConnectionSettings.SystemDatabaseName
+    Public ReadOnly Property ConnectionStringBuilderClassName() As String Implements IConnectionSettings.ConnectionStringBuilderClassName
         Get
             Return "FirebirdSql.Data.FirebirdClient.FbConnectionStringBuilder"
         End Get
     End Property
 
-    Public ReadOnly Property DriverName() As String Implements IConnectionSettings.DriverName
+    Public ReadOnly Property DataAdapterClassName() As String Implements IConnectionSettings.DataAdapterClassName
         Get
             Return "FirebirdSql.Data.FirebirdClient.FbDataAdapter"
         End Get
     End Property
 
-    Public ReadOnly Property ConnectionPrefix() As String Implements IConnectionSettings.ConnectionPrefix
+    Public ReadOnly Property ParameterClassName() As String Implements IConnectionSettings.ParameterClassName
         Get
             Return "FirebirdSql.Data.FirebirdClient.FbParameter"
         End Get
@@ -191,7 +191,7 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property ReservedWords() As String() Implements IConnectionSettings.ReservedWords
+    Public ReadOnly Property BackupQueries() As String() Implements IConnectionSettings.BackupQueries
         Get
             Return New String() {"Firebird IB / FireBird"}
         End Get
@@ -209,7 +209,7 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property SystemTables() As String() Implements IConnectionSettings.SystemTables
+    Public ReadOnly Property CompactQueries() As String() Implements IConnectionSettings.CompactQueries
         Get
             Return New String() {"Firebird Server"}
         End Get
@@ -233,7 +233,7 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property SupportedFunctions() As String() Implements IConnectionSettings.SupportedFunctions
+    Public ReadOnly Property RestoreQueries() As String() Implements IConnectionSettings.RestoreQueries
         Get
             Return New String() {"Firebird Server Database"}
         End Get
@@ -269,7 +269,7 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property QuoteCharacter() As String Implements IConnectionSettings.QuoteCharacter
+    Public ReadOnly Property DefaultDatabaseName() As String Implements IConnectionSettings.DefaultDatabaseName
         Get
             Return String.Empty
         End Get
@@ -279,32 +279,32 @@ Friend Class FirebirdProviderSettings
     ''' The setter stores the value as given, including Nothing or an empty string, with no
     ''' validation.
     ''' </summary>
-    Public Property ConnectionTail() As String Implements IConnectionSettings.ConnectionTail
+    Public Property DefaultSchemaName() As String Implements IConnectionSettings.DefaultSchemaName
         Get
-            Return connectionTailValue
+            Return defaultSchemaNameValue
         End Get
         Set(ByVal value As String)
 
-            connectionTailValue = value
+            defaultSchemaNameValue = value
 
         End Set
     End Property
 
-    Public ReadOnly Property IdentifierPrefix() As String Implements IConnectionSettings.IdentifierPrefix
+    Public ReadOnly Property DefaultSystemDatabaseName() As String Implements IConnectionSettings.DefaultSystemDatabaseName
         Get
             Return String.Empty
         End Get
     End Property
 
-    Public ReadOnly Property IdentifierSuffix() As String Implements IConnectionSettings.IdentifierSuffix
+    Public ReadOnly Property DefaultUserName() As String Implements IConnectionSettings.DefaultUserName
         Get
             Return "SYSDBA"
         End Get
     End Property
 
-    Public ReadOnly Property ProviderName() As String Implements IConnectionSettings.ProviderName
+    Public ReadOnly Property DriverName() As String Implements IConnectionSettings.DriverName
         Get
-            ' Same precondition as TimeFormat. Until a successful SetConnectionOption call,
+            ' Same precondition as ProviderName. Until a successful SetConnectionOption call,
             ' driverIndex is -1 and this indexer throws.
             Return drivers(driverIndex).DriverName()
         End Get
@@ -320,7 +320,7 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property ParameterPrefix() As String Implements IConnectionSettings.ParameterPrefix
+    Public ReadOnly Property FileExtension() As String Implements IConnectionSettings.FileExtension
         Get
             Return "fdb"
         End Get
@@ -563,33 +563,33 @@ Friend Class FirebirdProviderSettings
         End Set
     End Property
 
-    Public Property AutoCommit() As Boolean Implements IConnectionSettings.AutoCommit
+    Public Property OSAuthentication() As Boolean Implements IConnectionSettings.OSAuthentication
         Get
 
-            ' IsEncrypted always returns False in this class. The getter therefore always returns
-            ' False and the setter drops whatever value it is given. If IsEncrypted changes,
-            ' autoCommitValue starts from its initial False.
-            Return If(IsEncrypted, autoCommitValue, False)
+            ' SupportsOSAuthentication always returns False in this class. The getter therefore always returns
+            ' False and the setter drops whatever value it is given. If SupportsOSAuthentication changes,
+            ' osAuthenticationValue starts from its initial False.
+            Return If(SupportsOSAuthentication, osAuthenticationValue, False)
 
         End Get
         Set(ByVal value As Boolean)
 
-            If IsEncrypted Then
+            If SupportsOSAuthentication Then
 
-                autoCommitValue = value
+                osAuthenticationValue = value
 
             End If
 
         End Set
     End Property
 
-    Public ReadOnly Property DateFormat() As String Implements IConnectionSettings.DateFormat
+    Public ReadOnly Property ParameterChar() As String Implements IConnectionSettings.ParameterChar
         Get
 
             ' Maps the selected driver's provider name to its parameter marker, or for the two
             ' OleDb-style names to a connection-string provider fragment. Any other name gives an
             ' empty string.
-            Select Case TimeFormat()
+            Select Case ProviderName()
 
                 Case "FirebirdSql.Data.FirebirdClient" : Return "@"
 
@@ -725,12 +725,12 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property TimeFormat() As String Implements IConnectionSettings.TimeFormat
+    Public ReadOnly Property ProviderName() As String Implements IConnectionSettings.ProviderName
         Get
             ' Indexes the list with driverIndex as it stands, so SetConnectionOption must have
             ' succeeded first. With driverIndex at -1 the List indexer throws
-            ' ArgumentOutOfRangeException. DateFormat, IsPooled, UniqueColumns, IndexColumns,
-            ' ViewColumns, NullableText and ClientVersion all read this property, so the same
+            ' ArgumentOutOfRangeException. ParameterChar, IsPooled, UserAddQueries, UserDeleteQueries,
+            ' UserPasswordChangeQueries, UsersListQuery and ClientVersion all read this property, so the same
             ' precondition holds for each of them.
             Return drivers.Item(driverIndex).ProviderName()
         End Get
@@ -742,13 +742,13 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property NullValueText() As String Implements IConnectionSettings.NullValueText
+    Public ReadOnly Property QuotePrefix() As String Implements IConnectionSettings.QuotePrefix
         Get
             Return """"
         End Get
     End Property
 
-    Public ReadOnly Property BooleanTrueText() As String Implements IConnectionSettings.BooleanTrueText
+    Public ReadOnly Property QuoteSuffix() As String Implements IConnectionSettings.QuoteSuffix
         Get
             Return """"
         End Get
@@ -844,115 +844,115 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property SupportsViews() As Boolean Implements IConnectionSettings.SupportsViews
+    Public ReadOnly Property RequiresDatabaseName() As Boolean Implements IConnectionSettings.RequiresDatabaseName
         Get
             Return True
         End Get
     End Property
 
-    Public ReadOnly Property SupportsIndexes() As Boolean Implements IConnectionSettings.SupportsIndexes
+    Public ReadOnly Property RequiresServer() As Boolean Implements IConnectionSettings.RequiresServer
         Get
             Return True
         End Get
     End Property
 
-    Public ReadOnly Property SupportsForeignKeys() As Boolean Implements IConnectionSettings.SupportsForeignKeys
+    Public ReadOnly Property RequiresSystemDatabase() As Boolean Implements IConnectionSettings.RequiresSystemDatabase
         Get
             Return False
         End Get
     End Property
 
-    Public ReadOnly Property DeleteRule() As String Implements IConnectionSettings.DeleteRule
+    Public ReadOnly Property SqlAbs() As String Implements IConnectionSettings.SqlAbs
         Get
             Return "ABS($exp0)"
         End Get
     End Property
 
-    Public ReadOnly Property ReferencedColumn() As String Implements IConnectionSettings.ReferencedColumn
+    Public ReadOnly Property SqlCastOther() As String Implements IConnectionSettings.SqlCastOther
         Get
             Return "CAST($exp0 AS BLOB)"
         End Get
     End Property
 
-    Public ReadOnly Property CatalogName() As String Implements IConnectionSettings.CatalogName
+    Public ReadOnly Property SqlCastBoolean() As String Implements IConnectionSettings.SqlCastBoolean
         Get
             Return "CAST($exp0 AS SMALLINT)"
         End Get
     End Property
 
-    Public ReadOnly Property ForeignKeyName() As String Implements IConnectionSettings.ForeignKeyName
+    Public ReadOnly Property SqlCastDate() As String Implements IConnectionSettings.SqlCastDate
         Get
             Return "CAST($exp0 AS TIMESTAMP)"
         End Get
     End Property
 
-    Public ReadOnly Property ColumnDefault() As String Implements IConnectionSettings.ColumnDefault
+    Public ReadOnly Property SqlCastDecimal() As String Implements IConnectionSettings.SqlCastDecimal
         Get
             Return "CAST($exp0 AS DECIMAL(18,4))"
         End Get
     End Property
 
-    Public ReadOnly Property IndexName() As String Implements IConnectionSettings.IndexName
+    Public ReadOnly Property SqlCastDouble() As String Implements IConnectionSettings.SqlCastDouble
         Get
             Return "CAST($exp0 AS DOUBLE PRECISION)"
         End Get
     End Property
 
-    Public ReadOnly Property UpdateRule() As String Implements IConnectionSettings.UpdateRule
+    Public ReadOnly Property SqlCastGuid() As String Implements IConnectionSettings.SqlCastGuid
         Get
             Return "CAST($exp0 AS CHAR(38))"
         End Get
     End Property
 
-    Public ReadOnly Property TableOwner() As String Implements IConnectionSettings.TableOwner
+    Public ReadOnly Property SqlCastInteger() As String Implements IConnectionSettings.SqlCastInteger
         Get
             Return "CAST($exp0 AS INTEGER)"
         End Get
     End Property
 
-    Public ReadOnly Property ColumnName() As String Implements IConnectionSettings.ColumnName
+    Public ReadOnly Property SqlCastLong() As String Implements IConnectionSettings.SqlCastLong
         Get
             Return "CAST($exp0 AS BIGINT)"
         End Get
     End Property
 
-    Public ReadOnly Property SchemaName() As String Implements IConnectionSettings.SchemaName
+    Public ReadOnly Property SqlCastShort() As String Implements IConnectionSettings.SqlCastShort
         Get
             Return "CAST($exp0 AS SMALLINT)"
         End Get
     End Property
 
-    Public ReadOnly Property ColumnType() As String Implements IConnectionSettings.ColumnType
+    Public ReadOnly Property SqlCastSingle() As String Implements IConnectionSettings.SqlCastSingle
         Get
             Return "CAST($exp0 AS FLOAT)"
         End Get
     End Property
 
-    Public ReadOnly Property KeyName() As String Implements IConnectionSettings.KeyName
+    Public ReadOnly Property SqlCastText() As String Implements IConnectionSettings.SqlCastText
         Get
             Return "CAST($exp0 AS VARCHAR(8000))"
         End Get
     End Property
 
-    Public ReadOnly Property ReferencedTable() As String Implements IConnectionSettings.ReferencedTable
+    Public ReadOnly Property SqlCastTime() As String Implements IConnectionSettings.SqlCastTime
         Get
             Return "CAST($exp0 AS TIME)"
         End Get
     End Property
 
-    Public ReadOnly Property SortOrder() As String Implements IConnectionSettings.SortOrder
+    Public ReadOnly Property SqlConcatenate2() As String Implements IConnectionSettings.SqlConcatenate2
         Get
             Return "$exp0 || $exp1"
         End Get
     End Property
 
-    Public ReadOnly Property FilterExpression() As String Implements IConnectionSettings.FilterExpression
+    Public ReadOnly Property SqlConcatenate3() As String Implements IConnectionSettings.SqlConcatenate3
         Get
             Return "$exp0 || $exp1 || $exp2"
         End Get
     End Property
 
-    Public ReadOnly Property ViewDefinition() As String Implements IConnectionSettings.ViewDefinition
+    Public ReadOnly Property SqlDay() As String Implements IConnectionSettings.SqlDay
         Get
             Return "EXTRACT(DAY FROM $exp0)"
         End Get
@@ -970,7 +970,7 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property CollationName() As String Implements IConnectionSettings.CollationName
+    Public ReadOnly Property SqlHour() As String Implements IConnectionSettings.SqlHour
         Get
             Return "EXTRACT(HOUR FROM $exp0)"
         End Get
@@ -988,79 +988,79 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property DateTimeStyle() As String Implements IConnectionSettings.DateTimeStyle
+    Public ReadOnly Property SqlIfNull() As String Implements IConnectionSettings.SqlIfNull
         Get
             Return "COALESCE($exp0, $exp1)"
         End Get
     End Property
 
-    Public ReadOnly Property NumericScale() As String Implements IConnectionSettings.NumericScale
+    Public ReadOnly Property SqlIif() As String Implements IConnectionSettings.SqlIif
         Get
             Return "IIF($exp0, $exp1, $exp2)"
         End Get
     End Property
 
-    Public ReadOnly Property BinaryPrefix() As String Implements IConnectionSettings.BinaryPrefix
+    Public ReadOnly Property SqlInstr() As String Implements IConnectionSettings.SqlInstr
         Get
             Return "POSITION($exp1 IN $exp0)"
         End Get
     End Property
 
-    Public ReadOnly Property GuidFormat() As String Implements IConnectionSettings.GuidFormat
+    Public ReadOnly Property SqlLcase() As String Implements IConnectionSettings.SqlLcase
         Get
             Return "LOWER($exp0)"
         End Get
     End Property
 
-    Public ReadOnly Property ConcatOperator() As String Implements IConnectionSettings.ConcatOperator
+    Public ReadOnly Property SqlLeft() As String Implements IConnectionSettings.SqlLeft
         Get
             Return "LEFT($exp0, $exp1)"
         End Get
     End Property
 
-    Public ReadOnly Property NotEqualOperator() As String Implements IConnectionSettings.NotEqualOperator
+    Public ReadOnly Property SqlLen() As String Implements IConnectionSettings.SqlLen
         Get
             Return "CHAR_LENGTH($exp0)"
         End Get
     End Property
 
-    Public ReadOnly Property LessThanOperator() As String Implements IConnectionSettings.LessThanOperator
+    Public ReadOnly Property SqlMid() As String Implements IConnectionSettings.SqlMid
         Get
             Return "SUBSTRING($exp0 FROM $exp1 FOR $exp2)"
         End Get
     End Property
 
-    Public ReadOnly Property CharacterSet() As String Implements IConnectionSettings.CharacterSet
+    Public ReadOnly Property SqlMinute() As String Implements IConnectionSettings.SqlMinute
         Get
             Return "EXTRACT(MINUTE FROM $exp0)"
         End Get
     End Property
 
-    Public ReadOnly Property TriggerTiming() As String Implements IConnectionSettings.TriggerTiming
+    Public ReadOnly Property SqlMonth() As String Implements IConnectionSettings.SqlMonth
         Get
             Return "EXTRACT(MONTH FROM $exp0)"
         End Get
     End Property
 
-    Public ReadOnly Property SequenceName() As String Implements IConnectionSettings.SequenceName
+    Public ReadOnly Property NoLockSuffix() As String Implements IConnectionSettings.NoLockSuffix
         Get
             Return String.Empty
         End Get
     End Property
 
-    Public ReadOnly Property GreaterThanOperator() As String Implements IConnectionSettings.GreaterThanOperator
+    Public ReadOnly Property SqlReplace() As String Implements IConnectionSettings.SqlReplace
         Get
             Return "REPLACE($exp0, $exp1, $exp2)"
         End Get
     End Property
 
-    Public ReadOnly Property LimitClause() As String Implements IConnectionSettings.LimitClause
+    Public ReadOnly Property SqlRight() As String Implements IConnectionSettings.SqlRight
         Get
             Return "RIGHT($exp0, $exp1)"
         End Get
     End Property
 
-    Public ReadOnly Property NumericPrecision() As String Implements IConnectionSettings.NumericPrecision
+    Public ReadOnly Property SqlSecond() As String Implements IConnectionSettings.SqlSecond
         Get
             Return "EXTRACT(SECOND FROM $exp0)"
         End Get
@@ -1162,43 +1162,43 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property LikeOperator() As String Implements IConnectionSettings.LikeOperator
+    Public ReadOnly Property SqlUcase() As String Implements IConnectionSettings.SqlUcase
         Get
             Return "UPPER($exp0)"
         End Get
     End Property
 
-    Public ReadOnly Property TriggerEvent() As String Implements IConnectionSettings.TriggerEvent
+    Public ReadOnly Property SqlWeek() As String Implements IConnectionSettings.SqlWeek
         Get
             Return "EXTRACT(WEEK FROM $exp0)"
         End Get
     End Property
 
-    Public ReadOnly Property DefaultSchema() As String Implements IConnectionSettings.DefaultSchema
+    Public ReadOnly Property SqlYear() As String Implements IConnectionSettings.SqlYear
         Get
             Return "EXTRACT(YEAR FROM $exp0)"
         End Get
     End Property
 
-    Public ReadOnly Property SupportsTransactions() As Boolean Implements IConnectionSettings.SupportsTransactions
+    Public ReadOnly Property StandardJoins() As Boolean Implements IConnectionSettings.StandardJoins
         Get
             Return True
         End Get
     End Property
 
-    Public ReadOnly Property SupportsSchemas() As Boolean Implements IConnectionSettings.SupportsSchemas
+    Public ReadOnly Property StandardUnionAll() As Boolean Implements IConnectionSettings.StandardUnionAll
         Get
             Return True
         End Get
     End Property
 
-    Public ReadOnly Property IsReadOnly() As Boolean Implements IConnectionSettings.IsReadOnly
+    Public ReadOnly Property SupportsAsyncFetch() As Boolean Implements IConnectionSettings.SupportsAsyncFetch
         Get
             Return True
         End Get
     End Property
 
-    Public ReadOnly Property HasPassword() As Boolean Implements IConnectionSettings.HasPassword
+    Public ReadOnly Property SupportsAuthentication() As Boolean Implements IConnectionSettings.SupportsAuthentication
         Get
             Return True
         End Get
@@ -1210,14 +1210,14 @@ Friend Class FirebirdProviderSettings
     ''' </summary>
     Public ReadOnly Property IsPooled() As Boolean Implements IConnectionSettings.IsPooled
         Get
-            Select Case TimeFormat()
+            Select Case ProviderName()
                 Case "FirebirdSql.Data.FirebirdClient" : Return True
                 Case Else : Return False
             End Select
         End Get
     End Property
 
-    Public ReadOnly Property IsEncrypted() As Boolean Implements IConnectionSettings.IsEncrypted
+    Public ReadOnly Property SupportsOSAuthentication() As Boolean Implements IConnectionSettings.SupportsOSAuthentication
         Get
             Return False
         End Get
@@ -1229,7 +1229,7 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property EscapeSequence() As String Implements IConnectionSettings.EscapeSequence
+    Public ReadOnly Property TableAliasPrefix() As String Implements IConnectionSettings.TableAliasPrefix
         Get
             Return " AS "
         End Get
@@ -1300,97 +1300,97 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property MultiLineCommentEnd() As String Implements IConnectionSettings.MultiLineCommentEnd
+    Public ReadOnly Property TableRenameQuery() As String Implements IConnectionSettings.TableRenameQuery
         Get
             Return String.Empty
         End Get
     End Property
 
-    Public ReadOnly Property NewLineText() As String Implements IConnectionSettings.NewLineText
+    Public ReadOnly Property TableRenameSequenceQuery() As String Implements IConnectionSettings.TableRenameSequenceQuery
         Get
             Return String.Empty
         End Get
     End Property
 
-    Public ReadOnly Property PlaceholderText() As String Implements IConnectionSettings.PlaceholderText
+    Public ReadOnly Property TablesListQuery() As String Implements IConnectionSettings.TablesListQuery
         Get
             Return "key_generator"
         End Get
     End Property
 
-    Public ReadOnly Property MultiLineCommentStart() As String Implements IConnectionSettings.MultiLineCommentStart
+    Public ReadOnly Property TablesCatalogColumn() As String Implements IConnectionSettings.TablesCatalogColumn
         Get
             Return "User="
         End Get
     End Property
 
-    Public ReadOnly Property CommentText() As String Implements IConnectionSettings.CommentText
+    Public ReadOnly Property TablesNameColumn() As String Implements IConnectionSettings.TablesNameColumn
         Get
             Return "Password="
         End Get
     End Property
 
-    Public ReadOnly Property TabText() As String Implements IConnectionSettings.TabText
+    Public ReadOnly Property TriggerCreateQuery() As String Implements IConnectionSettings.TriggerCreateQuery
         Get
             Return "DB2 database connection"
         End Get
     End Property
 
-    Public ReadOnly Property CommaText() As String Implements IConnectionSettings.CommaText
+    Public ReadOnly Property TriggerAfterText() As String Implements IConnectionSettings.TriggerAfterText
         Get
             Return "DB2 Database path"
         End Get
     End Property
 
-    Public ReadOnly Property SemicolonText() As String Implements IConnectionSettings.SemicolonText
+    Public ReadOnly Property TriggerBeforeText() As String Implements IConnectionSettings.TriggerBeforeText
         Get
             Return "path\database.ext"
         End Get
     End Property
 
-    Public ReadOnly Property ParenOpenText() As String Implements IConnectionSettings.ParenOpenText
+    Public ReadOnly Property TriggerEventSeparator() As String Implements IConnectionSettings.TriggerEventSeparator
         Get
             Return "DB2 database password"
         End Get
     End Property
 
-    Public ReadOnly Property DotText() As String Implements IConnectionSettings.DotText
+    Public ReadOnly Property TriggerInsteadOfText() As String Implements IConnectionSettings.TriggerInsteadOfText
         Get
             Return String.Empty
         End Get
     End Property
 
-    Public ReadOnly Property SpaceText() As String Implements IConnectionSettings.SpaceText
+    Public ReadOnly Property TriggerProcedureText() As String Implements IConnectionSettings.TriggerProcedureText
         Get
             Return "DB2 server"
         End Get
     End Property
 
-    Public ReadOnly Property ParenCloseText() As String Implements IConnectionSettings.ParenCloseText
+    Public ReadOnly Property TriggerDeleteQuery() As String Implements IConnectionSettings.TriggerDeleteQuery
         Get
             Return "Extended dynamic information"
         End Get
     End Property
 
-    Public ReadOnly Property StarText() As String Implements IConnectionSettings.StarText
+    Public ReadOnly Property TriggersListQuery() As String Implements IConnectionSettings.TriggersListQuery
         Get
             Return "Index=;OmitIDNTYPEMaps=;"
         End Get
     End Property
 
-    Public ReadOnly Property MinusText() As String Implements IConnectionSettings.MinusText
+    Public ReadOnly Property TriggersCatalogColumn() As String Implements IConnectionSettings.TriggersCatalogColumn
         Get
             Return String.Empty
         End Get
     End Property
 
-    Public ReadOnly Property EqualsText() As String Implements IConnectionSettings.EqualsText
+    Public ReadOnly Property TriggersTableColumn() As String Implements IConnectionSettings.TriggersTableColumn
         Get
             Return "Password="
         End Get
     End Property
 
-    Public ReadOnly Property PlusText() As String Implements IConnectionSettings.PlusText
+    Public ReadOnly Property TriggersNameColumn() As String Implements IConnectionSettings.TriggersNameColumn
         Get
             Return " IN ("
         End Get
@@ -1412,91 +1412,91 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property SequenceStart() As String Implements IConnectionSettings.SequenceStart
+    Public ReadOnly Property DefaultUserPassword() As String Implements IConnectionSettings.DefaultUserPassword
         Get
             Return String.Empty
         End Get
     End Property
 
-    Public ReadOnly Property PrimaryKeyColumns() As String() Implements IConnectionSettings.PrimaryKeyColumns
+    Public ReadOnly Property UserAddToGroupQueries() As String() Implements IConnectionSettings.UserAddToGroupQueries
         Get
             Return New String() {"SUBSTRING"}
         End Get
     End Property
 
-    Public ReadOnly Property UniqueColumns() As String() Implements IConnectionSettings.UniqueColumns
+    Public ReadOnly Property UserAddQueries() As String() Implements IConnectionSettings.UserAddQueries
         Get
             ' Returns an empty array, not Nothing, for providers other than "OleDb". Callers can
             ' therefore iterate the result without a null check.
-            Select Case TimeFormat()
+            Select Case ProviderName()
                 Case "OleDb" : Return New String() {"Mid"}
                 Case Else : Return New String() {}
             End Select
         End Get
     End Property
 
-    Public ReadOnly Property ForeignKeyColumns() As String() Implements IConnectionSettings.ForeignKeyColumns
+    Public ReadOnly Property UserDeleteFromGroupQueries() As String() Implements IConnectionSettings.UserDeleteFromGroupQueries
         Get
             Return New String() {"Chr"}
         End Get
     End Property
 
-    Public ReadOnly Property IndexColumns() As String() Implements IConnectionSettings.IndexColumns
+    Public ReadOnly Property UserDeleteQueries() As String() Implements IConnectionSettings.UserDeleteQueries
         Get
-            ' Like UniqueColumns, this returns an empty array for providers other than "OleDb".
-            Select Case TimeFormat()
+            ' Like UserAddQueries, this returns an empty array for providers other than "OleDb".
+            Select Case ProviderName()
                 Case "OleDb" : Return New String() {"Format"}
                 Case Else : Return New String() {}
             End Select
         End Get
     End Property
 
-    Public ReadOnly Property ViewColumns() As String() Implements IConnectionSettings.ViewColumns
+    Public ReadOnly Property UserPasswordChangeQueries() As String() Implements IConnectionSettings.UserPasswordChangeQueries
         Get
-            ' Like UniqueColumns, this returns an empty array for providers other than "OleDb".
-            Select Case TimeFormat()
+            ' Like UserAddQueries, this returns an empty array for providers other than "OleDb".
+            Select Case ProviderName()
                 Case "OleDb" : Return New String() {"CreateDir"}
                 Case Else : Return New String() {}
             End Select
         End Get
     End Property
 
-    Public ReadOnly Property DefaultCharacter() As String Implements IConnectionSettings.DefaultCharacter
+    Public ReadOnly Property UserPasswordChangeDefault() As String Implements IConnectionSettings.UserPasswordChangeDefault
         Get
             Return String.Empty
         End Get
     End Property
 
-    Public ReadOnly Property UniqueText() As String Implements IConnectionSettings.UniqueText
+    Public ReadOnly Property UsersListExcludes() As String Implements IConnectionSettings.UsersListExcludes
         Get
             Return String.Empty
         End Get
     End Property
 
-    Public ReadOnly Property CaseSensitiveText() As String Implements IConnectionSettings.CaseSensitiveText
+    Public ReadOnly Property GroupUsersListQuery() As String Implements IConnectionSettings.GroupUsersListQuery
         Get
             Return "DB2 directory path"
         End Get
     End Property
 
-    Public ReadOnly Property AutoIncrementText() As String Implements IConnectionSettings.AutoIncrementText
+    Public ReadOnly Property GroupUsersGroupColumn() As String Implements IConnectionSettings.GroupUsersGroupColumn
         Get
             Return "ReadOnly=SI;"
         End Get
     End Property
 
-    Public ReadOnly Property IdentityText() As String Implements IConnectionSettings.IdentityText
+    Public ReadOnly Property GroupUsersUserColumn() As String Implements IConnectionSettings.GroupUsersUserColumn
         Get
             Return "JAVA"
         End Get
     End Property
 
-    Public ReadOnly Property NullableText() As String Implements IConnectionSettings.NullableText
+    Public ReadOnly Property UsersListQuery() As String Implements IConnectionSettings.UsersListQuery
         Get
 
             ' The empty result for providers other than "OleDb" means no fragment should be added
             ' for those drivers.
-            Select Case TimeFormat()
+            Select Case ProviderName()
                 Case "OleDb" : Return "JET OLEDB:Database Locking Mode="
                 Case Else : Return String.Empty
             End Select
@@ -1504,7 +1504,7 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property NotNullText() As String Implements IConnectionSettings.NotNullText
+    Public ReadOnly Property UsersListUserColumn() As String Implements IConnectionSettings.UsersListUserColumn
         Get
             Return String.Empty
         End Get
@@ -1513,9 +1513,9 @@ Friend Class FirebirdProviderSettings
     Public ReadOnly Property ClientVersion() As String Implements IConnectionSettings.ClientVersion
         Get
 
-            ' Same provider test as NullableText. Other providers get an empty string so no
+            ' Same provider test as UsersListQuery. Other providers get an empty string so no
             ' fragment is added.
-            Select Case TimeFormat()
+            Select Case ProviderName()
                 Case "OleDb" : Return "JET OLEDB:Authentication="
                 Case Else : Return String.Empty
             End Select
@@ -1537,27 +1537,27 @@ Friend Class FirebirdProviderSettings
         End Set
     End Property
 
-    Public ReadOnly Property SlashText() As String Implements IConnectionSettings.SlashText
+    Public ReadOnly Property ViewCreateQuery() As String Implements IConnectionSettings.ViewCreateQuery
         Get
             ' The four-quote literal is a single double-quote character.
             Return """"
         End Get
     End Property
 
-    Public ReadOnly Property PercentText() As String Implements IConnectionSettings.PercentText
+    Public ReadOnly Property ViewCreateParameters() As String Implements IConnectionSettings.ViewCreateParameters
         Get
-            ' Also a single double-quote character, the same value as SlashText.
+            ' Also a single double-quote character, the same value as ViewCreateQuery.
             Return """"
         End Get
     End Property
 
-    Public ReadOnly Property AmpersandText() As String Implements IConnectionSettings.AmpersandText
+    Public ReadOnly Property ViewCreateBody() As String Implements IConnectionSettings.ViewCreateBody
         Get
             Return " IS NULL"
         End Get
     End Property
 
-    Public ReadOnly Property QueryPrefix() As String Implements IConnectionSettings.QueryPrefix
+    Public ReadOnly Property ViewDeleteQuery() As String Implements IConnectionSettings.ViewDeleteQuery
         Get
             Return "Firebird database connection"
         End Get
@@ -1567,7 +1567,7 @@ Friend Class FirebirdProviderSettings
     ''' Produces exactly the same text as FormattedValue for the same arguments. Change both
     ''' together if either template changes.
     ''' </summary>
-    Public ReadOnly Property FormattedName(ByVal procedureName As String, ByVal databasePath As String) As String Implements IConnectionSettings.FormattedName
+    Public ReadOnly Property TableExistQuery(ByVal procedureName As String, ByVal databasePath As String) As String Implements IConnectionSettings.TableExistQuery
         Get
 
             Dim query As String = "SELECT * FROM SQLPROC('SELECT * FROM SHOW PROCEDURES " & procedureName.ToUpper()
@@ -1584,37 +1584,37 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property QuerySuffix() As String Implements IConnectionSettings.QuerySuffix
+    Public ReadOnly Property ViewsListQuery() As String Implements IConnectionSettings.ViewsListQuery
         Get
             Return "AUTOINC NOT NULL,UNIQUE ("
         End Get
     End Property
 
-    Public ReadOnly Property KeyValueSeparator() As String Implements IConnectionSettings.KeyValueSeparator
+    Public ReadOnly Property ViewsCatalogColumn() As String Implements IConnectionSettings.ViewsCatalogColumn
         Get
             Return "User="
         End Get
     End Property
 
-    Public ReadOnly Property ValueSeparator() As String Implements IConnectionSettings.ValueSeparator
+    Public ReadOnly Property ViewsNameColumn() As String Implements IConnectionSettings.ViewsNameColumn
         Get
             Return "User Profile="
         End Get
     End Property
 
-    Public ReadOnly Property OffsetClause() As String Implements IConnectionSettings.OffsetClause
+    Public ReadOnly Property SqlTrim() As String Implements IConnectionSettings.SqlTrim
         Get
             Return "TRIM($exp0)"
         End Get
     End Property
 
-    Public ReadOnly Property TopClause() As String Implements IConnectionSettings.TopClause
+    Public ReadOnly Property SqlTrimLeft() As String Implements IConnectionSettings.SqlTrimLeft
         Get
             Return "TRIM(LEADING FROM $exp0)"
         End Get
     End Property
 
-    Public ReadOnly Property TrueLiteral() As String Implements IConnectionSettings.TrueLiteral
+    Public ReadOnly Property SqlTrimRight() As String Implements IConnectionSettings.SqlTrimRight
         Get
             Return "TRIM(TRAILING FROM $exp0)"
         End Get

@@ -5,8 +5,8 @@ Namespace About
 
  ''' <summary>
  ''' Friend, so only this assembly can implement or call it, and members can change without
- ''' affecting outside callers. Most members are read-only; only ConnectionTail,
- ''' TransactionIsolation, AutoCommit and ExtraOptions can be set, besides SetConnectionOption.
+ ''' affecting outside callers. Most members are read-only; only DefaultSchemaName,
+ ''' TransactionIsolation, OSAuthentication and ExtraOptions can be set, besides SetConnectionOption.
  ''' </summary>
  Friend Interface IConnectionSettings
 
@@ -14,45 +14,41 @@ Namespace About
   ''' Switches a named option on or off; the interface fixes no list of valid names.
   ''' </summary>
   Sub SetConnectionOption(ByVal optionName As String, ByVal enabled As Boolean)
-  ReadOnly Property ProviderName As String
-  ''' <summary>
-  ''' DataSource, UserName, UserPassword and SystemDatabaseName share their names with the
-  ''' Connection members set in DataShared.GetConnectionString.
-  ''' </summary>
-  ReadOnly Property DataSource As String
-  ReadOnly Property UserName As String
-  ReadOnly Property UserPassword As String
-  ReadOnly Property SystemDatabaseName As String
-  ReadOnly Property ConnectionPrefix As String
   ReadOnly Property DriverName As String
+  ReadOnly Property ProviderCommandClassName As String
+  ReadOnly Property CommandBuilderClassName As String
+  ReadOnly Property ConnectionClassName As String
+  ReadOnly Property ConnectionStringBuilderClassName As String
+  ReadOnly Property ParameterClassName As String
+  ReadOnly Property DataAdapterClassName As String
   ReadOnly Property CommandClassName As String
   ReadOnly Property NameCasing As ConvertCaseEnum
-  ReadOnly Property QuoteCharacter As String
-  Property ConnectionTail As String
-  ReadOnly Property IdentifierPrefix As String
-  ReadOnly Property IdentifierSuffix As String
-  ReadOnly Property ParameterPrefix As String
+  ReadOnly Property DefaultDatabaseName As String
+  Property DefaultSchemaName As String
+  ReadOnly Property DefaultSystemDatabaseName As String
+  ReadOnly Property DefaultUserName As String
+  ReadOnly Property FileExtension As String
   ''' <summary>
-  ''' Settable together with AutoCommit, so callers may change transaction behaviour after the
+  ''' Settable together with OSAuthentication, so callers may change transaction behaviour after the
   ''' settings object is created.
   ''' </summary>
   Property TransactionIsolation As IsolationLevel
-  Property AutoCommit As Boolean
-  ReadOnly Property DateFormat As String
-  ReadOnly Property TimeFormat As String
+  Property OSAuthentication As Boolean
+  ReadOnly Property ParameterChar As String
+  ReadOnly Property ProviderName As String
   ''' <summary>
   ''' ProviderTypeEnum is the same enum that DataShared.GetConnectionString switches on.
   ''' </summary>
   ReadOnly Property ProviderType As ProviderTypeEnum
-  ReadOnly Property NullValueText As String
-  ReadOnly Property BooleanTrueText As String
-  ReadOnly Property SupportsTransactions As Boolean
-  ReadOnly Property SupportsSchemas As Boolean
-  ReadOnly Property SupportsIndexes As Boolean
-  ReadOnly Property SupportsViews As Boolean
+  ReadOnly Property QuotePrefix As String
+  ReadOnly Property QuoteSuffix As String
+  ReadOnly Property StandardJoins As Boolean
+  ReadOnly Property StandardUnionAll As Boolean
+  ReadOnly Property RequiresServer As Boolean
+  ReadOnly Property RequiresDatabaseName As Boolean
   ReadOnly Property SupportsStoredProcedures As Boolean
-  ReadOnly Property SupportsForeignKeys As Boolean
-  ReadOnly Property EscapeSequence As String
+  ReadOnly Property RequiresSystemDatabase As Boolean
+  ReadOnly Property TableAliasPrefix As String
   ReadOnly Property SupportsUnicode As Boolean
   ReadOnly Property ServerVersion As String
   ReadOnly Property ClientVersion As String
@@ -63,9 +59,9 @@ Namespace About
   ''' </summary>
   ReadOnly Property SplitLines(ByVal sourceCode As String) As String()
   ReadOnly Property RequiredAssemblies(ByVal sourceCode As String) As String()
-  ReadOnly Property IsReadOnly As Boolean
-  ReadOnly Property IsEncrypted As Boolean
-  ReadOnly Property HasPassword As Boolean
+  ReadOnly Property SupportsAsyncFetch As Boolean
+  ReadOnly Property SupportsOSAuthentication As Boolean
+  ReadOnly Property SupportsAuthentication As Boolean
   ReadOnly Property IsConnected As Boolean
   ReadOnly Property IsPooled As Boolean
   ReadOnly Property TableNames As String()
@@ -74,46 +70,46 @@ Namespace About
   ''' Returns one String, unlike the String() of TableNames and ViewNames.
   ''' </summary>
   ReadOnly Property ProcedureNames As String
-  ReadOnly Property CatalogName As String
-  ReadOnly Property SchemaName As String
-  ReadOnly Property TableOwner As String
-  ReadOnly Property ColumnName As String
-  ReadOnly Property ColumnType As String
-  ReadOnly Property ColumnDefault As String
-  ReadOnly Property IndexName As String
-  ReadOnly Property KeyName As String
-  ReadOnly Property ForeignKeyName As String
-  ReadOnly Property ReferencedTable As String
-  ReadOnly Property ReferencedColumn As String
-  ReadOnly Property UpdateRule As String
-  ReadOnly Property DeleteRule As String
-  ReadOnly Property SortOrder As String
-  ReadOnly Property FilterExpression As String
+  ReadOnly Property SqlCastBoolean As String
+  ReadOnly Property SqlCastShort As String
+  ReadOnly Property SqlCastInteger As String
+  ReadOnly Property SqlCastLong As String
+  ReadOnly Property SqlCastSingle As String
+  ReadOnly Property SqlCastDecimal As String
+  ReadOnly Property SqlCastDouble As String
+  ReadOnly Property SqlCastText As String
+  ReadOnly Property SqlCastDate As String
+  ReadOnly Property SqlCastTime As String
+  ReadOnly Property SqlCastOther As String
+  ReadOnly Property SqlCastGuid As String
+  ReadOnly Property SqlAbs As String
+  ReadOnly Property SqlConcatenate2 As String
+  ReadOnly Property SqlConcatenate3 As String
   ReadOnly Property GroupExpression As String
   ReadOnly Property AggregateName As String
   ReadOnly Property ProcedureParameter As String
   ReadOnly Property ParameterDirection As String
-  ReadOnly Property ViewDefinition As String
-  ReadOnly Property TriggerEvent As String
-  ReadOnly Property TriggerTiming As String
-  ReadOnly Property SequenceName As String
-  ReadOnly Property DefaultSchema As String
-  ReadOnly Property CollationName As String
-  ReadOnly Property CharacterSet As String
-  ReadOnly Property NumericPrecision As String
-  ReadOnly Property NumericScale As String
-  ReadOnly Property DateTimeStyle As String
-  ReadOnly Property BinaryPrefix As String
-  ReadOnly Property GuidFormat As String
-  ReadOnly Property LikeOperator As String
-  ReadOnly Property ConcatOperator As String
-  ReadOnly Property NotEqualOperator As String
-  ReadOnly Property LessThanOperator As String
-  ReadOnly Property GreaterThanOperator As String
-  ReadOnly Property LimitClause As String
-  ReadOnly Property OffsetClause As String
-  ReadOnly Property TopClause As String
-  ReadOnly Property TrueLiteral As String
+  ReadOnly Property SqlDay As String
+  ReadOnly Property SqlWeek As String
+  ReadOnly Property SqlMonth As String
+  ReadOnly Property NoLockSuffix As String
+  ReadOnly Property SqlYear As String
+  ReadOnly Property SqlHour As String
+  ReadOnly Property SqlMinute As String
+  ReadOnly Property SqlSecond As String
+  ReadOnly Property SqlIif As String
+  ReadOnly Property SqlIfNull As String
+  ReadOnly Property SqlInstr As String
+  ReadOnly Property SqlLcase As String
+  ReadOnly Property SqlUcase As String
+  ReadOnly Property SqlLeft As String
+  ReadOnly Property SqlLen As String
+  ReadOnly Property SqlMid As String
+  ReadOnly Property SqlReplace As String
+  ReadOnly Property SqlRight As String
+  ReadOnly Property SqlTrim As String
+  ReadOnly Property SqlTrimLeft As String
+  ReadOnly Property SqlTrimRight As String
   ReadOnly Property FalseLiteral As String
   ReadOnly Property NullLiteral As String
   ReadOnly Property CurrentDateFunction As String
@@ -132,9 +128,9 @@ Namespace About
   ReadOnly Property MinFunction As String
   ReadOnly Property SupportsBatchUpdates As Boolean
   ReadOnly Property SupportsOuterJoin As Boolean
-  ReadOnly Property ReservedWords As String()
+  ReadOnly Property BackupQueries As String()
   ReadOnly Property SupportsSubqueries As Boolean
-  ReadOnly Property SystemTables As String()
+  ReadOnly Property CompactQueries As String()
   ReadOnly Property BeginTransactionText As String
   ReadOnly Property CommitText As String
   ReadOnly Property RollbackText As String
@@ -142,7 +138,7 @@ Namespace About
   ReadOnly Property DropDatabaseText As String
   ReadOnly Property SupportsDescribe As Boolean
   ReadOnly Property SupportsExplain As Boolean
-  ReadOnly Property SupportedFunctions As String()
+  ReadOnly Property RestoreQueries As String()
   ReadOnly Property ShowTablesText As String
   ReadOnly Property ShowColumnsText As String
   ReadOnly Property ShowIndexesText As String
@@ -206,54 +202,54 @@ Namespace About
   ReadOnly Property LogKeywords As String()
   ReadOnly Property LogFilters As String()
   ''' <summary>
-  ''' Takes value text and a type name and returns text; the type name format is not fixed by this
-  ''' contract.
+  ''' Takes a procedure name and a database path and returns text; the path format is not fixed by
+  ''' this contract.
   ''' </summary>
-  ReadOnly Property FormattedValue(ByVal valueText As String, ByVal typeName As String) As String
+  ReadOnly Property FormattedValue(ByVal procedureName As String, ByVal databasePath As String) As String
   ReadOnly Property RowLimitText As String
   ReadOnly Property RowOffsetText As String
   ReadOnly Property AllowedValues As String()
   ReadOnly Property DefaultValues As String()
-  ReadOnly Property PlaceholderText As String
-  ReadOnly Property CommentText As String
-  ReadOnly Property MultiLineCommentStart As String
-  ReadOnly Property MultiLineCommentEnd As String
-  ReadOnly Property NewLineText As String
-  ReadOnly Property TabText As String
-  ReadOnly Property SemicolonText As String
-  ReadOnly Property CommaText As String
-  ReadOnly Property DotText As String
-  ReadOnly Property SpaceText As String
-  ReadOnly Property ParenOpenText As String
-  ReadOnly Property ParenCloseText As String
-  ReadOnly Property StarText As String
-  ReadOnly Property EqualsText As String
-  ReadOnly Property PlusText As String
-  ReadOnly Property MinusText As String
-  ReadOnly Property SlashText As String
-  ReadOnly Property PercentText As String
-  ReadOnly Property AmpersandText As String
+  ReadOnly Property TablesListQuery As String
+  ReadOnly Property TablesNameColumn As String
+  ReadOnly Property TablesCatalogColumn As String
+  ReadOnly Property TableRenameQuery As String
+  ReadOnly Property TableRenameSequenceQuery As String
+  ReadOnly Property TriggerCreateQuery As String
+  ReadOnly Property TriggerBeforeText As String
+  ReadOnly Property TriggerAfterText As String
+  ReadOnly Property TriggerInsteadOfText As String
+  ReadOnly Property TriggerProcedureText As String
+  ReadOnly Property TriggerEventSeparator As String
+  ReadOnly Property TriggerDeleteQuery As String
+  ReadOnly Property TriggersListQuery As String
+  ReadOnly Property TriggersTableColumn As String
+  ReadOnly Property TriggersNameColumn As String
+  ReadOnly Property TriggersCatalogColumn As String
+  ReadOnly Property ViewCreateQuery As String
+  ReadOnly Property ViewCreateParameters As String
+  ReadOnly Property ViewCreateBody As String
   ''' <summary>
-  ''' Counterpart of FormattedValue for names, taking the name and a type name.
+  ''' Counterpart of FormattedValue for TableExist, taking the table name and the owner name.
   ''' </summary>
-  ReadOnly Property FormattedName(ByVal name As String, ByVal typeName As String) As String
-  ReadOnly Property QueryPrefix As String
-  ReadOnly Property QuerySuffix As String
-  ReadOnly Property ValueSeparator As String
-  ReadOnly Property KeyValueSeparator As String
-  ReadOnly Property PrimaryKeyColumns As String()
-  ReadOnly Property UniqueColumns As String()
-  ReadOnly Property SequenceStart As String
-  ReadOnly Property ForeignKeyColumns As String()
-  ReadOnly Property IndexColumns As String()
-  ReadOnly Property ViewColumns As String()
-  ReadOnly Property DefaultCharacter As String
-  ReadOnly Property CaseSensitiveText As String
-  ReadOnly Property AutoIncrementText As String
-  ReadOnly Property IdentityText As String
-  ReadOnly Property NullableText As String
-  ReadOnly Property NotNullText As String
-  ReadOnly Property UniqueText As String
+  ReadOnly Property TableExistQuery(ByVal tableName As String, ByVal ownerName As String) As String
+  ReadOnly Property ViewDeleteQuery As String
+  ReadOnly Property ViewsListQuery As String
+  ReadOnly Property ViewsNameColumn As String
+  ReadOnly Property ViewsCatalogColumn As String
+  ReadOnly Property UserAddToGroupQueries As String()
+  ReadOnly Property UserAddQueries As String()
+  ReadOnly Property DefaultUserPassword As String
+  ReadOnly Property UserDeleteFromGroupQueries As String()
+  ReadOnly Property UserDeleteQueries As String()
+  ReadOnly Property UserPasswordChangeQueries As String()
+  ReadOnly Property UserPasswordChangeDefault As String
+  ReadOnly Property GroupUsersListQuery As String
+  ReadOnly Property GroupUsersGroupColumn As String
+  ReadOnly Property GroupUsersUserColumn As String
+  ReadOnly Property UsersListQuery As String
+  ReadOnly Property UsersListUserColumn As String
+  ReadOnly Property UsersListExcludes As String
   ''' <summary>
   ''' Read-only collection, so callers can enumerate the drivers but not add or remove them through
   ''' this property.

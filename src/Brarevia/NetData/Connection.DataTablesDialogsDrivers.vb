@@ -48,7 +48,7 @@ Namespace Brarevia.NetData
 
             ' Entries go through ApplyParameterList in array order, once per table when the driver
             ' splits tables.
-            iRestoreQueries = _driver.SupportedFunctions
+            iRestoreQueries = _driver.RestoreQueries
             If iRestoreQueries IsNot Nothing AndAlso iRestoreQueries.Length > 0 Then
                 bSplitTables = _driver.SupportsDescribe
                 bRestoreFromDirectory = _driver.SupportsExplain
@@ -251,11 +251,11 @@ Namespace Brarevia.NetData
                         sPath &= "\"
                     End If
 
-                    ' ParameterPrefix is read as a semicolon-separated list of extensions, e.g.
+                    ' FileExtension is read as a semicolon-separated list of extensions, e.g.
                     ' "mdb;accdb" searches *.mdb and *.accdb. Full paths are returned, and with no
                     ' extensions the list is empty.
-                    If Not String.IsNullOrEmpty(_driver.ParameterPrefix) Then
-                        Dim sDatabasesCopyFilters As String() = Split(_driver.ParameterPrefix, ";")
+                    If Not String.IsNullOrEmpty(_driver.FileExtension) Then
+                        Dim sDatabasesCopyFilters As String() = Split(_driver.FileExtension, ";")
                         Dim lstFolders As New List(Of String)
                         For Each sFilterfile In sDatabasesCopyFilters
                             For Each sFile In IO.Directory.GetFiles(sPath, "*." & sFilterfile)
@@ -655,12 +655,12 @@ Namespace Brarevia.NetData
             'Assign the selected Driver Name
             _driver.SetConnectionOption(sDriverName, bUnicode)
             'Create and store a reference to the Driver routines
-            _providerAssembly = _driver(_driver.TimeFormat)
+            _providerAssembly = _driver(_driver.ProviderName)
             If _providerAssembly Is Nothing Then
                 Throw New Exception("Unable to implements Driver interface for '" & Me.DriverName & "' not exists.")
             End If
             ' _userName is taken from the new driver on every init, replacing any earlier value.
-            _userName = _driver.IdentifierSuffix
+            _userName = _driver.DefaultUserName
 
             ' Returns True or throws; it never returns False.
             Return True

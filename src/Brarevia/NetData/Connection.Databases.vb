@@ -141,9 +141,9 @@ Namespace Brarevia.NetData
 
                 Else
 
-                    ' SystemTables supplies the compaction statements for this driver. If it is
+                    ' CompactQueries supplies the compaction statements for this driver. If it is
                     ' Nothing or empty, the method throws further down.
-                    Dim tSqlList() As String = _driver.SystemTables
+                    Dim tSqlList() As String = _driver.CompactQueries
 
                     '
                     'Se existe SQL de compactação para o driver, compacta, senão sai de cena
@@ -411,7 +411,7 @@ Namespace Brarevia.NetData
                     ' connection is what creates the file.
                     tConStr = ConnectionStringBuild.RemoveParameter(tConStr, StringTable.ReadPackedString(85294))
 
-                    tConSqlite = DirectCast(CreateProviderInstance(ProviderDriver.UserPassword), System.Data.Common.DbConnection)
+                    tConSqlite = DirectCast(CreateProviderInstance(ProviderDriver.ConnectionClassName), System.Data.Common.DbConnection)
                     '
                     tConSqlite.ConnectionString = tConStr
                     tConSqlite.Open()
@@ -452,10 +452,10 @@ Namespace Brarevia.NetData
                     'Verifica se tem SQL a ser executado
                     If tSql.Length > 0 Then
 
-                        ' _dataSource takes the driver's QuoteCharacter value as the base to
+                        ' _dataSource takes the driver's DefaultDatabaseName value as the base to
                         ' connect to while the database is created. An empty value skips opening.
                         ' The saved value is restored afterwards.
-                        _dataSource = _driver.QuoteCharacter
+                        _dataSource = _driver.DefaultDatabaseName
 
                         '
                         'Verifica se foi definida uma base para a conexão
@@ -466,7 +466,7 @@ Namespace Brarevia.NetData
 
                                 ' A failed Open records this error, but the statement still runs.
                                 ' A later failure in this block replaces pEx.
-                                pEx = New Exception(StringTable.ReadPackedString(85321) & _driver.TimeFormat & StringTable.ReadPackedString(85376) & DBName)
+                                pEx = New Exception(StringTable.ReadPackedString(85321) & _driver.ProviderName & StringTable.ReadPackedString(85376) & DBName)
 
                             End If
 
@@ -506,7 +506,7 @@ Namespace Brarevia.NetData
 
                             '
                             'Trata os erros ocorridos na execução do SQL
-                            pEx = New Exception(StringTable.ReadPackedString(85321) & _driver.TimeFormat & StringTable.ReadPackedString(85376) & DBName)
+                            pEx = New Exception(StringTable.ReadPackedString(85321) & _driver.ProviderName & StringTable.ReadPackedString(85376) & DBName)
                             ' A code statement that returns Nothing or False is reported with the
                             ' same error as a failed SQL command.
                             Exit Try
@@ -517,7 +517,7 @@ Namespace Brarevia.NetData
                         'Cria a base de dados
                         If Not ExecuteSqlCommand(tSql, True) Then
 
-                            pEx = New Exception(StringTable.ReadPackedString(85321) & _driver.TimeFormat & StringTable.ReadPackedString(85376) & DBName)
+                            pEx = New Exception(StringTable.ReadPackedString(85321) & _driver.ProviderName & StringTable.ReadPackedString(85376) & DBName)
 
                         End If
 

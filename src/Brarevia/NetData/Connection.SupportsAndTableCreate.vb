@@ -9,7 +9,7 @@ Partial Public NotInheritable Class Connection : Implements IDisposable
 #Region "Properties"
 
 	Public Function SqlYear(ByVal sExpression As String) As String
-		Return _driver.DefaultSchema.Replace(SQL_WORD_COLUMN_NAME,
+		Return _driver.SqlYear.Replace(SQL_WORD_COLUMN_NAME,
 			FormatSQL(sExpression, True))
 	End Function
 
@@ -36,28 +36,28 @@ Partial Public NotInheritable Class Connection : Implements IDisposable
 
 	Public Function Supports(ByVal SupportOptions As SupportsEnum) As Boolean
 		Select Case SupportOptions
-			Case SupportsEnum.Authentication : Return _driver.HasPassword
-			Case SupportsEnum.AsyncFetch : Return _driver.IsReadOnly
-			Case SupportsEnum.DatabaseBackup : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite OrElse _driver.ReservedWords.Length > 0
-			Case SupportsEnum.DatabaseCompact : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.SystemTables.Length > 0
+			Case SupportsEnum.Authentication : Return _driver.SupportsAuthentication
+			Case SupportsEnum.AsyncFetch : Return _driver.SupportsAsyncFetch
+			Case SupportsEnum.DatabaseBackup : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite OrElse _driver.BackupQueries.Length > 0
+			Case SupportsEnum.DatabaseCompact : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.CompactQueries.Length > 0
 			Case SupportsEnum.DatabaseCreate : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite OrElse _driver.BeginTransactionText.Length > 0
 			Case SupportsEnum.DatabaseDelete : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite OrElse _driver.CommitText.Length > 0
 			Case SupportsEnum.DatabaseExist : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite OrElse _driver.RollbackText.Length > 0
 			Case SupportsEnum.DatabasePassword : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite
-			Case SupportsEnum.DatabaseRestore : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite OrElse _driver.SupportedFunctions.Length > 0
+			Case SupportsEnum.DatabaseRestore : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite OrElse _driver.RestoreQueries.Length > 0
 			Case SupportsEnum.DatabasesList : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite OrElse _driver.RollbackText.Length > 0
 			Case SupportsEnum.ForeignKeys : Return _driver.ShowTablesText.Length > 0
 			Case SupportsEnum.Groups : Return _driver.DropTriggerText.Length > 0 OrElse _driver.ProviderType = ProviderTypeEnum.Access
-			Case SupportsEnum.GroupUsers : Return _driver.PrimaryKeyColumns.Length > 0 OrElse _driver.ProviderType = ProviderTypeEnum.Access
+			Case SupportsEnum.GroupUsers : Return _driver.UserAddToGroupQueries.Length > 0 OrElse _driver.ProviderType = ProviderTypeEnum.Access
 			Case SupportsEnum.OpenMode : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite
-			Case SupportsEnum.OSAuthentication : Return _driver.IsEncrypted
+			Case SupportsEnum.OSAuthentication : Return _driver.SupportsOSAuthentication
 			Case SupportsEnum.Procedures : Return _driver.WarningPrefix.Length > 0
 			Case SupportsEnum.Schemas : Return _driver.IsConnected
-			Case SupportsEnum.Triggers : Return _driver.TabText.Length > 0
-			Case SupportsEnum.Users : Return _driver.UniqueColumns.Length > 0 OrElse _driver.ProviderType = ProviderTypeEnum.Access
+			Case SupportsEnum.Triggers : Return _driver.TriggerCreateQuery.Length > 0
+			Case SupportsEnum.Users : Return _driver.UserAddQueries.Length > 0 OrElse _driver.ProviderType = ProviderTypeEnum.Access
 			' A Nothing or empty column list counts as unsupported.
-			Case SupportsEnum.UserPasswordChange : Dim asColumns() As String = _driver.ViewColumns : Return Not (IsNothing(asColumns) OrElse asColumns.Length = 0)
-			Case SupportsEnum.Views : Return _driver.SlashText.Length > 0
+			Case SupportsEnum.UserPasswordChange : Dim asColumns() As String = _driver.UserPasswordChangeQueries : Return Not (IsNothing(asColumns) OrElse asColumns.Length = 0)
+			Case SupportsEnum.Views : Return _driver.ViewCreateQuery.Length > 0
 			' Any option not listed reports False.
 			Case Else : Return False
 		End Select

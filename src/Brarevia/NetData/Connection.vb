@@ -163,10 +163,10 @@ Namespace Brarevia.NetData
         ''' </summary>
         ''' <param name="oDataAdapter">Il DataAdapter associato</param>
         Public Function CommandBuilder(ByVal oDataAdapter As DbDataAdapter) As DbCommandBuilder
-            Dim builder As DbCommandBuilder = DirectCast(CreateProviderInstance(Me._driver.UserName), DbCommandBuilder)
+            Dim builder As DbCommandBuilder = DirectCast(CreateProviderInstance(Me._driver.CommandBuilderClassName), DbCommandBuilder)
             builder.DataAdapter = oDataAdapter
-            builder.QuotePrefix = Me._driver.NullValueText
-            builder.QuoteSuffix = Me._driver.BooleanTrueText
+            builder.QuotePrefix = Me._driver.QuotePrefix
+            builder.QuoteSuffix = Me._driver.QuoteSuffix
 
             ' For PostgreSql, generated UPDATE statements set every column, not only the changed
             ' ones.
@@ -209,7 +209,7 @@ Namespace Brarevia.NetData
             Dim cs As String = String.Empty
 
             'Provider.
-            cs += StringTable.ReadPackedString(56) + _driver.ProviderName + StringTable.ReadPackedString(79)
+            cs += StringTable.ReadPackedString(56) + _driver.DriverName + StringTable.ReadPackedString(79)
             cs += StringTable.ReadPackedString(83739) + _driver.SupportsUnicode.ToString() + StringTable.ReadPackedString(79)
 
             cs += StringTable.ReadPackedString(82) + Me._dataSource2 + StringTable.ReadPackedString(79)
@@ -222,14 +222,14 @@ Namespace Brarevia.NetData
                 cs += StringTable.ReadPackedString(132) + Me._userId + StringTable.ReadPackedString(79)
             End If
 
-            ' The pair is written only when AutoCommit is True, so the value written is always
+            ' The pair is written only when OSAuthentication is True, so the value written is always
             ' True.
-            If Me._driver.AutoCommit Then
-                cs += StringTable.ReadPackedString(83768) + Me._driver.AutoCommit.ToString() + StringTable.ReadPackedString(79)
+            If Me._driver.OSAuthentication Then
+                cs += StringTable.ReadPackedString(83768) + Me._driver.OSAuthentication.ToString() + StringTable.ReadPackedString(79)
             End If
 
             'Userid e Password.
-            If Me._driver.HasPassword Then
+            If Me._driver.SupportsAuthentication Then
                 ' The user name and _extraOptions are written only when the driver has a password
                 ' and bPersistSecurityInfo is True.
                 If bPersistSecurityInfo Then
@@ -302,7 +302,7 @@ Namespace Brarevia.NetData
                                           ByVal sSysDatabase As String, _
                                           ByVal sDatabasePassword As String, _
                                           ByVal bPersistSecurityInfo As Boolean) As String
-            Dim cBuilder As New ConnectionStringBuild(_driver.ProviderName, _driver.SupportsUnicode)
+            Dim cBuilder As New ConnectionStringBuild(_driver.DriverName, _driver.SupportsUnicode)
             With cBuilder
                 .CommandTimeout = Me._commandTimeoutSeconds
                 .ConnectionTimeout = Me._connectionTimeout
@@ -312,8 +312,8 @@ Namespace Brarevia.NetData
                 .UserName = Me._userName
                 .Password = Me._extraOptions
                 .DatabasePassword = sDatabasePassword
-                ' OSAuthentication takes the driver's AutoCommit flag.
-                .OSAuthentication = Me._driver.AutoCommit
+                ' OSAuthentication takes the driver's OSAuthentication flag.
+                .OSAuthentication = Me._driver.OSAuthentication
                 .PersistSecurityInfo = bPersistSecurityInfo
                 .OpenMode = Me._currentOpenMode
             End With
