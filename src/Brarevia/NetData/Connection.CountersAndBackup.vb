@@ -287,7 +287,7 @@ Namespace Brarevia.NetData
                         zipFiles = _driver.SupportsOuterJoin
                         'vamos a analizar las tablas disponibles a guardar
                         DBPath = Me.BuildDriverConnectionString(DBName,
-                                                          _userId,
+                                                          _systemDatabaseName,
                                                           String.Empty,
                                                           False)
 
@@ -318,9 +318,9 @@ Namespace Brarevia.NetData
                                 sExportParameters.Add(About.StringTable.ReadPackedString(84212), aTableNames(i))
                                 sExportParameters.Add(About.StringTable.ReadPackedString(84235), DBPath)
                                 sExportParameters.Add(About.StringTable.ReadPackedString(84272), _dataSource)
-                                sExportParameters.Add(About.StringTable.ReadPackedString(84301), _userId)
+                                sExportParameters.Add(About.StringTable.ReadPackedString(84301), _systemDatabaseName)
                                 sExportParameters.Add(About.StringTable.ReadPackedString(84322), _userName)
-                                sExportParameters.Add(About.StringTable.ReadPackedString(84343), _extraOptions)
+                                sExportParameters.Add(About.StringTable.ReadPackedString(84343), _userPassword)
                                 sExportParameters.Add(About.StringTable.ReadPackedString(84372), sFileDestino)
                                 ' Templates are tried in order, and the first one whose applied
                                 ' result is empty ends the loop. A result wrapped in the two
@@ -354,9 +354,9 @@ Namespace Brarevia.NetData
                             sExportParameters.Add(About.StringTable.ReadPackedString(84179), DBName)
                             sExportParameters.Add(About.StringTable.ReadPackedString(84235), DBPath)
                             sExportParameters.Add(About.StringTable.ReadPackedString(84272), _dataSource)
-                            sExportParameters.Add(About.StringTable.ReadPackedString(84301), _userId)
+                            sExportParameters.Add(About.StringTable.ReadPackedString(84301), _systemDatabaseName)
                             sExportParameters.Add(About.StringTable.ReadPackedString(84322), _userName)
-                            sExportParameters.Add(About.StringTable.ReadPackedString(84343), _extraOptions)
+                            sExportParameters.Add(About.StringTable.ReadPackedString(84343), _userPassword)
                             sExportParameters.Add(About.StringTable.ReadPackedString(84372), sFileDestino)
                             For j = 0 To aBackupSql.Length - 1
                                 sError = ApplyParameterList(aBackupSql(j), sExportParameters)

@@ -53,7 +53,7 @@ Namespace Brarevia.NetData
                 bSplitTables = _driver.SupportsDescribe
                 bRestoreFromDirectory = _driver.SupportsExplain
 
-                oldDBName = BuildDriverConnectionString(DBName, _userId, String.Empty, False)
+                oldDBName = BuildDriverConnectionString(DBName, _systemDatabaseName, String.Empty, False)
 
                 If bSplitTables Then
                     For Each sTable In TablesList()
@@ -82,9 +82,9 @@ Namespace Brarevia.NetData
                             diParams.Add("TableName", sTable)
                             diParams.Add("DBPATH", oldDBName)
                             diParams.Add("DBFILE", _dataSource)
-                            diParams.Add("DBFVER", _userId)
+                            diParams.Add("DBFVER", _systemDatabaseName)
                             diParams.Add("DBLCID#", _userName)
-                            diParams.Add("DBCompatibilityLevel", _extraOptions)
+                            diParams.Add("DBCompatibilityLevel", _userPassword)
                             diParams.Add("TABLESPATH", sTablesPath)
                             sSQL = ApplyParameterList(sRestoreQueryName, diParams)
                             ' An empty query skips the remaining queries for this table only; the
@@ -121,9 +121,9 @@ Namespace Brarevia.NetData
                     diParams.Add("DBName", DBName)
                     diParams.Add("DBPATH", oldDBName)
                     diParams.Add("DBFILE", _dataSource)
-                    diParams.Add("DBFVER", _userId)
+                    diParams.Add("DBFVER", _systemDatabaseName)
                     diParams.Add("DBLCID#", _userName)
-                    diParams.Add("DBCompatibilityLevel", _extraOptions)
+                    diParams.Add("DBCompatibilityLevel", _userPassword)
                     ' Without table splitting, TABLESPATH is the source file itself and there is
                     ' no TableName key.
                     diParams.Add("TABLESPATH", sSource)
@@ -284,9 +284,9 @@ Namespace Brarevia.NetData
                     Dim diParams As New ListDictionary
                     diParams.Add("DBPATH", ConnectionStringDriver(False))
                     diParams.Add("DBFILE", _dataSource)
-                    diParams.Add("DBFVER", _userId)
+                    diParams.Add("DBFVER", _systemDatabaseName)
                     diParams.Add("DBLCID#", _userName)
-                    diParams.Add("DBCompatibilityLevel", _extraOptions)
+                    diParams.Add("DBCompatibilityLevel", _userPassword)
 
                     If sSQL.StartsWith("SELECT ") AndAlso sSQL.Contains("""") Then
                         ' Only text with a double quote comes here, so index 1 exists. A query

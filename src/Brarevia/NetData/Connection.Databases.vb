@@ -155,7 +155,7 @@ Namespace Brarevia.NetData
 
                         '
                         'Monta a string de conexão de destino
-                        tDestConStr = BuildDriverConnectionString(_dataSource, _userId, String.Empty, False)
+                        tDestConStr = BuildDriverConnectionString(_dataSource, _systemDatabaseName, String.Empty, False)
 
                         '
                         'Compacta tabela por tabela
@@ -177,9 +177,9 @@ Namespace Brarevia.NetData
                                     tParam.Add(StringTable.ReadPackedString(84212), tTables(tI))
                                     tParam.Add(StringTable.ReadPackedString(84235), tDestConStr)
                                     tParam.Add(StringTable.ReadPackedString(84272), _dataSource)
-                                    tParam.Add(StringTable.ReadPackedString(84301), _userId)
+                                    tParam.Add(StringTable.ReadPackedString(84301), _systemDatabaseName)
                                     tParam.Add(StringTable.ReadPackedString(84322), _userName)
-                                    tParam.Add(StringTable.ReadPackedString(84343), _extraOptions)
+                                    tParam.Add(StringTable.ReadPackedString(84343), _userPassword)
                                     '
                                     tSql = ApplyParameterList(tSqlList(tC), tParam)
                                     ' Exit For leaves only the statement loop, so compaction goes
@@ -219,9 +219,9 @@ Namespace Brarevia.NetData
                             tParam.Add(StringTable.ReadPackedString(85105), tPathTmp)
                             tParam.Add(StringTable.ReadPackedString(84235), tDestConStr)
                             tParam.Add(StringTable.ReadPackedString(84272), _dataSource)
-                            tParam.Add(StringTable.ReadPackedString(84301), _userId)
+                            tParam.Add(StringTable.ReadPackedString(84301), _systemDatabaseName)
                             tParam.Add(StringTable.ReadPackedString(84322), _userName)
-                            tParam.Add(StringTable.ReadPackedString(84343), _extraOptions)
+                            tParam.Add(StringTable.ReadPackedString(84343), _userPassword)
 
                             '
                             For tC = 0 To tSqlList.Length - 1
@@ -334,7 +334,7 @@ Namespace Brarevia.NetData
             ' outcome below restores or replaces them.
             Dim tBkpDBName As String = _dataSource
             Dim tBkpPassword As String = _databasePassword
-            Dim tBkpDBSystem As String = _userId
+            Dim tBkpDBSystem As String = _systemDatabaseName
 
             If pCurrentDbWasOpen Then
 
@@ -481,7 +481,7 @@ Namespace Brarevia.NetData
                         tParam.Add(StringTable.ReadPackedString(85462), DBSystem)
                         tParam.Add(StringTable.ReadPackedString(84235), tConStr)
                         tParam.Add(StringTable.ReadPackedString(84322), _userName)
-                        tParam.Add(StringTable.ReadPackedString(84343), _extraOptions)
+                        tParam.Add(StringTable.ReadPackedString(84343), _userPassword)
 
                         '
                         'Obtém o sql
@@ -554,7 +554,7 @@ Namespace Brarevia.NetData
                     ' method returns the result of opening it.
                     _dataSource = DBName
                     _databasePassword = DBPassword
-                    _userId = DBSystem
+                    _systemDatabaseName = DBSystem
 
                     '
                     'Reestabelece a conexão atual
@@ -566,7 +566,7 @@ Namespace Brarevia.NetData
                     'Reestabelece os valores retirados
                     _dataSource = tBkpDBName
                     _databasePassword = tBkpPassword
-                    _userId = tBkpDBSystem
+                    _systemDatabaseName = tBkpDBSystem
 
                     ' When OpenConnection is False and nothing was open before, a successful
                     ' creation still returns False.
@@ -580,7 +580,7 @@ Namespace Brarevia.NetData
                 'Retorna as variáveis de conexão que haviam sido alteradas no inicio da função
                 _dataSource = tBkpDBName
                 _databasePassword = tBkpPassword
-                _userId = tBkpDBSystem
+                _systemDatabaseName = tBkpDBSystem
 
                 ' The previous connection is reopened before the error is rethrown. If Open itself
                 ' throws, that exception replaces pEx.
@@ -623,7 +623,7 @@ Namespace Brarevia.NetData
 
                     '
                     'Monta a string de conexão do destino
-                    Dim tDestConStr As String = BuildDriverConnectionString(DBName, _userId, String.Empty, False)
+                    Dim tDestConStr As String = BuildDriverConnectionString(DBName, _systemDatabaseName, String.Empty, False)
 
                     '
                     'Cria parâmetros para do SQL
@@ -631,9 +631,9 @@ Namespace Brarevia.NetData
                     tParamSql.Add(StringTable.ReadPackedString(85697), DBName)
                     tParamSql.Add(StringTable.ReadPackedString(84235), tDestConStr)
                     tParamSql.Add(StringTable.ReadPackedString(84272), _dataSource)
-                    tParamSql.Add(StringTable.ReadPackedString(84301), _userId)
+                    tParamSql.Add(StringTable.ReadPackedString(84301), _systemDatabaseName)
                     tParamSql.Add(StringTable.ReadPackedString(84322), _userName)
-                    tParamSql.Add(StringTable.ReadPackedString(84343), _extraOptions)
+                    tParamSql.Add(StringTable.ReadPackedString(84343), _userPassword)
 
                     '
                     'Processa o SQL e executa 

@@ -100,10 +100,10 @@ Partial Public NotInheritable Class Connection
                 ' Each of these fields must be non-null or Replace throws.
                 codeLine = codeLine.Replace(About.StringTable.ReadPackedString(87063), _dataSource2.Replace(About.StringTable.ReadPackedString(58860), About.StringTable.ReadPackedString(87088)))
                 codeLine = codeLine.Replace(About.StringTable.ReadPackedString(84272), _dataSource.Replace(About.StringTable.ReadPackedString(58860), About.StringTable.ReadPackedString(87088)))
-                codeLine = codeLine.Replace(About.StringTable.ReadPackedString(84301), _userId.Replace(About.StringTable.ReadPackedString(58860), About.StringTable.ReadPackedString(87088)))
+                codeLine = codeLine.Replace(About.StringTable.ReadPackedString(84301), _systemDatabaseName.Replace(About.StringTable.ReadPackedString(58860), About.StringTable.ReadPackedString(87088)))
                 codeLine = codeLine.Replace(About.StringTable.ReadPackedString(87093), _databasePassword.Replace(About.StringTable.ReadPackedString(58860), About.StringTable.ReadPackedString(87088)))
                 codeLine = codeLine.Replace(About.StringTable.ReadPackedString(84322), _userName.Replace(About.StringTable.ReadPackedString(58860), About.StringTable.ReadPackedString(87088)))
-                codeLine = codeLine.Replace(About.StringTable.ReadPackedString(84343), _extraOptions.Replace(About.StringTable.ReadPackedString(58860), About.StringTable.ReadPackedString(87088)))
+                codeLine = codeLine.Replace(About.StringTable.ReadPackedString(84343), _userPassword.Replace(About.StringTable.ReadPackedString(58860), About.StringTable.ReadPackedString(87088)))
 
                 ' Substitui as variaveis
                 If replacements IsNot Nothing Then

@@ -203,7 +203,7 @@ Partial Public NotInheritable Class Connection
           cnn = New ADODB.Connection
           cnn.CursorLocation = ADODB.CursorLocationEnum.adUseClient
           cnn.Open(BuildDriverConnectionString(_dataSource,
-                                               _userId,
+                                               _systemDatabaseName,
                                                _databasePassword, False))
           iCatalog.ActiveConnection = cnn
         End If

@@ -547,7 +547,7 @@ Namespace Brarevia.NetData
 
         Public Property SystemDatabaseName() As String  'bc
             Get
-                Return _userId
+                Return _systemDatabaseName
             End Get
             Set(ByVal Value As String)
                 If (IsOpen) Then
@@ -555,16 +555,16 @@ Namespace Brarevia.NetData
                 End If
 
                 If (_driver Is Nothing) Then
-                    _userId = Value
+                    _systemDatabaseName = Value
                 Else
                     ' The same casing rule as DatabaseName is applied to this name.
                     Select Case _driver.NameCasing
                         Case ConvertCaseEnum.Lower
-                            _userId = Value.ToLower
+                            _systemDatabaseName = Value.ToLower
                         Case ConvertCaseEnum.Upper
-                            _userId = Value.ToUpper
+                            _systemDatabaseName = Value.ToUpper
                         Case Else
-                            _userId = Value
+                            _systemDatabaseName = Value
                     End Select
                 End If
 
@@ -640,14 +640,14 @@ Namespace Brarevia.NetData
         ''' </example>
         Public Property UserPassword() As String   'bc
             Get
-                Return _extraOptions
+                Return _userPassword
             End Get
             Set(ByVal Value As String)
                 ' This value can only be changed while closed.
                 If (IsOpen) Then
                     Throw New Exception(About.StringTable.ReadPackedString(101309))
                 End If
-                _extraOptions = Value
+                _userPassword = Value
             End Set
         End Property
 

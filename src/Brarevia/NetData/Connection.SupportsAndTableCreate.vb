@@ -214,7 +214,7 @@ Partial Public NotInheritable Class Connection : Implements IDisposable
 
 				' Rights are granted only when a user id is set and the connected user name
 				' differs from DefaultUserName, compared case-insensitively.
-				If _userId.Length > 0 Then
+				If _systemDatabaseName.Length > 0 Then
 					If _userName.ToLower <> DefaultUserName.ToLower Then
 						oUsers = oCatalog.Users
 

@@ -287,7 +287,7 @@ Partial Public NotInheritable Class Connection
         If (lUserPasword.Length = 0) Then
             lUserPasword = Me._driver.SequenceStart
         End If
-        Dim lPBinaryString As String = Me.BuildDriverConnectionString(Me._dataSource, Me._userId, Me._databasePassword, False)
+        Dim lPBinaryString As String = Me.BuildDriverConnectionString(Me._dataSource, Me._systemDatabaseName, Me._databasePassword, False)
         Dim lDiccionario As ListDictionary = New ListDictionary
         If (sGroupName.Length > 0) Then
             lDiccionario.Add(StringTable.ReadPackedString(88864), sGroupName)
@@ -295,8 +295,8 @@ Partial Public NotInheritable Class Connection
         lDiccionario.Add(StringTable.ReadPackedString(97052), sUserName)
         lDiccionario.Add(StringTable.ReadPackedString(88636), lUserPasword)
         lDiccionario.Add(StringTable.ReadPackedString(84322), Me._userName)
-        lDiccionario.Add(StringTable.ReadPackedString(84343), Me._extraOptions)
-        lDiccionario.Add(StringTable.ReadPackedString(84301), Me._userId)
+        lDiccionario.Add(StringTable.ReadPackedString(84343), Me._userPassword)
+        lDiccionario.Add(StringTable.ReadPackedString(84301), Me._systemDatabaseName)
         lDiccionario.Add(StringTable.ReadPackedString(87093), Me._databasePassword)
         lDiccionario.Add(StringTable.ReadPackedString(84235), lPBinaryString)
         Dim Result As String = String.Empty
@@ -357,15 +357,15 @@ Partial Public NotInheritable Class Connection
 				Return True
 			End If
 		End If
-		Dim lPBinaryString As String = Me.BuildDriverConnectionString(Me._dataSource, Me._userId, Me._databasePassword, False)
+		Dim lPBinaryString As String = Me.BuildDriverConnectionString(Me._dataSource, Me._systemDatabaseName, Me._databasePassword, False)
 		Dim lDiccionario As ListDictionary = New ListDictionary()
 		If (sGroupName.Length > 0) Then
 			lDiccionario.Add(StringTable.ReadPackedString(88864), sGroupName)
 		End If
 		lDiccionario.Add(StringTable.ReadPackedString(97378), sUserName)
 		lDiccionario.Add(StringTable.ReadPackedString(84322), Me._userName)
-		lDiccionario.Add(StringTable.ReadPackedString(84343), Me._extraOptions)
-		lDiccionario.Add(StringTable.ReadPackedString(84301), Me._userId)
+		lDiccionario.Add(StringTable.ReadPackedString(84343), Me._userPassword)
+		lDiccionario.Add(StringTable.ReadPackedString(84301), Me._systemDatabaseName)
 		lDiccionario.Add(StringTable.ReadPackedString(87093), Me._databasePassword)
 		lDiccionario.Add(StringTable.ReadPackedString(84235), lPBinaryString)
 		Dim Result As String = String.Empty

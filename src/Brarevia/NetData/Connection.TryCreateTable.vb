@@ -353,7 +353,7 @@ Partial Public NotInheritable Class Connection
         dicParams.Add("[Columns]", sbFields.ToString)
         dicParams.Add("[IndexName]", _driver.DBH_IndexName)
         dicParams.Add("[UserName]", _userName)
-        dicParams.Add("[ExtraOptions]", _extraOptions)
+        dicParams.Add("[ExtraOptions]", _userPassword)
         ' The scripts run in order; a script that becomes empty after substitution ends the loop,
         ' so no later script runs.
         Dim asScripts() As String = _driver.DBH_CreateTable

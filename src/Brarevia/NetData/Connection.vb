@@ -20,9 +20,9 @@ Namespace Brarevia.NetData
         Private _activeConnection As Object 'database object
         Private _driver As IConnectionSettings
         Private _currentOpenMode As OpenModeEnum
-        Private _userId As String
+        Private _systemDatabaseName As String
         Private _userName As String
-        Private _extraOptions As String
+        Private _userPassword As String
 
 #End Region
 
@@ -197,7 +197,7 @@ Namespace Brarevia.NetData
         ''' Ottiene il Connection String del database attivo.
         ''' </summary>
         Public Function ConnectionString() As String
-            ' By default the string includes the user name and the _extraOptions value.
+            ' By default the string includes the user name and the _userPassword value.
             Return Me.ConnectionString(True)
         End Function
 
@@ -216,10 +216,10 @@ Namespace Brarevia.NetData
 
             cs += StringTable.ReadPackedString(105) + Me._dataSource + StringTable.ReadPackedString(79)
 
-            ' _userId must not be Nothing, because its Length is read. An empty value omits the
+            ' _systemDatabaseName must not be Nothing, because its Length is read. An empty value omits the
             ' pair.
-            If Me._userId.Length > 0 Then
-                cs += StringTable.ReadPackedString(132) + Me._userId + StringTable.ReadPackedString(79)
+            If Me._systemDatabaseName.Length > 0 Then
+                cs += StringTable.ReadPackedString(132) + Me._systemDatabaseName + StringTable.ReadPackedString(79)
             End If
 
             ' The pair is written only when AutoCommit is True, so the value written is always
@@ -230,11 +230,11 @@ Namespace Brarevia.NetData
 
             'Userid e Password.
             If Me._driver.HasPassword Then
-                ' The user name and _extraOptions are written only when the driver has a password
+                ' The user name and _userPassword are written only when the driver has a password
                 ' and bPersistSecurityInfo is True.
                 If bPersistSecurityInfo Then
                     cs += StringTable.ReadPackedString(222) + Me._userName + StringTable.ReadPackedString(79)
-                    cs += StringTable.ReadPackedString(241) + Me._extraOptions + StringTable.ReadPackedString(79)
+                    cs += StringTable.ReadPackedString(241) + Me._userPassword + StringTable.ReadPackedString(79)
                 End If
             End If
 
@@ -285,9 +285,9 @@ Namespace Brarevia.NetData
         ''' Restituisce una Connection String adeguata per utilizzarla con il DriverManager.
         ''' </summary>
         Public Function ConnectionStringDriver() As String
-            ' _userId is passed as the sSysDatabase argument, and security information is
+            ' _systemDatabaseName is passed as the sSysDatabase argument, and security information is
             ' included.
-            Return Me.BuildDriverConnectionString(Me._dataSource, Me._userId, Me._databasePassword, True)
+            Return Me.BuildDriverConnectionString(Me._dataSource, Me._systemDatabaseName, Me._databasePassword, True)
         End Function
 
         ''' <summary>
@@ -295,7 +295,7 @@ Namespace Brarevia.NetData
         ''' </summary>
         ''' <param name="bPersistSecurityInfo">Indica se includere il timeout, password, userid e opensql</param>
         Public Function ConnectionStringDriver(ByVal bPersistSecurityInfo As Boolean) As String
-            Return Me.BuildDriverConnectionString(Me._dataSource, Me._userId, Me._databasePassword, bPersistSecurityInfo)
+            Return Me.BuildDriverConnectionString(Me._dataSource, Me._systemDatabaseName, Me._databasePassword, bPersistSecurityInfo)
         End Function
 
         Private Function BuildDriverConnectionString(ByVal sDatabase As String, _
@@ -310,7 +310,7 @@ Namespace Brarevia.NetData
                 .DatabaseName = sDatabase
                 .SystemDatabaseName = sSysDatabase
                 .UserName = Me._userName
-                .Password = Me._extraOptions
+                .Password = Me._userPassword
                 .DatabasePassword = sDatabasePassword
                 ' OSAuthentication takes the driver's AutoCommit flag.
                 .OSAuthentication = Me._driver.AutoCommit
