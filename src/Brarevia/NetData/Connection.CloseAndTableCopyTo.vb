@@ -320,10 +320,10 @@ Partial Public NotInheritable Class Connection
         Dim aResultSplit() As String
 
         If String.IsNullOrEmpty(sName) Then
-            ' The default catalog is the data source when the driver has no parameter prefix, and
+            ' The default catalog is the database name when the driver has no parameter prefix, and
             ' empty otherwise. An empty or Nothing name is returned unchanged as the object name.
             If _driver.ParameterPrefix.Length = 0 Then
-                sCatalog = _dataSource
+                sCatalog = _databaseName
             Else
                 sCatalog = String.Empty
             End If
@@ -335,7 +335,7 @@ Partial Public NotInheritable Class Connection
         aResultSplit = Split(sName, StringTable.ReadPackedString(87845))
         Select Case aResultSplit.Length
             Case 2
-                sCatalog = _dataSource
+                sCatalog = _databaseName
                 sSchema = aResultSplit(0)
                 sObjectName = aResultSplit(1)
                 Exit Sub
@@ -347,7 +347,7 @@ Partial Public NotInheritable Class Connection
         End Select
 
         If _driver.ParameterPrefix.Length = 0 Then
-            sCatalog = _dataSource
+            sCatalog = _databaseName
         Else
             sCatalog = String.Empty
         End If
@@ -360,7 +360,7 @@ Partial Public NotInheritable Class Connection
 
         If String.IsNullOrEmpty(sName) Then
             If _driver.ParameterPrefix.Length = 0 Then
-                sCatalog = _dataSource
+                sCatalog = _databaseName
             Else
                 sCatalog = String.Empty
             End If
@@ -377,7 +377,7 @@ Partial Public NotInheritable Class Connection
         End If
 
         If _driver.ParameterPrefix.Length = 0 Then
-            sCatalog = _dataSource
+            sCatalog = _databaseName
         Else
             sCatalog = String.Empty
         End If

@@ -317,7 +317,7 @@ Namespace Brarevia.NetData
                                 sExportParameters.Add(About.StringTable.ReadPackedString(84179), DBName)
                                 sExportParameters.Add(About.StringTable.ReadPackedString(84212), aTableNames(i))
                                 sExportParameters.Add(About.StringTable.ReadPackedString(84235), DBPath)
-                                sExportParameters.Add(About.StringTable.ReadPackedString(84272), _dataSource)
+                                sExportParameters.Add(About.StringTable.ReadPackedString(84272), _databaseName)
                                 sExportParameters.Add(About.StringTable.ReadPackedString(84301), _systemDatabaseName)
                                 sExportParameters.Add(About.StringTable.ReadPackedString(84322), _userName)
                                 sExportParameters.Add(About.StringTable.ReadPackedString(84343), _userPassword)
@@ -353,7 +353,7 @@ Namespace Brarevia.NetData
                             Dim sExportParameters As New Collections.Specialized.ListDictionary()
                             sExportParameters.Add(About.StringTable.ReadPackedString(84179), DBName)
                             sExportParameters.Add(About.StringTable.ReadPackedString(84235), DBPath)
-                            sExportParameters.Add(About.StringTable.ReadPackedString(84272), _dataSource)
+                            sExportParameters.Add(About.StringTable.ReadPackedString(84272), _databaseName)
                             sExportParameters.Add(About.StringTable.ReadPackedString(84301), _systemDatabaseName)
                             sExportParameters.Add(About.StringTable.ReadPackedString(84322), _userName)
                             sExportParameters.Add(About.StringTable.ReadPackedString(84343), _userPassword)
@@ -456,9 +456,9 @@ Namespace Brarevia.NetData
                             End Select
                             ' The password option is added only when a current password is stored.
                             If (Not String.IsNullOrEmpty(_databasePassword)) Then
-                                ADOX_Catalog = Adox.Create(_dataSource, True, False, ";Jet OLEDB:Database Password=" & _databasePassword)
+                                ADOX_Catalog = Adox.Create(_databaseName, True, False, ";Jet OLEDB:Database Password=" & _databasePassword)
                             Else
-                                ADOX_Catalog = Adox.Create(_dataSource, True, False, String.Empty)
+                                ADOX_Catalog = Adox.Create(_databaseName, True, False, String.Empty)
                             End If
                             ADOX_Catalog.Connect(_databasePassword, sPassword)
                             ' The stored password follows the database whether the connection was

@@ -81,7 +81,7 @@ Namespace Brarevia.NetData
                             diParams.Add("DBName", DBName)
                             diParams.Add("TableName", sTable)
                             diParams.Add("DBPATH", oldDBName)
-                            diParams.Add("DBFILE", _dataSource)
+                            diParams.Add("DBFILE", _databaseName)
                             diParams.Add("DBFVER", _systemDatabaseName)
                             diParams.Add("DBLCID#", _userName)
                             diParams.Add("DBCompatibilityLevel", _userPassword)
@@ -120,7 +120,7 @@ Namespace Brarevia.NetData
                     diParams = New ListDictionary
                     diParams.Add("DBName", DBName)
                     diParams.Add("DBPATH", oldDBName)
-                    diParams.Add("DBFILE", _dataSource)
+                    diParams.Add("DBFILE", _databaseName)
                     diParams.Add("DBFVER", _systemDatabaseName)
                     diParams.Add("DBLCID#", _userName)
                     diParams.Add("DBCompatibilityLevel", _userPassword)
@@ -238,12 +238,12 @@ Namespace Brarevia.NetData
                 If ProviderType = ProviderTypeEnum.ACCESS OrElse ProviderType = ProviderTypeEnum.SQLite Then 'ACCESS Database to copy
 
                     'Special Case: Access, retrieve the MDB list
-                    If _dataSource2.Length > 0 Then
-                        ' The search folder is taken from _dataSource2 first, then _dataSource,
+                    If _dataSource.Length > 0 Then
+                        ' The search folder is taken from _dataSource first, then _databaseName,
                         ' then the folder of this assembly.
-                        sPath = IO.Path.GetDirectoryName(_dataSource2)
-                    ElseIf _dataSource.Length > 0 Then
                         sPath = IO.Path.GetDirectoryName(_dataSource)
+                    ElseIf _databaseName.Length > 0 Then
+                        sPath = IO.Path.GetDirectoryName(_databaseName)
                     Else
                         sPath = IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location)
                     End If
@@ -283,7 +283,7 @@ Namespace Brarevia.NetData
 
                     Dim diParams As New ListDictionary
                     diParams.Add("DBPATH", ConnectionStringDriver(False))
-                    diParams.Add("DBFILE", _dataSource)
+                    diParams.Add("DBFILE", _databaseName)
                     diParams.Add("DBFVER", _systemDatabaseName)
                     diParams.Add("DBLCID#", _userName)
                     diParams.Add("DBCompatibilityLevel", _userPassword)
@@ -540,7 +540,7 @@ Namespace Brarevia.NetData
 
                 'Define the current connection
                 If DBName.Length = 0 Then
-                    DlgCnx.PrepareForConnection(Me, _dataSource, sFile)
+                    DlgCnx.PrepareForConnection(Me, _databaseName, sFile)
                 Else
                     DlgCnx.PrepareForConnection(Me, DBName, sFile)
                 End If
@@ -612,8 +612,8 @@ Namespace Brarevia.NetData
 
                 'Define the current connection
                 If DBName.Length = 0 Then
-                    ' An empty DBName falls back to the current data source.
-                    DlgCnx.LoadDatabases(Me, _dataSource, sFile)
+                    ' An empty DBName falls back to the current database name.
+                    DlgCnx.LoadDatabases(Me, _databaseName, sFile)
                 Else
                     DlgCnx.LoadDatabases(Me, DBName, sFile)
                 End If

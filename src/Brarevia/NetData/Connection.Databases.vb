@@ -46,7 +46,7 @@ Namespace Brarevia.NetData
 
                     '
                     'Compacta os arquivos
-                    Dim tPath As String = System.IO.Path.GetDirectoryName(_dataSource)
+                    Dim tPath As String = System.IO.Path.GetDirectoryName(_databaseName)
 
                     '
                     'Gera um nome único para o backup de segurança
@@ -91,11 +91,11 @@ Namespace Brarevia.NetData
                         ' between, so the password-bearing string lands in the fifth position.
                         If _databasePassword.Length > 0 Then
 
-                            CallByName(CConADO, StringTable.ReadPackedString(85074), CallType.Method, _dataSource, tPathTmp, System.Reflection.Missing.Value, System.Reflection.Missing.Value, StringTable.ReadPackedString(84862) & _databasePassword)
+                            CallByName(CConADO, StringTable.ReadPackedString(85074), CallType.Method, _databaseName, tPathTmp, System.Reflection.Missing.Value, System.Reflection.Missing.Value, StringTable.ReadPackedString(84862) & _databasePassword)
 
                         Else
 
-                            CallByName(CConADO, StringTable.ReadPackedString(85074), CallType.Method, _dataSource, tPathTmp)
+                            CallByName(CConADO, StringTable.ReadPackedString(85074), CallType.Method, _databaseName, tPathTmp)
 
                         End If
 
@@ -124,10 +124,10 @@ Namespace Brarevia.NetData
 
                         ' File.Move will not overwrite, so the original is deleted first. Until
                         ' the Move completes, only the compacted copy exists on disk.
-                        IO.File.Delete(_dataSource)
+                        IO.File.Delete(_databaseName)
 
 
-                        IO.File.Move(tPathTmp, _dataSource)
+                        IO.File.Move(tPathTmp, _databaseName)
 
                     End If
 
@@ -155,7 +155,7 @@ Namespace Brarevia.NetData
 
                         '
                         'Monta a string de conexão de destino
-                        tDestConStr = BuildDriverConnectionString(_dataSource, _systemDatabaseName, String.Empty, False)
+                        tDestConStr = BuildDriverConnectionString(_databaseName, _systemDatabaseName, String.Empty, False)
 
                         '
                         'Compacta tabela por tabela
@@ -176,7 +176,7 @@ Namespace Brarevia.NetData
                                     tParam.Add(StringTable.ReadPackedString(85105), tPathTmp)
                                     tParam.Add(StringTable.ReadPackedString(84212), tTables(tI))
                                     tParam.Add(StringTable.ReadPackedString(84235), tDestConStr)
-                                    tParam.Add(StringTable.ReadPackedString(84272), _dataSource)
+                                    tParam.Add(StringTable.ReadPackedString(84272), _databaseName)
                                     tParam.Add(StringTable.ReadPackedString(84301), _systemDatabaseName)
                                     tParam.Add(StringTable.ReadPackedString(84322), _userName)
                                     tParam.Add(StringTable.ReadPackedString(84343), _userPassword)
@@ -218,7 +218,7 @@ Namespace Brarevia.NetData
                             Dim tParam As New System.Collections.Specialized.ListDictionary
                             tParam.Add(StringTable.ReadPackedString(85105), tPathTmp)
                             tParam.Add(StringTable.ReadPackedString(84235), tDestConStr)
-                            tParam.Add(StringTable.ReadPackedString(84272), _dataSource)
+                            tParam.Add(StringTable.ReadPackedString(84272), _databaseName)
                             tParam.Add(StringTable.ReadPackedString(84301), _systemDatabaseName)
                             tParam.Add(StringTable.ReadPackedString(84322), _userName)
                             tParam.Add(StringTable.ReadPackedString(84343), _userPassword)
@@ -330,9 +330,9 @@ Namespace Brarevia.NetData
             ' This checks only that a connection object exists, not that it is in the open state.
             Dim pCurrentDbWasOpen As Boolean = (_activeConnection IsNot Nothing)
 
-            ' These values are saved because the server branch overwrites _dataSource, and every
+            ' These values are saved because the server branch overwrites _databaseName, and every
             ' outcome below restores or replaces them.
-            Dim tBkpDBName As String = _dataSource
+            Dim tBkpDBName As String = _databaseName
             Dim tBkpPassword As String = _databasePassword
             Dim tBkpDBSystem As String = _systemDatabaseName
 
@@ -452,14 +452,14 @@ Namespace Brarevia.NetData
                     'Verifica se tem SQL a ser executado
                     If tSql.Length > 0 Then
 
-                        ' _dataSource takes the driver's QuoteCharacter value as the base to
+                        ' _databaseName takes the driver's QuoteCharacter value as the base to
                         ' connect to while the database is created. An empty value skips opening.
                         ' The saved value is restored afterwards.
-                        _dataSource = _driver.QuoteCharacter
+                        _databaseName = _driver.QuoteCharacter
 
                         '
                         'Verifica se foi definida uma base para a conexão
-                        If _dataSource.Length > 0 Then
+                        If _databaseName.Length > 0 Then
 
                             'Abre uma conexão com o banco
                             If Not Open() Then
@@ -552,7 +552,7 @@ Namespace Brarevia.NetData
 
                     ' With OpenConnection, the new database becomes the current one, and the
                     ' method returns the result of opening it.
-                    _dataSource = DBName
+                    _databaseName = DBName
                     _databasePassword = DBPassword
                     _systemDatabaseName = DBSystem
 
@@ -564,7 +564,7 @@ Namespace Brarevia.NetData
 
                     '
                     'Reestabelece os valores retirados
-                    _dataSource = tBkpDBName
+                    _databaseName = tBkpDBName
                     _databasePassword = tBkpPassword
                     _systemDatabaseName = tBkpDBSystem
 
@@ -578,7 +578,7 @@ Namespace Brarevia.NetData
 
                 '
                 'Retorna as variáveis de conexão que haviam sido alteradas no inicio da função
-                _dataSource = tBkpDBName
+                _databaseName = tBkpDBName
                 _databasePassword = tBkpPassword
                 _systemDatabaseName = tBkpDBSystem
 
@@ -630,7 +630,7 @@ Namespace Brarevia.NetData
                     Dim tParamSql As New System.Collections.Specialized.ListDictionary
                     tParamSql.Add(StringTable.ReadPackedString(85697), DBName)
                     tParamSql.Add(StringTable.ReadPackedString(84235), tDestConStr)
-                    tParamSql.Add(StringTable.ReadPackedString(84272), _dataSource)
+                    tParamSql.Add(StringTable.ReadPackedString(84272), _databaseName)
                     tParamSql.Add(StringTable.ReadPackedString(84301), _systemDatabaseName)
                     tParamSql.Add(StringTable.ReadPackedString(84322), _userName)
                     tParamSql.Add(StringTable.ReadPackedString(84343), _userPassword)

@@ -96,9 +96,9 @@ Partial Public NotInheritable Class Connection
 
                     If Not OldConn Is Nothing Then
                         If String.IsNullOrEmpty(_databasePassword) Then
-                            DAO = OldConn.OpenDatabase(_dataSource, False, False, String.Empty)
+                            DAO = OldConn.OpenDatabase(_databaseName, False, False, String.Empty)
                         Else
-                            DAO = OldConn.OpenDatabase(_dataSource, False, False, ";PWD=" & _databasePassword)
+                            DAO = OldConn.OpenDatabase(_databaseName, False, False, ";PWD=" & _databasePassword)
                         End If
 
                         TableDefs = DAO.TableDefs

@@ -98,8 +98,8 @@ Partial Public NotInheritable Class Connection
                 ' Connection values are substituted before the caller's replacements. Text
                 ' inserted here can still be changed by a later replacement whose key it contains.
                 ' Each of these fields must be non-null or Replace throws.
-                codeLine = codeLine.Replace(About.StringTable.ReadPackedString(87063), _dataSource2.Replace(About.StringTable.ReadPackedString(58860), About.StringTable.ReadPackedString(87088)))
-                codeLine = codeLine.Replace(About.StringTable.ReadPackedString(84272), _dataSource.Replace(About.StringTable.ReadPackedString(58860), About.StringTable.ReadPackedString(87088)))
+                codeLine = codeLine.Replace(About.StringTable.ReadPackedString(87063), _dataSource.Replace(About.StringTable.ReadPackedString(58860), About.StringTable.ReadPackedString(87088)))
+                codeLine = codeLine.Replace(About.StringTable.ReadPackedString(84272), _databaseName.Replace(About.StringTable.ReadPackedString(58860), About.StringTable.ReadPackedString(87088)))
                 codeLine = codeLine.Replace(About.StringTable.ReadPackedString(84301), _systemDatabaseName.Replace(About.StringTable.ReadPackedString(58860), About.StringTable.ReadPackedString(87088)))
                 codeLine = codeLine.Replace(About.StringTable.ReadPackedString(87093), _databasePassword.Replace(About.StringTable.ReadPackedString(58860), About.StringTable.ReadPackedString(87088)))
                 codeLine = codeLine.Replace(About.StringTable.ReadPackedString(84322), _userName.Replace(About.StringTable.ReadPackedString(58860), About.StringTable.ReadPackedString(87088)))

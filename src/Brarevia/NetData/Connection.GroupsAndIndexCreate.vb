@@ -202,7 +202,7 @@ Partial Public NotInheritable Class Connection
         Else
           cnn = New ADODB.Connection
           cnn.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-          cnn.Open(BuildDriverConnectionString(_dataSource,
+          cnn.Open(BuildDriverConnectionString(_databaseName,
                                                _systemDatabaseName,
                                                _databasePassword, False))
           iCatalog.ActiveConnection = cnn

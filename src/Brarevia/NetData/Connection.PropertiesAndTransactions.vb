@@ -93,7 +93,7 @@ Namespace Brarevia.NetData
         ''' </code>
         Public Property DatabaseName() As String   'bc
             Get
-                Return _dataSource
+                Return _databaseName
             End Get
             Set(ByVal Value As String)
                 ' The database name is only used when the connection opens, so changing it while
@@ -103,18 +103,18 @@ Namespace Brarevia.NetData
                 End If
 
                 If (_driver Is Nothing) Then
-                    _dataSource = Value
+                    _databaseName = Value
                 Else
                     ' The driver's casing rule is applied when the name is stored, so the getter
                     ' returns the converted name. With Lower or Upper casing, Value must not be
                     ' Nothing.
                     Select Case _driver.NameCasing
                         Case ConvertCaseEnum.Lower
-                            _dataSource = Value.ToLower
+                            _databaseName = Value.ToLower
                         Case ConvertCaseEnum.Upper
-                            _dataSource = Value.ToUpper
+                            _databaseName = Value.ToUpper
                         Case Else
-                            _dataSource = Value
+                            _databaseName = Value
                     End Select
                 End If
             End Set
@@ -154,14 +154,14 @@ Namespace Brarevia.NetData
         ''' <remarks></remarks>
         Public Property DataSource() As String  'bc
             Get
-                Return _dataSource2
+                Return _dataSource
             End Get
             Set(ByVal Value As String)
                 ' The server can only be changed while closed.
                 If (IsOpen) Then
                     Throw New Exception(About.StringTable.ReadPackedString(100165))
                 End If
-                _dataSource2 = Value
+                _dataSource = Value
             End Set
         End Property
 
@@ -361,7 +361,7 @@ Namespace Brarevia.NetData
                                 ' The database name goes inside brackets with each "]" doubled, so
                                 ' "a]b" becomes "[a]]b]". If the ALTER fails, the property exits
                                 ' before the stored isolation level changes.
-                                If (Not ExecuteSQL("ALTER DATABASE [" & Replace(_dataSource, "]", "]]") & "]" & " SET READ_COMMITTED_SNAPSHOT ON")) Then
+                                If (Not ExecuteSQL("ALTER DATABASE [" & Replace(_databaseName, "]", "]]") & "]" & " SET READ_COMMITTED_SNAPSHOT ON")) Then
                                     Exit Property ' bc3    ' Hay un error
                                 End If
 
@@ -390,7 +390,7 @@ Namespace Brarevia.NetData
                                 Value = System.Data.IsolationLevel.Unspecified
                             Else
 
-                                If (Not ExecuteSQL("ALTER DATABASE [" & Replace(_dataSource, "]", "]]") & "]" & " SET READ_COMMITTED_SNAPSHOT OFF")) Then
+                                If (Not ExecuteSQL("ALTER DATABASE [" & Replace(_databaseName, "]", "]]") & "]" & " SET READ_COMMITTED_SNAPSHOT OFF")) Then
                                     Exit Property ' bc5    ' Hay un error
                                 End If
 

@@ -287,7 +287,7 @@ Partial Public NotInheritable Class Connection
         If (lUserPasword.Length = 0) Then
             lUserPasword = Me._driver.SequenceStart
         End If
-        Dim lPBinaryString As String = Me.BuildDriverConnectionString(Me._dataSource, Me._systemDatabaseName, Me._databasePassword, False)
+        Dim lPBinaryString As String = Me.BuildDriverConnectionString(Me._databaseName, Me._systemDatabaseName, Me._databasePassword, False)
         Dim lDiccionario As ListDictionary = New ListDictionary
         If (sGroupName.Length > 0) Then
             lDiccionario.Add(StringTable.ReadPackedString(88864), sGroupName)
@@ -357,7 +357,7 @@ Partial Public NotInheritable Class Connection
 				Return True
 			End If
 		End If
-		Dim lPBinaryString As String = Me.BuildDriverConnectionString(Me._dataSource, Me._systemDatabaseName, Me._databasePassword, False)
+		Dim lPBinaryString As String = Me.BuildDriverConnectionString(Me._databaseName, Me._systemDatabaseName, Me._databasePassword, False)
 		Dim lDiccionario As ListDictionary = New ListDictionary()
 		If (sGroupName.Length > 0) Then
 			lDiccionario.Add(StringTable.ReadPackedString(88864), sGroupName)

@@ -42,7 +42,7 @@ Partial Public NotInheritable Class Connection
         End If
         ' This connection string carries the stored database password and is handed to the
         ' templates as one more parameter.
-        Dim connectionString As String = BuildDriverConnectionString(_dataSource, _systemDatabaseName, _databasePassword, False)
+        Dim connectionString As String = BuildDriverConnectionString(_databaseName, _systemDatabaseName, _databasePassword, False)
         Dim parameters As New ListDictionary()
         parameters.Add(StringTable.ReadPackedString(97640), UName)
         parameters.Add(StringTable.ReadPackedString(88663), oldPassword)
@@ -141,7 +141,7 @@ Partial Public NotInheritable Class Connection
                 Else
                     adoConnection = New ADODB.Connection()
                     adoConnection.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                    adoConnection.Open(BuildDriverConnectionString(_dataSource, _systemDatabaseName, _databasePassword, False), "", "", -1)
+                    adoConnection.Open(BuildDriverConnectionString(_databaseName, _systemDatabaseName, _databasePassword, False), "", "", -1)
                     catalog.ActiveConnection = adoConnection
                 End If
                 If sGroupName.Length > 0 Then
@@ -192,7 +192,7 @@ Partial Public NotInheritable Class Connection
             End If
             ' This connection string is built without the password. The password reaches the
             ' templates only through its own parameter.
-            connectionString = BuildDriverConnectionString(_dataSource, _systemDatabaseName, String.Empty, False)
+            connectionString = BuildDriverConnectionString(_databaseName, _systemDatabaseName, String.Empty, False)
             Dim parameters As New ListDictionary()
             parameters.Add(StringTable.ReadPackedString(88864), sGroupName)
             parameters.Add(StringTable.ReadPackedString(84322), _userName)

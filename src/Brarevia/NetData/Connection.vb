@@ -14,9 +14,9 @@ Namespace Brarevia.NetData
 
         Private _commandTimeoutSeconds As Short = 30
         Private _connectionTimeout As Short = 15
-        Private _dataSource As String = String.Empty
+        Private _databaseName As String = String.Empty
         Private _databasePassword As String
-        Private _dataSource2 As String
+        Private _dataSource As String
         Private _activeConnection As Object 'database object
         Private _driver As IConnectionSettings
         Private _currentOpenMode As OpenModeEnum
@@ -212,9 +212,9 @@ Namespace Brarevia.NetData
             cs += StringTable.ReadPackedString(56) + _driver.ProviderName + StringTable.ReadPackedString(79)
             cs += StringTable.ReadPackedString(83739) + _driver.SupportsUnicode.ToString() + StringTable.ReadPackedString(79)
 
-            cs += StringTable.ReadPackedString(82) + Me._dataSource2 + StringTable.ReadPackedString(79)
+            cs += StringTable.ReadPackedString(82) + Me._dataSource + StringTable.ReadPackedString(79)
 
-            cs += StringTable.ReadPackedString(105) + Me._dataSource + StringTable.ReadPackedString(79)
+            cs += StringTable.ReadPackedString(105) + Me._databaseName + StringTable.ReadPackedString(79)
 
             ' _systemDatabaseName must not be Nothing, because its Length is read. An empty value omits the
             ' pair.
@@ -287,7 +287,7 @@ Namespace Brarevia.NetData
         Public Function ConnectionStringDriver() As String
             ' _systemDatabaseName is passed as the sSysDatabase argument, and security information is
             ' included.
-            Return Me.BuildDriverConnectionString(Me._dataSource, Me._systemDatabaseName, Me._databasePassword, True)
+            Return Me.BuildDriverConnectionString(Me._databaseName, Me._systemDatabaseName, Me._databasePassword, True)
         End Function
 
         ''' <summary>
@@ -295,7 +295,7 @@ Namespace Brarevia.NetData
         ''' </summary>
         ''' <param name="bPersistSecurityInfo">Indica se includere il timeout, password, userid e opensql</param>
         Public Function ConnectionStringDriver(ByVal bPersistSecurityInfo As Boolean) As String
-            Return Me.BuildDriverConnectionString(Me._dataSource, Me._systemDatabaseName, Me._databasePassword, bPersistSecurityInfo)
+            Return Me.BuildDriverConnectionString(Me._databaseName, Me._systemDatabaseName, Me._databasePassword, bPersistSecurityInfo)
         End Function
 
         Private Function BuildDriverConnectionString(ByVal sDatabase As String, _
@@ -306,7 +306,7 @@ Namespace Brarevia.NetData
             With cBuilder
                 .CommandTimeout = Me._commandTimeoutSeconds
                 .ConnectionTimeout = Me._connectionTimeout
-                .DataSource = Me._dataSource2
+                .DataSource = Me._dataSource
                 .DatabaseName = sDatabase
                 .SystemDatabaseName = sSysDatabase
                 .UserName = Me._userName
