@@ -474,49 +474,49 @@ Namespace Brarevia.NetData
 
             Select Case dbtADO
                 Case DbType.Int64
-                    Return 20
+                    Return ADODB.DataTypeEnum.adBigInt
                 Case DbType.Binary
-                    Return 128
+                    Return ADODB.DataTypeEnum.adBinary
                 Case DbType.Boolean
-                    Return 11
+                    Return ADODB.DataTypeEnum.adBoolean
                 Case DbType.AnsiStringFixedLength
-                    Return 129
+                    Return ADODB.DataTypeEnum.adChar
                 Case DbType.AnsiString
-                    Return 200
+                    Return ADODB.DataTypeEnum.adVarChar
                 Case DbType.Decimal
-                    Return 14
+                    Return ADODB.DataTypeEnum.adDecimal
                 Case DbType.DateTime
-                    Return 7
+                    Return ADODB.DataTypeEnum.adDate
                 Case DbType.Time
-                    Return 134
+                    Return ADODB.DataTypeEnum.adDBTime
                 Case DbType.Double
-                    Return 5
+                    Return ADODB.DataTypeEnum.adDouble
                 Case DbType.Guid
-                    Return 72
+                    Return ADODB.DataTypeEnum.adGUID
                 Case DbType.Int32
-                    Return 3
+                    Return ADODB.DataTypeEnum.adInteger
                 Case DbType.String
-                    Return 202
+                    Return ADODB.DataTypeEnum.adVarWChar
                 Case DbType.VarNumeric
-                    Return 139
+                    Return ADODB.DataTypeEnum.adVarNumeric
                 Case DbType.Single
-                    Return 4
+                    Return ADODB.DataTypeEnum.adSingle
                 Case DbType.Int16
-                    Return 2
+                    Return ADODB.DataTypeEnum.adSmallInt
                 Case DbType.SByte
-                    Return 16
+                    Return ADODB.DataTypeEnum.adTinyInt
                 Case DbType.Byte
-                    Return 17
+                    Return ADODB.DataTypeEnum.adUnsignedTinyInt
                 Case DbType.UInt64
-                    Return 21
+                    Return ADODB.DataTypeEnum.adUnsignedBigInt
                 Case DbType.UInt32
-                    Return 19
+                    Return ADODB.DataTypeEnum.adUnsignedInt
                 Case DbType.UInt16
-                    Return 18
+                    Return ADODB.DataTypeEnum.adUnsignedSmallInt
 
                 ' Every DbType not listed above, not only Object, maps to 12.
                 Case Else 'DbType.Object
-                    Return 12
+                    Return ADODB.DataTypeEnum.adVariant
             End Select
 
         End Function

@@ -221,7 +221,7 @@ Partial Public NotInheritable Class Connection
 						b2 = HasInvalidChars(arr(k))
 					End If
 
-					If _driver.NameCasing <> 0 Then
+					If _driver.NameCasing <> ConvertCaseEnum.None Then
 						result = result & ToSqlValue(ApplyCase(arr(k)), b, b2)
 					Else
 						result = result & ToSqlValue(arr(k), b, b2)
@@ -238,7 +238,7 @@ Partial Public NotInheritable Class Connection
 					bInvalidChars = HasInvalidChars(result)
 				End If
 
-				If _driver.NameCasing <> 0 Then
+				If _driver.NameCasing <> ConvertCaseEnum.None Then
 					result = ToSqlValue(ApplyCase(result), bReserved, bInvalidChars)
 				Else
 					result = ToSqlValue(result, bReserved, bInvalidChars)
@@ -248,7 +248,7 @@ Partial Public NotInheritable Class Connection
 		Else
 			' Casing is applied to an unquoted value only in value mode. Expression text keeps its
 			' case.
-			If _driver.NameCasing <> 0 AndAlso bIsExpression = False Then
+			If _driver.NameCasing <> ConvertCaseEnum.None AndAlso bIsExpression = False Then
 				result = ApplyCase(result)
 			End If
 		End If

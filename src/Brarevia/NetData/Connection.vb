@@ -244,7 +244,7 @@ Namespace Brarevia.NetData
             End If
 
             'Shared Mode.
-            If _driver.ProviderType = 0 Then
+            If _driver.ProviderType = ProviderTypeEnum.Access Then
                 Select Case Me._currentOpenMode
                     Case CType(5, OpenModeEnum)
                         Exit Select
