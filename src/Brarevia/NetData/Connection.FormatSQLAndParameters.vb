@@ -257,12 +257,12 @@ Partial Public NotInheritable Class Connection
 
 	End Function
 
-	Private Function ApplyParameters2(ByVal SQL As String, ByVal Params As ListDictionary) As String
+	Private Function ApplyFormattedParameters(ByVal SQL As String, ByVal Params As ListDictionary) As String
 
 		Dim result As String = SQL
 		Dim dict As DictionaryEntry
 
-		' An empty SQL string throws with the driver name. ApplyOptionalParameters2 returns the
+		' An empty SQL string throws with the driver name. ApplyOptionalFormattedParameters returns the
 		' empty text unchanged instead.
 		If result.Length = 0 Then
 			Throw New Exception(StringTable.ReadPackedString(88010) & DriverName & StringTable.ReadPackedString(1562))
@@ -279,7 +279,7 @@ Partial Public NotInheritable Class Connection
 
 	End Function
 
-	Private Function ApplyOptionalParameters2(ByVal SQL As String, ByVal Params As ListDictionary) As String
+	Private Function ApplyOptionalFormattedParameters(ByVal SQL As String, ByVal Params As ListDictionary) As String
 
 		Dim result As String = SQL
 		Dim dict As DictionaryEntry

@@ -307,7 +307,7 @@ Partial Public NotInheritable Class Connection
             sCodiSQL = Me._driver.UniqueColumns
         End If
         For MyIndex = 0 To sCodiSQL.Length - 1
-            Result = Me.ApplyParameters2(sCodiSQL(MyIndex), lDiccionario)
+            Result = Me.ApplyFormattedParameters(sCodiSQL(MyIndex), lDiccionario)
             If (Result.Length <= 0) Then
                 Exit For
             End If
@@ -376,7 +376,7 @@ Partial Public NotInheritable Class Connection
 			sCodiSQL = Me._driver.IndexColumns
 		End If
 		For MyIndex = 0 To sCodiSQL.Length - 1
-			Result = Me.ApplyParameters2(sCodiSQL(MyIndex), lDiccionario)
+			Result = Me.ApplyFormattedParameters(sCodiSQL(MyIndex), lDiccionario)
 			If (Result.Length <= 0) Then
 				Exit For
 			End If

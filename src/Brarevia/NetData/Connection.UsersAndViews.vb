@@ -57,7 +57,7 @@ Partial Public NotInheritable Class Connection
         ' Statements run one by one and are not undone. If a later one fails, the earlier ones
         ' stay applied and the method returns False.
         For index As Integer = 0 To statements.Length - 1
-            sql = ApplyParameters2(statements(index), parameters)
+            sql = ApplyFormattedParameters(statements(index), parameters)
             ' An empty statement after substitution ends the list, and what has run so far counts
             ' as success.
             If sql.Length <= 0 Then
@@ -201,11 +201,11 @@ Partial Public NotInheritable Class Connection
             parameters.Add(StringTable.ReadPackedString(87093), _databasePassword)
             parameters.Add(StringTable.ReadPackedString(84235), connectionString)
             If sGroupName.Length > 0 Then
-                sql = ApplyParameters2(_driver.CaseSensitiveText, parameters)
+                sql = ApplyFormattedParameters(_driver.CaseSensitiveText, parameters)
                 groupColumn = _driver.AutoIncrementText
                 userColumn = _driver.IdentityText
             Else
-                sql = ApplyParameters2(_driver.NullableText, parameters)
+                sql = ApplyFormattedParameters(_driver.NullableText, parameters)
                 groupColumn = String.Empty
                 userColumn = _driver.NotNullText
             End If
