@@ -208,23 +208,23 @@ Partial Public NotInheritable Class Connection
 				result = String.Empty
 
 				For k As Integer = 0 To i
-					Dim b As Boolean = True
-					Dim b2 As Boolean = True
+					Dim bPartReserved As Boolean = True
+					Dim bPartInvalidChars As Boolean = True
 
 					' In value mode the flags computed for the whole string are reused for every
 					' part. Expression mode checks each part on its own.
 					If bIsExpression = False Then
-						b = bReserved
-						b2 = bInvalidChars
+						bPartReserved = bReserved
+						bPartInvalidChars = bInvalidChars
 					Else
-						b = IsReservedWord(arr(k))
-						b2 = HasInvalidChars(arr(k))
+						bPartReserved = IsReservedWord(arr(k))
+						bPartInvalidChars = HasInvalidChars(arr(k))
 					End If
 
 					If _driver.NameCasing <> ConvertCaseEnum.None Then
-						result = result & ToSqlValue(ApplyCase(arr(k)), b, b2)
+						result = result & QuoteIdentifier(ApplyCase(arr(k)), bPartReserved, bPartInvalidChars)
 					Else
-						result = result & ToSqlValue(arr(k), b, b2)
+						result = result & QuoteIdentifier(arr(k), bPartReserved, bPartInvalidChars)
 					End If
 
 					If k <> i Then
@@ -239,9 +239,9 @@ Partial Public NotInheritable Class Connection
 				End If
 
 				If _driver.NameCasing <> ConvertCaseEnum.None Then
-					result = ToSqlValue(ApplyCase(result), bReserved, bInvalidChars)
+					result = QuoteIdentifier(ApplyCase(result), bReserved, bInvalidChars)
 				Else
-					result = ToSqlValue(result, bReserved, bInvalidChars)
+					result = QuoteIdentifier(result, bReserved, bInvalidChars)
 				End If
 			End If
 

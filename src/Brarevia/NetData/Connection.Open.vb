@@ -41,7 +41,7 @@ Namespace Brarevia.NetData
         ''' Puts the driver's identifier quotes around one name part that is a reserved word or holds
         ''' characters a plain name cannot have; any other part is returned as it is.
         ''' </summary>
-        Private Function ToSqlValue(ByVal sName As String, ByVal bReserved As Boolean, ByVal bInvalidChars As Boolean) As String
+        Private Function QuoteIdentifier(ByVal sName As String, ByVal bReserved As Boolean, ByVal bInvalidChars As Boolean) As String
             If bReserved OrElse bInvalidChars Then
                 Return QuoteIdentifierLeft & sName & QuoteIdentifierRight
             End If
