@@ -29,16 +29,16 @@ Partial Public NotInheritable Class Connection
 
 		' The catalog column is read only when _driver.IsConnected is true. Otherwise every row
 		' gets an empty catalog and passes the catalog filter below.
-		Dim bTableInfoFailure As Boolean = _driver.IsConnected
+		Dim bUseCatalog As Boolean = _driver.IsConnected
 		Dim sCatalogName As String = _driver.ConnectionTail
 
 		Dim cmdSchema As Command = Nothing
 		Dim dtForeignKeys As DataTable = Nothing
 
-		Dim dict2 As New SortedList(Of String, DataForeignKey)
+		Dim dictForeignKeys As New SortedList(Of String, DataForeignKey)
 		Dim arrFK As DataForeignKey() = {}
 		Dim sKeyName As String = String.Empty
-		Dim sMainSchema As String = String.Empty
+		Dim sReferencedTable As String = String.Empty
 		Dim sTableCatalogFKey As String = String.Empty
 		Dim index As Integer = -1
 		Dim bFound As Boolean = False
@@ -62,13 +62,13 @@ Partial Public NotInheritable Class Connection
 
 				If sSQL.StartsWith(StringTable.ReadPackedString(83876)) Then
 					' Text after the leading marker must hold a method name and a parameter list
-					' split by the separator. With no separator, lutab(1) throws
+					' split by the separator. With no separator, parts(1) throws
 					' IndexOutOfRangeException.
-					Dim lutab As String() = Split(sSQL.Substring(1), StringTable.ReadPackedString(86124))
+					Dim parts As String() = Split(sSQL.Substring(1), StringTable.ReadPackedString(86124))
 
 					Dim rparams As Object() = {}
-					Dim sMethodName As String = lutab(0)
-					Dim sParams As String = ReplaceNamedValues(lutab(1), params)
+					Dim sMethodName As String = parts(0)
+					Dim sParams As String = ReplaceNamedValues(parts(1), params)
 					ParseRecord(sParams, rparams)
 
 					dtForeignKeys = OpenSchemaTable(sMethodName, rparams)
@@ -84,7 +84,7 @@ Partial Public NotInheritable Class Connection
 					' Reset for every row, so only that row's own catalog check can exclude it.
 					bFound = True
 
-					If bTableInfoFailure Then
+					If bUseCatalog Then
 						If sTableCatalogColumn.Length > 0 Then
 							sTableCatalogFKey = ToStringOrEmpty(dtrow(sTableCatalogColumn)).Trim
 						Else
@@ -114,23 +114,23 @@ Partial Public NotInheritable Class Connection
 							' Keys are upper-cased, so key names that differ only in case keep the
 							' first row seen. SortedList also returns the keys ordered by
 							' upper-case name.
-							If dict2.ContainsKey(sKeyName.ToUpper) = False Then
-								sMainSchema = ToStringOrEmpty(dtrow(sTableName))
+							If dictForeignKeys.ContainsKey(sKeyName.ToUpper) = False Then
+								sReferencedTable = ToStringOrEmpty(dtrow(sTableName))
 
-								If bTableInfoFailure Then
+								If bUseCatalog Then
 									If sTableCatalogColumn.Length > 0 Then
 										' The owner is prefixed only when it differs, ignoring
 										' case, from both the connection's catalog and the user
 										' name. Keys in the current catalog or schema stay
 										' unqualified.
 										If sTableCatalogFKey.Length > 0 AndAlso sTableCatalogFKey.ToUpper <> sCatalogName.ToUpper AndAlso sTableCatalogFKey.ToUpper <> _userName.ToUpper Then
-											sMainSchema = sTableCatalogFKey & StringTable.ReadPackedString(87845) & sMainSchema
+											sReferencedTable = sTableCatalogFKey & StringTable.ReadPackedString(87845) & sReferencedTable
 										End If
 									End If
 								End If
 
 								index += 1
-								dict2.Add(sKeyName.ToUpper, New DataForeignKey(sKeyName, sMainSchema))
+								dictForeignKeys.Add(sKeyName.ToUpper, New DataForeignKey(sKeyName, sReferencedTable))
 
 							End If
 
@@ -141,8 +141,8 @@ Partial Public NotInheritable Class Connection
 
 				' With no matching keys this is ReDim arrFK(-1), which gives an empty array rather
 				' than Nothing.
-				ReDim arrFK(dict2.Count - 1)
-				dict2.Values.CopyTo(arrFK, 0)
+				ReDim arrFK(dictForeignKeys.Count - 1)
+				dictForeignKeys.Values.CopyTo(arrFK, 0)
 				Return arrFK
 			End If
 
@@ -343,7 +343,7 @@ Partial Public NotInheritable Class Connection
 		' Catalog filtering and prefixing apply only when the provider supports schemas.
 		Dim bUseCatalog As Boolean = Supports(SupportsEnum.Schemas)
 		Dim tableCatalogRow As String = String.Empty
-		Dim tableCatalog2 As String = _driver.ConnectionTail
+		Dim defaultCatalog As String = _driver.ConnectionTail
 
 		Dim bFind As Boolean = False
 		Dim bFind2 As Boolean
@@ -392,7 +392,7 @@ Partial Public NotInheritable Class Connection
 					If bUseCatalog Then
 						If TableCatalogColumn.Length > 0 Then
 							If tableCatalogRow.Length > 0 Then
-								If tableCatalog2.ToUpper <> tableCatalogRow.ToUpper Then
+								If defaultCatalog.ToUpper <> tableCatalogRow.ToUpper Then
 
 									If _userName.ToUpper <> tableCatalogRow.ToUpper Then
 										columns(index) = tableCatalogRow & StringTable.ReadPackedString(87845) & columns(index)
