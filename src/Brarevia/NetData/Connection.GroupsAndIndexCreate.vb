@@ -14,8 +14,8 @@ Partial Public NotInheritable Class Connection
   Private _cacheEnabled As Boolean
   Private _tableFieldsCache As Dictionary(Of String, Fields)
 
-  Private Function ReplaceToken(ApplicationEmpty As String, ParamName As String, ParamValue As String,
-                                Formats As Boolean) As String
+  Private Function ReplaceToken(sqlText As String, ParamName As String, ParamValue As String,
+                                bIsExpression As Boolean) As String
     Select Case ParamName
       ' These names are put in verbatim, with no formatting or case handling.
       Case StringTable.ReadPackedString(84235), StringTable.ReadPackedString(84372),
@@ -24,7 +24,7 @@ Partial Public NotInheritable Class Connection
            StringTable.ReadPackedString(88636), StringTable.ReadPackedString(88663),
            StringTable.ReadPackedString(85876), StringTable.ReadPackedString(87589),
            StringTable.ReadPackedString(84343)
-        Return ApplicationEmpty.Replace(ParamName, ParamValue)
+        Return sqlText.Replace(ParamName, ParamValue)
     End Select
 
     Dim iPos As Integer = -1
@@ -32,7 +32,7 @@ Partial Public NotInheritable Class Connection
     Dim iVal As Integer = -1
 
 
-    iPos = ApplicationEmpty.IndexOf(ParamName)
+    iPos = sqlText.IndexOf(ParamName)
     If iPos <> -1 Then
       ' Only the first occurrence is examined. The character just before and just after it must
       ' both match the marker, or FormatSQL is used; Replace then rewrites every occurrence the
@@ -42,7 +42,7 @@ Partial Public NotInheritable Class Connection
       ' A name at index 0 has no preceding character, so iVal stays -1 and the value goes through
       ' FormatSQL.
       If iVal > -1 Then
-        If Not ApplicationEmpty.Substring(iVal, 1) = StringTable.ReadPackedString(78539) Then
+        If Not sqlText.Substring(iVal, 1) = StringTable.ReadPackedString(78539) Then
           iVal = -1
         End If
       Else
@@ -50,8 +50,8 @@ Partial Public NotInheritable Class Connection
       End If
 
       iTerm = iPos + ParamName.Length
-      If iTerm < ApplicationEmpty.Length Then
-        If Not ApplicationEmpty.Substring(iTerm, 1) = StringTable.ReadPackedString(78539) Then
+      If iTerm < sqlText.Length Then
+        If Not sqlText.Substring(iTerm, 1) = StringTable.ReadPackedString(78539) Then
           iTerm = -1
         End If
       Else
@@ -61,20 +61,20 @@ Partial Public NotInheritable Class Connection
       If iVal = -1 OrElse iTerm = -1 Then
         'qua sembra non esista spazio prima e dopo del termine cercato 
         'non esiste spazio prima e dopo la ?.
-        Return ApplicationEmpty.Replace(ParamName, FormatSQL(ParamValue, Formats))
+        Return sqlText.Replace(ParamName, FormatSQL(ParamValue, bIsExpression))
       Else
-        Return ApplicationEmpty.Replace(ParamName, ApplyCase(ParamValue))
+        Return sqlText.Replace(ParamName, ApplyCase(ParamValue))
       End If
     Else
       'non ho trovato parametri
-      Return ApplicationEmpty
+      Return sqlText
     End If
   End Function
 
-  Private Function ApplyParameters(ApplicationEmpty As String, Params As ListDictionary) As String
-    Dim ApplicationForEmpty As String = ApplicationEmpty
+  Private Function ApplyParameters(sqlText As String, Params As ListDictionary) As String
+    Dim result As String = sqlText
     ' An empty template is an error here, while ApplyOptionalParameters returns it unchanged.
-    If ApplicationForEmpty.Length = 0 Then Throw New Exception(StringTable.ReadPackedString(88690) & Me.DriverName & StringTable.ReadPackedString(1562))
+    If result.Length = 0 Then Throw New Exception(StringTable.ReadPackedString(88690) & Me.DriverName & StringTable.ReadPackedString(1562))
 
     If Params IsNot Nothing Then
       Dim iEnumerator As IDictionaryEnumerator = Params.GetEnumerator
@@ -84,15 +84,15 @@ Partial Public NotInheritable Class Connection
       ' too. A Nothing value throws on ToString.
       While iEnumerator.MoveNext
         iEntry = CType(iEnumerator.Current, DictionaryEntry)
-        ApplicationForEmpty = ApplicationForEmpty.Replace(iEntry.Key.ToString, iEntry.Value.ToString)
+        result = result.Replace(iEntry.Key.ToString, iEntry.Value.ToString)
       End While
     End If
-    Return ApplicationForEmpty
+    Return result
   End Function
 
-  Private Function ApplyOptionalParameters(ApplicationEmpty As String, Params As ListDictionary) As String
-    Dim ApplicationForEmpty As String = ApplicationEmpty
-    If ApplicationForEmpty.Length > 0 Then
+  Private Function ApplyOptionalParameters(sqlText As String, Params As ListDictionary) As String
+    Dim result As String = sqlText
+    If result.Length > 0 Then
 
       If Params IsNot Nothing Then
         Dim iEnumerator As IDictionaryEnumerator = Params.GetEnumerator
@@ -100,12 +100,12 @@ Partial Public NotInheritable Class Connection
         Dim iEntry As DictionaryEntry
         While iEnumerator.MoveNext
           iEntry = CType(iEnumerator.Current, DictionaryEntry)
-          ApplicationForEmpty = ApplicationForEmpty.Replace(iEntry.Key.ToString, iEntry.Value.ToString)
+          result = result.Replace(iEntry.Key.ToString, iEntry.Value.ToString)
         End While
       End If
 
     End If
-    Return ApplicationForEmpty
+    Return result
   End Function
 
   Friend Function GetTableFields(TableName As String) As Fields
