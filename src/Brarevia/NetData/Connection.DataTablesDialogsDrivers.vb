@@ -388,8 +388,7 @@ Namespace Brarevia.NetData
                 Throw New Exception("Command not defined.")
             End If
 
-            Dim drdHelper As DataReader = oCommand.ExecuteReader(ExtendedSchemaInfo)
-            Return drdHelper
+            Return oCommand.ExecuteReader(ExtendedSchemaInfo)
 
         End Function
 

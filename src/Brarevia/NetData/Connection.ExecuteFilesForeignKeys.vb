@@ -48,9 +48,9 @@ Partial Public NotInheritable Class Connection
         Try
 
             '  adiciona as assemblies necessarias
-            Dim systemReference As Integer = compilerParameters.ReferencedAssemblies.Add(About.StringTable.ReadPackedString(86586))
-            Dim dataReference As Integer = compilerParameters.ReferencedAssemblies.Add(About.StringTable.ReadPackedString(86607))
-            Dim visualBasicReference As Integer = compilerParameters.ReferencedAssemblies.Add(About.StringTable.ReadPackedString(86636))
+            compilerParameters.ReferencedAssemblies.Add(About.StringTable.ReadPackedString(86586))
+            compilerParameters.ReferencedAssemblies.Add(About.StringTable.ReadPackedString(86607))
+            compilerParameters.ReferencedAssemblies.Add(About.StringTable.ReadPackedString(86636))
             ' The provider assembly is referenced so the compiled code can use its types.
             compilerParameters.ReferencedAssemblies.Add(_providerAssembly.Location)
 
@@ -225,7 +225,7 @@ Partial Public NotInheritable Class Connection
 					command.CommandText = sqlText
 
 					'Executa o SQL
-					Dim affectedRows As Integer = command.ExecuteNonQuery
+					command.ExecuteNonQuery()
 
 				End Using
 

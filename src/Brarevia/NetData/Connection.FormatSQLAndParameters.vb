@@ -424,7 +424,7 @@ Partial Public NotInheritable Class Connection
 			' Access connections are ADODB, so the string comes from the COM object. Other
 			' providers use the ADO.NET connection.
 			If ProviderType = ProviderTypeEnum.Access Then
-				Return DirectCast(GetAdodbConnection(), _Connection).ConnectionString
+				Return GetAdodbConnection().ConnectionString
 			Else
 				Return GetNativeDbConnection().ConnectionString
 			End If
@@ -453,7 +453,7 @@ Partial Public NotInheritable Class Connection
 
 				' For Access, the first parameter is a schema name mapped to SchemaEnum, and the
 				' second is passed as the restriction values.
-				oledbrs = DirectCast(GetAdodbConnection(), _Connection).OpenSchema(CType(schema, SchemaEnum), Method_Params(1))
+				oledbrs = GetAdodbConnection().OpenSchema(CType(schema, SchemaEnum), Method_Params(1))
 
 				oleDBadapter = New OleDb.OleDbDataAdapter()
 				dtTable = New DataTable()

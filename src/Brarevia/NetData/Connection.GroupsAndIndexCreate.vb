@@ -198,7 +198,7 @@ Partial Public NotInheritable Class Connection
         iCatalog = New ADOX.Catalog
 
         If ProviderType = ProviderTypeEnum.Access Then
-          iCatalog.ActiveConnection = CObj(GetAdodbConnection())
+          iCatalog.ActiveConnection = GetAdodbConnection()
         Else
           cnn = New ADODB.Connection
           cnn.CursorLocation = ADODB.CursorLocationEnum.adUseClient
@@ -374,7 +374,7 @@ Partial Public NotInheritable Class Connection
           FDDL = FDDL.Replace(StringTable.ReadPackedString(89075), FormatSQL(IndexName, True))
 
           If FDDL.StartsWith(StringTable.ReadPackedString(83876)) Then
-            Dim bRes As Boolean = ExecuteSqlCommand(FDDL.Substring(1), True)
+            ExecuteSqlCommand(FDDL.Substring(1), True)
           Else
             If Not ExecuteSqlCommand(FDDL, True) Then Return False
           End If

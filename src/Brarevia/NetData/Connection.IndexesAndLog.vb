@@ -87,7 +87,7 @@ Partial Public NotInheritable Class Connection
         Dim Temp() As String = Split(sTableIndexes.Substring(1), StringTable.ReadPackedString(86124))
         Dim args() As Object = New Object() {}
         Dim sSql As String = ReplaceNamedValues(Temp(1), dSchema)
-        Dim result As Short = ParseRecord(sSql, args)
+        ParseRecord(sSql, args)
         TableData = OpenSchemaTable(Temp(0), args)
       Else
         sTableIndexes = ApplyParameterList(sTableIndexes, dSchema)

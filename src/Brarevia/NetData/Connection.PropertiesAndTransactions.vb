@@ -759,7 +759,7 @@ Namespace Brarevia.NetData
                 ' Cache keys are stored upper-case, so removal here does not depend on the case of
                 ' the table name.
                 If (_tableFieldsCache.ContainsKey(Table.ToUpper)) Then
-                    Dim bTmp As Boolean = _tableFieldsCache.Remove(Table.ToUpper)
+                    _tableFieldsCache.Remove(Table.ToUpper)
                 End If
             End If
         End Sub
