@@ -231,15 +231,15 @@ Namespace Brarevia.NetData
         ''' the one named by _driver.DriverName.
         ''' </summary>
         Public Function DataAdapter(ByVal oCommand As Command) As System.Data.Common.DbDataAdapter
-            Dim O As DbDataAdapter = Nothing
+            Dim oAdapter As DbDataAdapter = Nothing
             If (oCommand Is Nothing) Then Throw New Exception("Debe indicar un objeto NetData.Command para poder acceder a los datos.")
             If (Me.ProviderType = ProviderTypeEnum.Access) Then
-                O = New OleDb.OleDbDataAdapter(oCommand.CommandText, ConnectionStringDriver(True))
+                oAdapter = New OleDb.OleDbDataAdapter(oCommand.CommandText, ConnectionStringDriver(True))
             Else
-                O = DirectCast(CreateProviderInstance(_driver.DriverName), DbDataAdapter)
-                O.SelectCommand = DirectCast(oCommand.UnderlyingCommand, DbCommand)
+                oAdapter = DirectCast(CreateProviderInstance(_driver.DriverName), DbDataAdapter)
+                oAdapter.SelectCommand = DirectCast(oCommand.UnderlyingCommand, DbCommand)
             End If
-            Return O
+            Return oAdapter
         End Function
 
         Public Function DatabaseBackup(ByVal DBName As String) As Boolean

@@ -30,7 +30,7 @@ Namespace Brarevia.NetData
             Dim oValue As Object = Nothing
             Dim sRestoreQueryName As String
             Dim iRestoreQueries() As String
-            Dim oldDBName As String
+            Dim sDBPath As String
             Dim bSplitTables As Boolean
             Dim bRestoreFromDirectory As Boolean
             Dim sTablesPath As String
@@ -53,7 +53,7 @@ Namespace Brarevia.NetData
                 bSplitTables = _driver.SupportsDescribe
                 bRestoreFromDirectory = _driver.SupportsExplain
 
-                oldDBName = BuildDriverConnectionString(DBName, _systemDatabaseName, String.Empty, False)
+                sDBPath = BuildDriverConnectionString(DBName, _systemDatabaseName, String.Empty, False)
 
                 If bSplitTables Then
                     For Each sTable In TablesList()
@@ -80,7 +80,7 @@ Namespace Brarevia.NetData
                             diParams = New ListDictionary
                             diParams.Add("DBName", DBName)
                             diParams.Add("TableName", sTable)
-                            diParams.Add("DBPATH", oldDBName)
+                            diParams.Add("DBPATH", sDBPath)
                             diParams.Add("DBFILE", _databaseName)
                             diParams.Add("DBFVER", _systemDatabaseName)
                             diParams.Add("DBLCID#", _userName)
@@ -119,7 +119,7 @@ Namespace Brarevia.NetData
                 Else
                     diParams = New ListDictionary
                     diParams.Add("DBName", DBName)
-                    diParams.Add("DBPATH", oldDBName)
+                    diParams.Add("DBPATH", sDBPath)
                     diParams.Add("DBFILE", _databaseName)
                     diParams.Add("DBFVER", _systemDatabaseName)
                     diParams.Add("DBLCID#", _userName)
@@ -674,7 +674,7 @@ Namespace Brarevia.NetData
             Dim driverType As System.Type
             Dim driverArray As System.Type()
             Dim oCustomDriver As IConnectionSettings
-            Dim lvliTmp As DataDriver
+            Dim oDataDriver As DataDriver
 
             driverArray = driverAsm.GetTypes()
             For Each driverType In driverArray
@@ -687,18 +687,18 @@ Namespace Brarevia.NetData
                         oCustomDriver = CType(driverAsm.CreateInstance(driverType.FullName), IConnectionSettings)
                         For iDriverPointer As Integer = 0 To oCustomDriver.AvailableDrivers.Count - 1
                             'crea una nuova istanza della classe
-                            lvliTmp = New DataDriver(oCustomDriver.AvailableDrivers.Item(iDriverPointer).DriverName, oCustomDriver.AvailableDrivers.Item(iDriverPointer).ProviderName, oCustomDriver.AvailableDrivers.Item(iDriverPointer).ProviderType)
+                            oDataDriver = New DataDriver(oCustomDriver.AvailableDrivers.Item(iDriverPointer).DriverName, oCustomDriver.AvailableDrivers.Item(iDriverPointer).ProviderName, oCustomDriver.AvailableDrivers.Item(iDriverPointer).ProviderType)
 
                             Dim bAppend As Boolean = True
 
                             ' Handlers may set bAppend to False to leave this driver out of the
                             ' list.
-                            RaiseEvent DriverListFilter(lvliTmp, bAppend)
+                            RaiseEvent DriverListFilter(oDataDriver, bAppend)
 
                             If bAppend = True Then
                                 DriverListPointer += 1
                                 ReDim Preserve arrDrivers(DriverListPointer)
-                                arrDrivers(DriverListPointer) = lvliTmp
+                                arrDrivers(DriverListPointer) = oDataDriver
                             End If
                         Next
 

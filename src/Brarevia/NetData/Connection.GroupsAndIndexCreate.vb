@@ -184,7 +184,7 @@ Partial Public NotInheritable Class Connection
     Dim iGroup As ADOX.Group = Nothing
     Dim sSQL As String = String.Empty
     Dim NameCol As String = String.Empty
-    Dim listExisting As String() = New String() {}
+    Dim hiddenGroups As String() = New String() {}
     Dim UtilCount As Integer = -1
     Dim Rit() As String = New String() {}
 
@@ -192,7 +192,7 @@ Partial Public NotInheritable Class Connection
 
     Try
       ' Groups named in this list are left out of the result.
-      listExisting = Split(_driver.RevokeText, StringTable.ReadPackedString(2381))
+      hiddenGroups = Split(_driver.RevokeText, StringTable.ReadPackedString(2381))
 
       If ProviderType = ProviderTypeEnum.Access Then
         iCatalog = New ADOX.Catalog
@@ -212,7 +212,7 @@ Partial Public NotInheritable Class Connection
         For I As Integer = 0 To iGroups.Count - 1
           iGroup = iGroups.Item(I)
           Dim G As String = iGroup.Name
-          If DataShared.IndexOfIgnoreCase(listExisting, G) = -1 Then
+          If DataShared.IndexOfIgnoreCase(hiddenGroups, G) = -1 Then
             ' UtilCount starts at -1, so the first match lands at index 0. With no matches Rit
             ' stays an empty array rather than Nothing.
             UtilCount += 1
@@ -241,7 +241,7 @@ Partial Public NotInheritable Class Connection
 
           For Each iRow As DataRow In tb.Rows
             Dim G As String = DataShared.ToStringOrEmpty(iRow.Item(NameCol))
-            If DataShared.IndexOfIgnoreCase(listExisting, G) = -1 Then
+            If DataShared.IndexOfIgnoreCase(hiddenGroups, G) = -1 Then
               UtilCount += 1
               ReDim Preserve Rit(UtilCount)
               Rit(UtilCount) = G

@@ -31,10 +31,10 @@ Namespace Brarevia.NetData
         ''' <summary>
         ''' Verifica se gli indici previsti sono attivi sulla tabella
         ''' </summary>
-        ''' <param name="commandText">Query da eseguire. (Una 'Select' che da luogo ad una dataset vuoto)</param>
-        ''' <param name="indexList">Indici da verificare (elenco di campi separati da ';')</param>
-        Private Function AreIndexFieldsUnique(ByVal commandText As String, _
-                                              ByVal indexList As String) As Boolean
+        ''' <param name="tableName">Query da eseguire. (Una 'Select' che da luogo ad una dataset vuoto)</param>
+        ''' <param name="indexName">Indici da verificare (elenco di campi separati da ';')</param>
+        Private Function AreIndexFieldsUnique(ByVal tableName As String, _
+                                              ByVal indexName As String) As Boolean
             Dim bSuccess As Boolean
             Dim oDb As Command = Nothing
             Dim rDb As DataReader = Nothing
@@ -48,12 +48,12 @@ Namespace Brarevia.NetData
             Try
                 bSuccess = False
 
-                Indexes = Me.IndexFieldsList(commandText, indexList)
+                Indexes = Me.IndexFieldsList(tableName, indexName)
                 ' An empty list gives an empty flag array, so the final loop never runs and the
                 ' method returns True.
                 ReDim IndexesOk(Indexes.Length - 1)
 
-                Dim sSQL As String = StringTable.ReadPackedString(83661) + Me.FormatSQL(commandText, False)
+                Dim sSQL As String = StringTable.ReadPackedString(83661) + Me.FormatSQL(tableName, False)
                 oDb = Me.CreateCommand(sSQL, True)
 
                 rDb = oDb.ExecuteReader(True)
