@@ -264,7 +264,7 @@ Namespace Brarevia.NetData
             Dim Result As Object = Nothing
             Dim sSql As String = String.Empty
             Dim DBPath As String = String.Empty
-            Dim sError As String = String.Empty
+            Dim sStatement As String = String.Empty
             Dim i As Integer = 0
             Dim j As Integer = 0
             DatabaseBackup = False
@@ -328,16 +328,16 @@ Namespace Brarevia.NetData
                                 ' runs as SQL. When a template fails, files already written for
                                 ' earlier tables stay on disk.
                                 For j = 0 To aBackupSql.Length - 1
-                                    sError = ApplyParameterList(aBackupSql(j), sExportParameters)
-                                    If sError.Length = 0 Then
+                                    sStatement = ApplyParameterList(aBackupSql(j), sExportParameters)
+                                    If sStatement.Length = 0 Then
                                         Exit For
-                                    ElseIf sError.StartsWith(About.StringTable.ReadPackedString(32722)) AndAlso sError.EndsWith(About.StringTable.ReadPackedString(32725)) Then
+                                    ElseIf sStatement.StartsWith(About.StringTable.ReadPackedString(32722)) AndAlso sStatement.EndsWith(About.StringTable.ReadPackedString(32725)) Then
                                         ' Nothing or False stops the backup. A result that CBool
                                         ' cannot convert throws InvalidCastException.
-                                        Result = CompileAndRun(sError, sExportParameters)
+                                        Result = CompileAndRun(sStatement, sExportParameters)
                                         If (Result Is Nothing) Then Exit Function
                                         If (Not CBool(Result)) Then Exit Function
-                                    ElseIf Not ExecuteSqlCommand(sError, True) Then
+                                    ElseIf Not ExecuteSqlCommand(sStatement, True) Then
                                         Exit Function
                                     End If
                                 Next
@@ -359,14 +359,14 @@ Namespace Brarevia.NetData
                             sExportParameters.Add(About.StringTable.ReadPackedString(84343), _userPassword)
                             sExportParameters.Add(About.StringTable.ReadPackedString(84372), sFileDestino)
                             For j = 0 To aBackupSql.Length - 1
-                                sError = ApplyParameterList(aBackupSql(j), sExportParameters)
-                                If sError.Length = 0 Then
+                                sStatement = ApplyParameterList(aBackupSql(j), sExportParameters)
+                                If sStatement.Length = 0 Then
                                     Exit For
-                                ElseIf sError.StartsWith(About.StringTable.ReadPackedString(32722)) AndAlso sError.EndsWith(About.StringTable.ReadPackedString(32725)) Then
-                                    Result = CompileAndRun(sError, sExportParameters)
+                                ElseIf sStatement.StartsWith(About.StringTable.ReadPackedString(32722)) AndAlso sStatement.EndsWith(About.StringTable.ReadPackedString(32725)) Then
+                                    Result = CompileAndRun(sStatement, sExportParameters)
                                     If (Result Is Nothing) Then Exit Function
                                     If (Not CBool(Result)) Then Exit Function
-                                ElseIf Not ExecuteSqlCommand(sError, True) Then
+                                ElseIf Not ExecuteSqlCommand(sStatement, True) Then
                                     Exit Function
                                 End If
                             Next
