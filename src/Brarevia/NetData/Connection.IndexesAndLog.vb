@@ -37,7 +37,7 @@ Partial Public NotInheritable Class Connection
     Dim bUniqueNegate As Boolean = False
     Dim sPrimaryKey As String = String.Empty
     Dim bPrimaryKeyNegate As Boolean = False
-    Dim sWhere As String = String.Empty
+    Dim sRowSchema As String = String.Empty
     Dim sIndex As String = String.Empty
     Dim bUnique As Boolean = False
     Dim bPrimaryKey As Boolean = False
@@ -95,25 +95,25 @@ Partial Public NotInheritable Class Connection
         TableData = Me.DataTable(Tablecmd)
       End If
       For Each oRow As DataRow In TableData.Rows
-        sWhere = String.Empty
+        sRowSchema = String.Empty
         '
         ' if schema informations are used, read the schema of the row
         '
         If bUseTableSchema Then
           ' The schema column is read only when the driver names one.
           If (sTableSchema.Length > 0) Then
-            sWhere = DataShared.ToStringOrEmpty(oRow(sTableSchema)).Trim()
+            sRowSchema = DataShared.ToStringOrEmpty(oRow(sTableSchema)).Trim()
           End If
         End If
         '
         ' row with a schema ?
         '
-        If (sWhere.Length > 0) Then
+        If (sRowSchema.Length > 0) Then
           If (sOwner.Length > 0) Then
             '
             ' load it only if the schema is the owner or the current user
             '
-            bLoadIndex = ((sOwner.ToUpper() = sWhere.ToUpper()) OrElse (_userName.ToUpper() = sWhere.ToUpper()))
+            bLoadIndex = ((sOwner.ToUpper() = sRowSchema.ToUpper()) OrElse (_userName.ToUpper() = sRowSchema.ToUpper()))
           Else
             bLoadIndex = True
           End If
@@ -237,7 +237,7 @@ Partial Public NotInheritable Class Connection
     Dim sFieldOrder As String = String.Empty
     Dim sFieldName As String = String.Empty
     Dim nIndex As Integer = -1
-    Dim sWhere As String = String.Empty
+    Dim sRowSchema As String = String.Empty
     IndexFieldsList = oRetVal
     Try
       Call ParseThreePartName(TableName, sCatalog, sOwner, sShortName)
@@ -285,24 +285,24 @@ Partial Public NotInheritable Class Connection
       End If
       For Each oRow As DataRow In TableData.Rows
         Dim bLoadIndex As Boolean
-        sWhere = String.Empty
+        sRowSchema = String.Empty
         '
         ' if schema informations are used, read the schema of the row
         '
         If bUseTableSchema Then
           If (sTableSchema.Length > 0) Then
-            sWhere = DataShared.ToStringOrEmpty(oRow(sTableSchema)).Trim()
+            sRowSchema = DataShared.ToStringOrEmpty(oRow(sTableSchema)).Trim()
           End If
         End If
         '
         ' row with a schema ?
         '
-        If (sWhere.Length > 0) Then
+        If (sRowSchema.Length > 0) Then
           If (sOwner.Length > 0) Then
             '
             ' load it only if the schema is the owner or the current user
             '
-            bLoadIndex = ((sOwner.ToUpper() = sWhere.ToUpper()) OrElse (_userName.ToUpper() = sWhere.ToUpper()))
+            bLoadIndex = ((sOwner.ToUpper() = sRowSchema.ToUpper()) OrElse (_userName.ToUpper() = sRowSchema.ToUpper()))
           Else
             bLoadIndex = True
           End If
