@@ -74,34 +74,34 @@ Partial Public NotInheritable Class Connection
                         End Try
                 End Select
 
-                Dim OldConn As Object = Nothing
-                Dim DAO As Object = Nothing
+                Dim oDbEngine As Object = Nothing
+                Dim oDatabase As Object = Nothing
                 Dim TableDefs As Object = Nothing
                 Dim TableDef As Object = Nothing
                 Try
                     If DriverName = "Microsoft Access Database" OrElse _
                         DriverName = "Microsoft Access Driver (*.mdb)" Then
-                        OldConn = CreateObject("DAO.DbEngine.120", "")
+                        oDbEngine = CreateObject("DAO.DbEngine.120", "")
                     Else
                         If IntPtr.Size = 8 Then
                             Try
-                                OldConn = CreateObject("DAO.DbEngine.120", "")
+                                oDbEngine = CreateObject("DAO.DbEngine.120", "")
                             Catch ex As Exception
-                                OldConn = CreateObject("DAO.DbEngine.36", "")
+                                oDbEngine = CreateObject("DAO.DbEngine.36", "")
                             End Try
                         Else
-                            OldConn = CreateObject("DAO.DbEngine.36", "")
+                            oDbEngine = CreateObject("DAO.DbEngine.36", "")
                         End If
                     End If
 
-                    If Not OldConn Is Nothing Then
+                    If Not oDbEngine Is Nothing Then
                         If String.IsNullOrEmpty(_databasePassword) Then
-                            DAO = OldConn.OpenDatabase(_databaseName, False, False, String.Empty)
+                            oDatabase = oDbEngine.OpenDatabase(_databaseName, False, False, String.Empty)
                         Else
-                            DAO = OldConn.OpenDatabase(_databaseName, False, False, ";PWD=" & _databasePassword)
+                            oDatabase = oDbEngine.OpenDatabase(_databaseName, False, False, ";PWD=" & _databasePassword)
                         End If
 
-                        TableDefs = DAO.TableDefs
+                        TableDefs = oDatabase.TableDefs
                         TableDef = TableDefs(sTableName)
                         Dim iAttributes As Integer = TableDef.Attributes
 
@@ -125,18 +125,18 @@ Partial Public NotInheritable Class Connection
                         Marshal.FinalReleaseComObject(TableDefs)
                         TableDefs = Nothing
                     End If
-                    If Not DAO Is Nothing Then
+                    If Not oDatabase Is Nothing Then
                         Try
-                            DAO.Close()
+                            oDatabase.Close()
                         Catch exc As Exception
 
                         End Try
-                        Marshal.FinalReleaseComObject(DAO)
-                        DAO = Nothing
+                        Marshal.FinalReleaseComObject(oDatabase)
+                        oDatabase = Nothing
                     End If
-                    If Not OldConn Is Nothing Then
-                        Marshal.FinalReleaseComObject(OldConn)
-                        OldConn = Nothing
+                    If Not oDbEngine Is Nothing Then
+                        Marshal.FinalReleaseComObject(oDbEngine)
+                        oDbEngine = Nothing
                     End If
                 End Try
             End If
