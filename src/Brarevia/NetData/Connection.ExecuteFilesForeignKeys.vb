@@ -425,8 +425,6 @@ Partial Public NotInheritable Class Connection
 
 	Public Function ForeignKeyCreate(ByVal TableName As String, ByVal ForeignKeyName As String, ByVal ForeignKeyFields As String, ByVal ReferenceTable As String, ByVal ReferenceFields As String, ByVal OnUpdateAction As ForeignKeyActionEnum, ByVal OnDeleteAction As ForeignKeyActionEnum) As Boolean
 
-		Dim created As Boolean = False
-
 		' This throws before any SQL is built when the provider lacks foreign-key support.
 		If Not Me.Supports(SupportsEnum.ForeignKeys) Then Throw New Exception(About.StringTable.ReadPackedString(87408))
 
@@ -462,9 +460,7 @@ Partial Public NotInheritable Class Connection
 			Case ForeignKeyActionEnum.SetNull : sqlText += About.StringTable.ReadPackedString(87661) & _driver.CreateIndexText
 		End Select
 
-		created = Me.ExecuteSqlCommand(sqlText, True)
-
-		Return created
+		Return Me.ExecuteSqlCommand(sqlText, True)
 
 
 	End Function

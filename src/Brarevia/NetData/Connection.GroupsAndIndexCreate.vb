@@ -169,10 +169,8 @@ Partial Public NotInheritable Class Connection
   End Function
 
   Public Function GroupExist(GroupName As String) As Boolean
-    Dim iRit As Boolean = False
     ' Names filtered out by GroupsList never count as existing; the match ignores case.
-    iRit = (DataShared.IndexOfIgnoreCase(GroupsList(), GroupName) <> -1)
-    Return iRit
+    Return (DataShared.IndexOfIgnoreCase(GroupsList(), GroupName) <> -1)
   End Function
 
   Public Function GroupsList() As String()
