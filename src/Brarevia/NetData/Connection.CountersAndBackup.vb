@@ -231,15 +231,15 @@ Namespace Brarevia.NetData
         ''' the one named by _driver.DataAdapterClassName.
         ''' </summary>
         Public Function DataAdapter(ByVal oCommand As Command) As System.Data.Common.DbDataAdapter
-            Dim O As DbDataAdapter = Nothing
+            Dim oAdapter As DbDataAdapter = Nothing
             If (oCommand Is Nothing) Then Throw New Exception("Debe indicar un objeto NetData.Command para poder acceder a los datos.")
             If (Me.ProviderType = ProviderTypeEnum.Access) Then
-                O = New OleDb.OleDbDataAdapter(oCommand.CommandText, ConnectionStringDriver(True))
+                oAdapter = New OleDb.OleDbDataAdapter(oCommand.CommandText, ConnectionStringDriver(True))
             Else
-                O = DirectCast(CreateProviderInstance(_driver.DataAdapterClassName), DbDataAdapter)
-                O.SelectCommand = DirectCast(oCommand.UnderlyingCommand, DbCommand)
+                oAdapter = DirectCast(CreateProviderInstance(_driver.DataAdapterClassName), DbDataAdapter)
+                oAdapter.SelectCommand = DirectCast(oCommand.UnderlyingCommand, DbCommand)
             End If
-            Return O
+            Return oAdapter
         End Function
 
         Public Function DatabaseBackup(ByVal DBName As String) As Boolean
@@ -264,7 +264,7 @@ Namespace Brarevia.NetData
             Dim Result As Object = Nothing
             Dim sSql As String = String.Empty
             Dim DBPath As String = String.Empty
-            Dim sError As String = String.Empty
+            Dim sStatement As String = String.Empty
             Dim i As Integer = 0
             Dim j As Integer = 0
             DatabaseBackup = False
@@ -287,7 +287,7 @@ Namespace Brarevia.NetData
                         zipFiles = _driver.SupportsOuterJoin
                         'vamos a analizar las tablas disponibles a guardar
                         DBPath = Me.BuildDriverConnectionString(DBName,
-                                                          _userId,
+                                                          _systemDatabaseName,
                                                           String.Empty,
                                                           False)
 
@@ -317,10 +317,10 @@ Namespace Brarevia.NetData
                                 sExportParameters.Add(About.StringTable.ReadPackedString(84179), DBName)
                                 sExportParameters.Add(About.StringTable.ReadPackedString(84212), aTableNames(i))
                                 sExportParameters.Add(About.StringTable.ReadPackedString(84235), DBPath)
-                                sExportParameters.Add(About.StringTable.ReadPackedString(84272), _dataSource)
-                                sExportParameters.Add(About.StringTable.ReadPackedString(84301), _userId)
+                                sExportParameters.Add(About.StringTable.ReadPackedString(84272), _databaseName)
+                                sExportParameters.Add(About.StringTable.ReadPackedString(84301), _systemDatabaseName)
                                 sExportParameters.Add(About.StringTable.ReadPackedString(84322), _userName)
-                                sExportParameters.Add(About.StringTable.ReadPackedString(84343), _extraOptions)
+                                sExportParameters.Add(About.StringTable.ReadPackedString(84343), _userPassword)
                                 sExportParameters.Add(About.StringTable.ReadPackedString(84372), sFileDestino)
                                 ' Templates are tried in order, and the first one whose applied
                                 ' result is empty ends the loop. A result wrapped in the two
@@ -328,16 +328,16 @@ Namespace Brarevia.NetData
                                 ' runs as SQL. When a template fails, files already written for
                                 ' earlier tables stay on disk.
                                 For j = 0 To aBackupSql.Length - 1
-                                    sError = ApplyParameterList(aBackupSql(j), sExportParameters)
-                                    If sError.Length = 0 Then
+                                    sStatement = ApplyParameterList(aBackupSql(j), sExportParameters)
+                                    If sStatement.Length = 0 Then
                                         Exit For
-                                    ElseIf sError.StartsWith(About.StringTable.ReadPackedString(32722)) AndAlso sError.EndsWith(About.StringTable.ReadPackedString(32725)) Then
+                                    ElseIf sStatement.StartsWith(About.StringTable.ReadPackedString(32722)) AndAlso sStatement.EndsWith(About.StringTable.ReadPackedString(32725)) Then
                                         ' Nothing or False stops the backup. A result that CBool
                                         ' cannot convert throws InvalidCastException.
-                                        Result = CompileAndRun(sError, sExportParameters)
+                                        Result = CompileAndRun(sStatement, sExportParameters)
                                         If (Result Is Nothing) Then Exit Function
                                         If (Not CBool(Result)) Then Exit Function
-                                    ElseIf Not ExecuteSqlCommand(sError, True) Then
+                                    ElseIf Not ExecuteSqlCommand(sStatement, True) Then
                                         Exit Function
                                     End If
                                 Next
@@ -353,20 +353,20 @@ Namespace Brarevia.NetData
                             Dim sExportParameters As New Collections.Specialized.ListDictionary()
                             sExportParameters.Add(About.StringTable.ReadPackedString(84179), DBName)
                             sExportParameters.Add(About.StringTable.ReadPackedString(84235), DBPath)
-                            sExportParameters.Add(About.StringTable.ReadPackedString(84272), _dataSource)
-                            sExportParameters.Add(About.StringTable.ReadPackedString(84301), _userId)
+                            sExportParameters.Add(About.StringTable.ReadPackedString(84272), _databaseName)
+                            sExportParameters.Add(About.StringTable.ReadPackedString(84301), _systemDatabaseName)
                             sExportParameters.Add(About.StringTable.ReadPackedString(84322), _userName)
-                            sExportParameters.Add(About.StringTable.ReadPackedString(84343), _extraOptions)
+                            sExportParameters.Add(About.StringTable.ReadPackedString(84343), _userPassword)
                             sExportParameters.Add(About.StringTable.ReadPackedString(84372), sFileDestino)
                             For j = 0 To aBackupSql.Length - 1
-                                sError = ApplyParameterList(aBackupSql(j), sExportParameters)
-                                If sError.Length = 0 Then
+                                sStatement = ApplyParameterList(aBackupSql(j), sExportParameters)
+                                If sStatement.Length = 0 Then
                                     Exit For
-                                ElseIf sError.StartsWith(About.StringTable.ReadPackedString(32722)) AndAlso sError.EndsWith(About.StringTable.ReadPackedString(32725)) Then
-                                    Result = CompileAndRun(sError, sExportParameters)
+                                ElseIf sStatement.StartsWith(About.StringTable.ReadPackedString(32722)) AndAlso sStatement.EndsWith(About.StringTable.ReadPackedString(32725)) Then
+                                    Result = CompileAndRun(sStatement, sExportParameters)
                                     If (Result Is Nothing) Then Exit Function
                                     If (Not CBool(Result)) Then Exit Function
-                                ElseIf Not ExecuteSqlCommand(sError, True) Then
+                                ElseIf Not ExecuteSqlCommand(sStatement, True) Then
                                     Exit Function
                                 End If
                             Next
@@ -456,9 +456,9 @@ Namespace Brarevia.NetData
                             End Select
                             ' The password option is added only when a current password is stored.
                             If (Not String.IsNullOrEmpty(_databasePassword)) Then
-                                ADOX_Catalog = Adox.Create(_dataSource, True, False, ";Jet OLEDB:Database Password=" & _databasePassword)
+                                ADOX_Catalog = Adox.Create(_databaseName, True, False, ";Jet OLEDB:Database Password=" & _databasePassword)
                             Else
-                                ADOX_Catalog = Adox.Create(_dataSource, True, False, String.Empty)
+                                ADOX_Catalog = Adox.Create(_databaseName, True, False, String.Empty)
                             End If
                             ADOX_Catalog.Connect(_databasePassword, sPassword)
                             ' The stored password follows the database whether the connection was

@@ -30,7 +30,7 @@ Namespace Brarevia.NetData
             Dim oValue As Object = Nothing
             Dim sRestoreQueryName As String
             Dim iRestoreQueries() As String
-            Dim oldDBName As String
+            Dim sDBPath As String
             Dim bSplitTables As Boolean
             Dim bRestoreFromDirectory As Boolean
             Dim sTablesPath As String
@@ -53,7 +53,7 @@ Namespace Brarevia.NetData
                 bSplitTables = _driver.SupportsDescribe
                 bRestoreFromDirectory = _driver.SupportsExplain
 
-                oldDBName = BuildDriverConnectionString(DBName, _userId, String.Empty, False)
+                sDBPath = BuildDriverConnectionString(DBName, _systemDatabaseName, String.Empty, False)
 
                 If bSplitTables Then
                     For Each sTable In TablesList()
@@ -80,11 +80,11 @@ Namespace Brarevia.NetData
                             diParams = New ListDictionary
                             diParams.Add("DBName", DBName)
                             diParams.Add("TableName", sTable)
-                            diParams.Add("DBPATH", oldDBName)
-                            diParams.Add("DBFILE", _dataSource)
-                            diParams.Add("DBFVER", _userId)
+                            diParams.Add("DBPATH", sDBPath)
+                            diParams.Add("DBFILE", _databaseName)
+                            diParams.Add("DBFVER", _systemDatabaseName)
                             diParams.Add("DBLCID#", _userName)
-                            diParams.Add("DBCompatibilityLevel", _extraOptions)
+                            diParams.Add("DBCompatibilityLevel", _userPassword)
                             diParams.Add("TABLESPATH", sTablesPath)
                             sSQL = ApplyParameterList(sRestoreQueryName, diParams)
                             ' An empty query skips the remaining queries for this table only; the
@@ -119,11 +119,11 @@ Namespace Brarevia.NetData
                 Else
                     diParams = New ListDictionary
                     diParams.Add("DBName", DBName)
-                    diParams.Add("DBPATH", oldDBName)
-                    diParams.Add("DBFILE", _dataSource)
-                    diParams.Add("DBFVER", _userId)
+                    diParams.Add("DBPATH", sDBPath)
+                    diParams.Add("DBFILE", _databaseName)
+                    diParams.Add("DBFVER", _systemDatabaseName)
                     diParams.Add("DBLCID#", _userName)
-                    diParams.Add("DBCompatibilityLevel", _extraOptions)
+                    diParams.Add("DBCompatibilityLevel", _userPassword)
                     ' Without table splitting, TABLESPATH is the source file itself and there is
                     ' no TableName key.
                     diParams.Add("TABLESPATH", sSource)
@@ -238,12 +238,12 @@ Namespace Brarevia.NetData
                 If ProviderType = ProviderTypeEnum.ACCESS OrElse ProviderType = ProviderTypeEnum.SQLite Then 'ACCESS Database to copy
 
                     'Special Case: Access, retrieve the MDB list
-                    If _dataSource2.Length > 0 Then
-                        ' The search folder is taken from _dataSource2 first, then _dataSource,
+                    If _dataSource.Length > 0 Then
+                        ' The search folder is taken from _dataSource first, then _databaseName,
                         ' then the folder of this assembly.
-                        sPath = IO.Path.GetDirectoryName(_dataSource2)
-                    ElseIf _dataSource.Length > 0 Then
                         sPath = IO.Path.GetDirectoryName(_dataSource)
+                    ElseIf _databaseName.Length > 0 Then
+                        sPath = IO.Path.GetDirectoryName(_databaseName)
                     Else
                         sPath = IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location)
                     End If
@@ -283,10 +283,10 @@ Namespace Brarevia.NetData
 
                     Dim diParams As New ListDictionary
                     diParams.Add("DBPATH", ConnectionStringDriver(False))
-                    diParams.Add("DBFILE", _dataSource)
-                    diParams.Add("DBFVER", _userId)
+                    diParams.Add("DBFILE", _databaseName)
+                    diParams.Add("DBFVER", _systemDatabaseName)
                     diParams.Add("DBLCID#", _userName)
-                    diParams.Add("DBCompatibilityLevel", _extraOptions)
+                    diParams.Add("DBCompatibilityLevel", _userPassword)
 
                     If sSQL.StartsWith("SELECT ") AndAlso sSQL.Contains("""") Then
                         ' Only text with a double quote comes here, so index 1 exists. A query
@@ -388,8 +388,7 @@ Namespace Brarevia.NetData
                 Throw New Exception("Command not defined.")
             End If
 
-            Dim drdHelper As DataReader = oCommand.ExecuteReader(ExtendedSchemaInfo)
-            Return drdHelper
+            Return oCommand.ExecuteReader(ExtendedSchemaInfo)
 
         End Function
 
@@ -474,49 +473,49 @@ Namespace Brarevia.NetData
 
             Select Case dbtADO
                 Case DbType.Int64
-                    Return 20
+                    Return ADODB.DataTypeEnum.adBigInt
                 Case DbType.Binary
-                    Return 128
+                    Return ADODB.DataTypeEnum.adBinary
                 Case DbType.Boolean
-                    Return 11
+                    Return ADODB.DataTypeEnum.adBoolean
                 Case DbType.AnsiStringFixedLength
-                    Return 129
+                    Return ADODB.DataTypeEnum.adChar
                 Case DbType.AnsiString
-                    Return 200
+                    Return ADODB.DataTypeEnum.adVarChar
                 Case DbType.Decimal
-                    Return 14
+                    Return ADODB.DataTypeEnum.adDecimal
                 Case DbType.DateTime
-                    Return 7
+                    Return ADODB.DataTypeEnum.adDate
                 Case DbType.Time
-                    Return 134
+                    Return ADODB.DataTypeEnum.adDBTime
                 Case DbType.Double
-                    Return 5
+                    Return ADODB.DataTypeEnum.adDouble
                 Case DbType.Guid
-                    Return 72
+                    Return ADODB.DataTypeEnum.adGUID
                 Case DbType.Int32
-                    Return 3
+                    Return ADODB.DataTypeEnum.adInteger
                 Case DbType.String
-                    Return 202
+                    Return ADODB.DataTypeEnum.adVarWChar
                 Case DbType.VarNumeric
-                    Return 139
+                    Return ADODB.DataTypeEnum.adVarNumeric
                 Case DbType.Single
-                    Return 4
+                    Return ADODB.DataTypeEnum.adSingle
                 Case DbType.Int16
-                    Return 2
+                    Return ADODB.DataTypeEnum.adSmallInt
                 Case DbType.SByte
-                    Return 16
+                    Return ADODB.DataTypeEnum.adTinyInt
                 Case DbType.Byte
-                    Return 17
+                    Return ADODB.DataTypeEnum.adUnsignedTinyInt
                 Case DbType.UInt64
-                    Return 21
+                    Return ADODB.DataTypeEnum.adUnsignedBigInt
                 Case DbType.UInt32
-                    Return 19
+                    Return ADODB.DataTypeEnum.adUnsignedInt
                 Case DbType.UInt16
-                    Return 18
+                    Return ADODB.DataTypeEnum.adUnsignedSmallInt
 
                 ' Every DbType not listed above, not only Object, maps to 12.
                 Case Else 'DbType.Object
-                    Return 12
+                    Return ADODB.DataTypeEnum.adVariant
             End Select
 
         End Function
@@ -540,7 +539,7 @@ Namespace Brarevia.NetData
 
                 'Define the current connection
                 If DBName.Length = 0 Then
-                    DlgCnx.PrepareForConnection(Me, _dataSource, sFile)
+                    DlgCnx.PrepareForConnection(Me, _databaseName, sFile)
                 Else
                     DlgCnx.PrepareForConnection(Me, DBName, sFile)
                 End If
@@ -612,8 +611,8 @@ Namespace Brarevia.NetData
 
                 'Define the current connection
                 If DBName.Length = 0 Then
-                    ' An empty DBName falls back to the current data source.
-                    DlgCnx.LoadDatabases(Me, _dataSource, sFile)
+                    ' An empty DBName falls back to the current database name.
+                    DlgCnx.LoadDatabases(Me, _databaseName, sFile)
                 Else
                     DlgCnx.LoadDatabases(Me, DBName, sFile)
                 End If
@@ -675,7 +674,7 @@ Namespace Brarevia.NetData
             Dim driverType As System.Type
             Dim driverArray As System.Type()
             Dim oCustomDriver As IConnectionSettings
-            Dim lvliTmp As DataDriver
+            Dim oDataDriver As DataDriver
 
             driverArray = driverAsm.GetTypes()
             For Each driverType In driverArray
@@ -688,18 +687,18 @@ Namespace Brarevia.NetData
                         oCustomDriver = CType(driverAsm.CreateInstance(driverType.FullName), IConnectionSettings)
                         For iDriverPointer As Integer = 0 To oCustomDriver.AvailableDrivers.Count - 1
                             'crea una nuova istanza della classe
-                            lvliTmp = New DataDriver(oCustomDriver.AvailableDrivers.Item(iDriverPointer).DriverName, oCustomDriver.AvailableDrivers.Item(iDriverPointer).ProviderName, oCustomDriver.AvailableDrivers.Item(iDriverPointer).ProviderType)
+                            oDataDriver = New DataDriver(oCustomDriver.AvailableDrivers.Item(iDriverPointer).DriverName, oCustomDriver.AvailableDrivers.Item(iDriverPointer).ProviderName, oCustomDriver.AvailableDrivers.Item(iDriverPointer).ProviderType)
 
                             Dim bAppend As Boolean = True
 
                             ' Handlers may set bAppend to False to leave this driver out of the
                             ' list.
-                            RaiseEvent DriverListFilter(lvliTmp, bAppend)
+                            RaiseEvent DriverListFilter(oDataDriver, bAppend)
 
                             If bAppend = True Then
                                 DriverListPointer += 1
                                 ReDim Preserve arrDrivers(DriverListPointer)
-                                arrDrivers(DriverListPointer) = lvliTmp
+                                arrDrivers(DriverListPointer) = oDataDriver
                             End If
                         Next
 

@@ -48,9 +48,9 @@ Partial Public NotInheritable Class Connection
         Try
 
             '  adiciona as assemblies necessarias
-            Dim systemReference As Integer = compilerParameters.ReferencedAssemblies.Add(About.StringTable.ReadPackedString(86586))
-            Dim dataReference As Integer = compilerParameters.ReferencedAssemblies.Add(About.StringTable.ReadPackedString(86607))
-            Dim visualBasicReference As Integer = compilerParameters.ReferencedAssemblies.Add(About.StringTable.ReadPackedString(86636))
+            compilerParameters.ReferencedAssemblies.Add(About.StringTable.ReadPackedString(86586))
+            compilerParameters.ReferencedAssemblies.Add(About.StringTable.ReadPackedString(86607))
+            compilerParameters.ReferencedAssemblies.Add(About.StringTable.ReadPackedString(86636))
             ' The provider assembly is referenced so the compiled code can use its types.
             compilerParameters.ReferencedAssemblies.Add(_providerAssembly.Location)
 
@@ -98,12 +98,12 @@ Partial Public NotInheritable Class Connection
                 ' Connection values are substituted before the caller's replacements. Text
                 ' inserted here can still be changed by a later replacement whose key it contains.
                 ' Each of these fields must be non-null or Replace throws.
-                codeLine = codeLine.Replace(About.StringTable.ReadPackedString(87063), _dataSource2.Replace(About.StringTable.ReadPackedString(58860), About.StringTable.ReadPackedString(87088)))
-                codeLine = codeLine.Replace(About.StringTable.ReadPackedString(84272), _dataSource.Replace(About.StringTable.ReadPackedString(58860), About.StringTable.ReadPackedString(87088)))
-                codeLine = codeLine.Replace(About.StringTable.ReadPackedString(84301), _userId.Replace(About.StringTable.ReadPackedString(58860), About.StringTable.ReadPackedString(87088)))
+                codeLine = codeLine.Replace(About.StringTable.ReadPackedString(87063), _dataSource.Replace(About.StringTable.ReadPackedString(58860), About.StringTable.ReadPackedString(87088)))
+                codeLine = codeLine.Replace(About.StringTable.ReadPackedString(84272), _databaseName.Replace(About.StringTable.ReadPackedString(58860), About.StringTable.ReadPackedString(87088)))
+                codeLine = codeLine.Replace(About.StringTable.ReadPackedString(84301), _systemDatabaseName.Replace(About.StringTable.ReadPackedString(58860), About.StringTable.ReadPackedString(87088)))
                 codeLine = codeLine.Replace(About.StringTable.ReadPackedString(87093), _databasePassword.Replace(About.StringTable.ReadPackedString(58860), About.StringTable.ReadPackedString(87088)))
                 codeLine = codeLine.Replace(About.StringTable.ReadPackedString(84322), _userName.Replace(About.StringTable.ReadPackedString(58860), About.StringTable.ReadPackedString(87088)))
-                codeLine = codeLine.Replace(About.StringTable.ReadPackedString(84343), _extraOptions.Replace(About.StringTable.ReadPackedString(58860), About.StringTable.ReadPackedString(87088)))
+                codeLine = codeLine.Replace(About.StringTable.ReadPackedString(84343), _userPassword.Replace(About.StringTable.ReadPackedString(58860), About.StringTable.ReadPackedString(87088)))
 
                 ' Substitui as variaveis
                 If replacements IsNot Nothing Then
@@ -225,7 +225,7 @@ Partial Public NotInheritable Class Connection
 					command.CommandText = sqlText
 
 					'Executa o SQL
-					Dim affectedRows As Integer = command.ExecuteNonQuery
+					command.ExecuteNonQuery()
 
 				End Using
 
@@ -425,8 +425,6 @@ Partial Public NotInheritable Class Connection
 
 	Public Function ForeignKeyCreate(ByVal TableName As String, ByVal ForeignKeyName As String, ByVal ForeignKeyFields As String, ByVal ReferenceTable As String, ByVal ReferenceFields As String, ByVal OnUpdateAction As ForeignKeyActionEnum, ByVal OnDeleteAction As ForeignKeyActionEnum) As Boolean
 
-		Dim created As Boolean = False
-
 		' This throws before any SQL is built when the provider lacks foreign-key support.
 		If Not Me.Supports(SupportsEnum.ForeignKeys) Then Throw New Exception(About.StringTable.ReadPackedString(87408))
 
@@ -462,9 +460,7 @@ Partial Public NotInheritable Class Connection
 			Case ForeignKeyActionEnum.SetNull : sqlText += About.StringTable.ReadPackedString(87661) & _driver.CreateIndexText
 		End Select
 
-		created = Me.ExecuteSqlCommand(sqlText, True)
-
-		Return created
+		Return Me.ExecuteSqlCommand(sqlText, True)
 
 
 	End Function

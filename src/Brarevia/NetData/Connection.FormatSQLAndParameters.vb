@@ -29,16 +29,16 @@ Partial Public NotInheritable Class Connection
 
 		' The catalog column is read only when _driver.IsConnected is true. Otherwise every row
 		' gets an empty catalog and passes the catalog filter below.
-		Dim bTableInfoFailure As Boolean = _driver.IsConnected
+		Dim bUseCatalog As Boolean = _driver.IsConnected
 		Dim sCatalogName As String = _driver.DefaultSchemaName
 
 		Dim cmdSchema As Command = Nothing
 		Dim dtForeignKeys As DataTable = Nothing
 
-		Dim dict2 As New SortedList(Of String, DataForeignKey)
+		Dim dictForeignKeys As New SortedList(Of String, DataForeignKey)
 		Dim arrFK As DataForeignKey() = {}
 		Dim sKeyName As String = String.Empty
-		Dim sMainSchema As String = String.Empty
+		Dim sReferencedTable As String = String.Empty
 		Dim sTableCatalogFKey As String = String.Empty
 		Dim index As Integer = -1
 		Dim bFound As Boolean = False
@@ -62,13 +62,13 @@ Partial Public NotInheritable Class Connection
 
 				If sSQL.StartsWith(StringTable.ReadPackedString(83876)) Then
 					' Text after the leading marker must hold a method name and a parameter list
-					' split by the separator. With no separator, lutab(1) throws
+					' split by the separator. With no separator, parts(1) throws
 					' IndexOutOfRangeException.
-					Dim lutab As String() = Split(sSQL.Substring(1), StringTable.ReadPackedString(86124))
+					Dim parts As String() = Split(sSQL.Substring(1), StringTable.ReadPackedString(86124))
 
 					Dim rparams As Object() = {}
-					Dim sMethodName As String = lutab(0)
-					Dim sParams As String = ReplaceNamedValues(lutab(1), params)
+					Dim sMethodName As String = parts(0)
+					Dim sParams As String = ReplaceNamedValues(parts(1), params)
 					ParseRecord(sParams, rparams)
 
 					dtForeignKeys = OpenSchemaTable(sMethodName, rparams)
@@ -84,7 +84,7 @@ Partial Public NotInheritable Class Connection
 					' Reset for every row, so only that row's own catalog check can exclude it.
 					bFound = True
 
-					If bTableInfoFailure Then
+					If bUseCatalog Then
 						If sTableCatalogColumn.Length > 0 Then
 							sTableCatalogFKey = ToStringOrEmpty(dtrow(sTableCatalogColumn)).Trim
 						Else
@@ -114,23 +114,23 @@ Partial Public NotInheritable Class Connection
 							' Keys are upper-cased, so key names that differ only in case keep the
 							' first row seen. SortedList also returns the keys ordered by
 							' upper-case name.
-							If dict2.ContainsKey(sKeyName.ToUpper) = False Then
-								sMainSchema = ToStringOrEmpty(dtrow(sTableName))
+							If dictForeignKeys.ContainsKey(sKeyName.ToUpper) = False Then
+								sReferencedTable = ToStringOrEmpty(dtrow(sTableName))
 
-								If bTableInfoFailure Then
+								If bUseCatalog Then
 									If sTableCatalogColumn.Length > 0 Then
 										' The owner is prefixed only when it differs, ignoring
 										' case, from both the connection's catalog and the user
 										' name. Keys in the current catalog or schema stay
 										' unqualified.
 										If sTableCatalogFKey.Length > 0 AndAlso sTableCatalogFKey.ToUpper <> sCatalogName.ToUpper AndAlso sTableCatalogFKey.ToUpper <> _userName.ToUpper Then
-											sMainSchema = sTableCatalogFKey & StringTable.ReadPackedString(87845) & sMainSchema
+											sReferencedTable = sTableCatalogFKey & StringTable.ReadPackedString(87845) & sReferencedTable
 										End If
 									End If
 								End If
 
 								index += 1
-								dict2.Add(sKeyName.ToUpper, New DataForeignKey(sKeyName, sMainSchema))
+								dictForeignKeys.Add(sKeyName.ToUpper, New DataForeignKey(sKeyName, sReferencedTable))
 
 							End If
 
@@ -141,8 +141,8 @@ Partial Public NotInheritable Class Connection
 
 				' With no matching keys this is ReDim arrFK(-1), which gives an empty array rather
 				' than Nothing.
-				ReDim arrFK(dict2.Count - 1)
-				dict2.Values.CopyTo(arrFK, 0)
+				ReDim arrFK(dictForeignKeys.Count - 1)
+				dictForeignKeys.Values.CopyTo(arrFK, 0)
 				Return arrFK
 			End If
 
@@ -208,23 +208,23 @@ Partial Public NotInheritable Class Connection
 				result = String.Empty
 
 				For k As Integer = 0 To i
-					Dim b As Boolean = True
-					Dim b2 As Boolean = True
+					Dim bPartReserved As Boolean = True
+					Dim bPartInvalidChars As Boolean = True
 
 					' In value mode the flags computed for the whole string are reused for every
 					' part. Expression mode checks each part on its own.
 					If bIsExpression = False Then
-						b = bReserved
-						b2 = bInvalidChars
+						bPartReserved = bReserved
+						bPartInvalidChars = bInvalidChars
 					Else
-						b = IsReservedWord(arr(k))
-						b2 = HasInvalidChars(arr(k))
+						bPartReserved = IsReservedWord(arr(k))
+						bPartInvalidChars = HasInvalidChars(arr(k))
 					End If
 
-					If _driver.NameCasing <> 0 Then
-						result = result & ToSqlValue(ApplyCase(arr(k)), b, b2)
+					If _driver.NameCasing <> ConvertCaseEnum.None Then
+						result = result & QuoteIdentifier(ApplyCase(arr(k)), bPartReserved, bPartInvalidChars)
 					Else
-						result = result & ToSqlValue(arr(k), b, b2)
+						result = result & QuoteIdentifier(arr(k), bPartReserved, bPartInvalidChars)
 					End If
 
 					If k <> i Then
@@ -238,17 +238,17 @@ Partial Public NotInheritable Class Connection
 					bInvalidChars = HasInvalidChars(result)
 				End If
 
-				If _driver.NameCasing <> 0 Then
-					result = ToSqlValue(ApplyCase(result), bReserved, bInvalidChars)
+				If _driver.NameCasing <> ConvertCaseEnum.None Then
+					result = QuoteIdentifier(ApplyCase(result), bReserved, bInvalidChars)
 				Else
-					result = ToSqlValue(result, bReserved, bInvalidChars)
+					result = QuoteIdentifier(result, bReserved, bInvalidChars)
 				End If
 			End If
 
 		Else
 			' Casing is applied to an unquoted value only in value mode. Expression text keeps its
 			' case.
-			If _driver.NameCasing <> 0 AndAlso bIsExpression = False Then
+			If _driver.NameCasing <> ConvertCaseEnum.None AndAlso bIsExpression = False Then
 				result = ApplyCase(result)
 			End If
 		End If
@@ -257,12 +257,12 @@ Partial Public NotInheritable Class Connection
 
 	End Function
 
-	Private Function ApplyParameters2(ByVal SQL As String, ByVal Params As ListDictionary) As String
+	Private Function ApplyFormattedParameters(ByVal SQL As String, ByVal Params As ListDictionary) As String
 
 		Dim result As String = SQL
 		Dim dict As DictionaryEntry
 
-		' An empty SQL string throws with the driver name. ApplyOptionalParameters2 returns the
+		' An empty SQL string throws with the driver name. ApplyOptionalFormattedParameters returns the
 		' empty text unchanged instead.
 		If result.Length = 0 Then
 			Throw New Exception(StringTable.ReadPackedString(88010) & DriverName & StringTable.ReadPackedString(1562))
@@ -279,7 +279,7 @@ Partial Public NotInheritable Class Connection
 
 	End Function
 
-	Private Function ApplyOptionalParameters2(ByVal SQL As String, ByVal Params As ListDictionary) As String
+	Private Function ApplyOptionalFormattedParameters(ByVal SQL As String, ByVal Params As ListDictionary) As String
 
 		Dim result As String = SQL
 		Dim dict As DictionaryEntry
@@ -343,7 +343,7 @@ Partial Public NotInheritable Class Connection
 		' Catalog filtering and prefixing apply only when the provider supports schemas.
 		Dim bUseCatalog As Boolean = Supports(SupportsEnum.Schemas)
 		Dim tableCatalogRow As String = String.Empty
-		Dim tableCatalog2 As String = _driver.DefaultSchemaName
+		Dim defaultCatalog As String = _driver.DefaultSchemaName
 
 		Dim bFind As Boolean = False
 		Dim bFind2 As Boolean
@@ -392,7 +392,7 @@ Partial Public NotInheritable Class Connection
 					If bUseCatalog Then
 						If TableCatalogColumn.Length > 0 Then
 							If tableCatalogRow.Length > 0 Then
-								If tableCatalog2.ToUpper <> tableCatalogRow.ToUpper Then
+								If defaultCatalog.ToUpper <> tableCatalogRow.ToUpper Then
 
 									If _userName.ToUpper <> tableCatalogRow.ToUpper Then
 										columns(index) = tableCatalogRow & StringTable.ReadPackedString(87845) & columns(index)
@@ -424,7 +424,7 @@ Partial Public NotInheritable Class Connection
 			' Access connections are ADODB, so the string comes from the COM object. Other
 			' providers use the ADO.NET connection.
 			If ProviderType = ProviderTypeEnum.Access Then
-				Return DirectCast(GetAdodbConnection(), _Connection).ConnectionString
+				Return GetAdodbConnection().ConnectionString
 			Else
 				Return GetNativeDbConnection().ConnectionString
 			End If
@@ -453,7 +453,7 @@ Partial Public NotInheritable Class Connection
 
 				' For Access, the first parameter is a schema name mapped to SchemaEnum, and the
 				' second is passed as the restriction values.
-				oledbrs = DirectCast(GetAdodbConnection(), _Connection).OpenSchema(CType(schema, SchemaEnum), Method_Params(1))
+				oledbrs = GetAdodbConnection().OpenSchema(CType(schema, SchemaEnum), Method_Params(1))
 
 				oleDBadapter = New OleDb.OleDbDataAdapter()
 				dtTable = New DataTable()

@@ -14,15 +14,15 @@ Namespace Brarevia.NetData
 
         Private _commandTimeoutSeconds As Short = 30
         Private _connectionTimeout As Short = 15
-        Private _dataSource As String = String.Empty
+        Private _databaseName As String = String.Empty
         Private _databasePassword As String
-        Private _dataSource2 As String
+        Private _dataSource As String
         Private _activeConnection As Object 'database object
         Private _driver As IConnectionSettings
         Private _currentOpenMode As OpenModeEnum
-        Private _userId As String
+        Private _systemDatabaseName As String
         Private _userName As String
-        Private _extraOptions As String
+        Private _userPassword As String
 
 #End Region
 
@@ -31,10 +31,10 @@ Namespace Brarevia.NetData
         ''' <summary>
         ''' Verifica se gli indici previsti sono attivi sulla tabella
         ''' </summary>
-        ''' <param name="commandText">Query da eseguire. (Una 'Select' che da luogo ad una dataset vuoto)</param>
-        ''' <param name="indexList">Indici da verificare (elenco di campi separati da ';')</param>
-        Private Function AreIndexFieldsUnique(ByVal commandText As String, _
-                                              ByVal indexList As String) As Boolean
+        ''' <param name="tableName">Query da eseguire. (Una 'Select' che da luogo ad una dataset vuoto)</param>
+        ''' <param name="indexName">Indici da verificare (elenco di campi separati da ';')</param>
+        Private Function AreIndexFieldsUnique(ByVal tableName As String, _
+                                              ByVal indexName As String) As Boolean
             Dim bSuccess As Boolean
             Dim oDb As Command = Nothing
             Dim rDb As DataReader = Nothing
@@ -48,12 +48,12 @@ Namespace Brarevia.NetData
             Try
                 bSuccess = False
 
-                Indexes = Me.IndexFieldsList(commandText, indexList)
+                Indexes = Me.IndexFieldsList(tableName, indexName)
                 ' An empty list gives an empty flag array, so the final loop never runs and the
                 ' method returns True.
                 ReDim IndexesOk(Indexes.Length - 1)
 
-                Dim sSQL As String = StringTable.ReadPackedString(83661) + Me.FormatSQL(commandText, False)
+                Dim sSQL As String = StringTable.ReadPackedString(83661) + Me.FormatSQL(tableName, False)
                 oDb = Me.CreateCommand(sSQL, True)
 
                 rDb = oDb.ExecuteReader(True)
@@ -197,7 +197,7 @@ Namespace Brarevia.NetData
         ''' Ottiene il Connection String del database attivo.
         ''' </summary>
         Public Function ConnectionString() As String
-            ' By default the string includes the user name and the _extraOptions value.
+            ' By default the string includes the user name and the _userPassword value.
             Return Me.ConnectionString(True)
         End Function
 
@@ -212,14 +212,14 @@ Namespace Brarevia.NetData
             cs += StringTable.ReadPackedString(56) + _driver.DriverName + StringTable.ReadPackedString(79)
             cs += StringTable.ReadPackedString(83739) + _driver.SupportsUnicode.ToString() + StringTable.ReadPackedString(79)
 
-            cs += StringTable.ReadPackedString(82) + Me._dataSource2 + StringTable.ReadPackedString(79)
+            cs += StringTable.ReadPackedString(82) + Me._dataSource + StringTable.ReadPackedString(79)
 
-            cs += StringTable.ReadPackedString(105) + Me._dataSource + StringTable.ReadPackedString(79)
+            cs += StringTable.ReadPackedString(105) + Me._databaseName + StringTable.ReadPackedString(79)
 
-            ' _userId must not be Nothing, because its Length is read. An empty value omits the
+            ' _systemDatabaseName must not be Nothing, because its Length is read. An empty value omits the
             ' pair.
-            If Me._userId.Length > 0 Then
-                cs += StringTable.ReadPackedString(132) + Me._userId + StringTable.ReadPackedString(79)
+            If Me._systemDatabaseName.Length > 0 Then
+                cs += StringTable.ReadPackedString(132) + Me._systemDatabaseName + StringTable.ReadPackedString(79)
             End If
 
             ' The pair is written only when OSAuthentication is True, so the value written is always
@@ -230,11 +230,11 @@ Namespace Brarevia.NetData
 
             'Userid e Password.
             If Me._driver.SupportsAuthentication Then
-                ' The user name and _extraOptions are written only when the driver has a password
+                ' The user name and _userPassword are written only when the driver has a password
                 ' and bPersistSecurityInfo is True.
                 If bPersistSecurityInfo Then
                     cs += StringTable.ReadPackedString(222) + Me._userName + StringTable.ReadPackedString(79)
-                    cs += StringTable.ReadPackedString(241) + Me._extraOptions + StringTable.ReadPackedString(79)
+                    cs += StringTable.ReadPackedString(241) + Me._userPassword + StringTable.ReadPackedString(79)
                 End If
             End If
 
@@ -244,7 +244,7 @@ Namespace Brarevia.NetData
             End If
 
             'Shared Mode.
-            If _driver.ProviderType = 0 Then
+            If _driver.ProviderType = ProviderTypeEnum.Access Then
                 Select Case Me._currentOpenMode
                     Case CType(5, OpenModeEnum)
                         Exit Select
@@ -285,9 +285,9 @@ Namespace Brarevia.NetData
         ''' Restituisce una Connection String adeguata per utilizzarla con il DriverManager.
         ''' </summary>
         Public Function ConnectionStringDriver() As String
-            ' _userId is passed as the sSysDatabase argument, and security information is
+            ' _systemDatabaseName is passed as the sSysDatabase argument, and security information is
             ' included.
-            Return Me.BuildDriverConnectionString(Me._dataSource, Me._userId, Me._databasePassword, True)
+            Return Me.BuildDriverConnectionString(Me._databaseName, Me._systemDatabaseName, Me._databasePassword, True)
         End Function
 
         ''' <summary>
@@ -295,7 +295,7 @@ Namespace Brarevia.NetData
         ''' </summary>
         ''' <param name="bPersistSecurityInfo">Indica se includere il timeout, password, userid e opensql</param>
         Public Function ConnectionStringDriver(ByVal bPersistSecurityInfo As Boolean) As String
-            Return Me.BuildDriverConnectionString(Me._dataSource, Me._userId, Me._databasePassword, bPersistSecurityInfo)
+            Return Me.BuildDriverConnectionString(Me._databaseName, Me._systemDatabaseName, Me._databasePassword, bPersistSecurityInfo)
         End Function
 
         Private Function BuildDriverConnectionString(ByVal sDatabase As String, _
@@ -306,11 +306,11 @@ Namespace Brarevia.NetData
             With cBuilder
                 .CommandTimeout = Me._commandTimeoutSeconds
                 .ConnectionTimeout = Me._connectionTimeout
-                .DataSource = Me._dataSource2
+                .DataSource = Me._dataSource
                 .DatabaseName = sDatabase
                 .SystemDatabaseName = sSysDatabase
                 .UserName = Me._userName
-                .Password = Me._extraOptions
+                .Password = Me._userPassword
                 .DatabasePassword = sDatabasePassword
                 ' OSAuthentication takes the driver's OSAuthentication flag.
                 .OSAuthentication = Me._driver.OSAuthentication
