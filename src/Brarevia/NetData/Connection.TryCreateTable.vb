@@ -18,10 +18,10 @@ Partial Public NotInheritable Class Connection
 
         Dim dicParams As New Specialized.ListDictionary
         Dim eProviderType As ProviderTypeEnum = Me.ProviderType
-        Dim sPrimaryKeys As String = String.Empty
+        Dim sCounterCommand As String = String.Empty
         Dim sIndexName As String = String.Empty
         Dim sIndexColumns As String = String.Empty
-        Dim sUniqueIndexColumns As String = String.Empty
+        Dim sPrimaryKeyColumns As String = String.Empty
         Dim bIsConstraint As Boolean = False
         Dim sFieldClause As String = String.Empty
         Dim sbFields As New StringBuilder
@@ -88,7 +88,7 @@ Partial Public NotInheritable Class Connection
                                 ' For the COUNTER form the marker token, minus its first
                                 ' character, becomes a separate command run before the table
                                 ' scripts.
-                                sPrimaryKeys = asColumn(1).Substring(1)
+                                sCounterCommand = asColumn(1).Substring(1)
                                 sbFields.Append(" " & asColumn(0) & ")")
                             Else
                                 sbFields.Append(" " & asColumn(0) & " " & asColumn(1))
@@ -132,7 +132,7 @@ Partial Public NotInheritable Class Connection
                             If asColumn(1).StartsWith("IDENTITY") Then
                                 sbFields.Append(" " & asColumn(1).Substring(1) & ")")
                             ElseIf asColumn(1).StartsWith("COUNTER") Then
-                                sPrimaryKeys = asColumn(1).Substring(1)
+                                sCounterCommand = asColumn(1).Substring(1)
                                 sbFields.Append(" " & asColumn(0) & ")")
                             Else
                                 sbFields.Append(" " & asColumn(0) & " " & asColumn(1))
@@ -182,7 +182,7 @@ Partial Public NotInheritable Class Connection
                                 If asColumn(1).StartsWith("IDENTITY") Then
                                     sbFields.Append(" " & asColumn(1).Substring(1) & ")")
                                 ElseIf asColumn(1).StartsWith("COUNTER") Then
-                                    sPrimaryKeys = asColumn(1).Substring(1)
+                                    sCounterCommand = asColumn(1).Substring(1)
                                     sbFields.Append(" " & asColumn(0) & ")")
                                 Else
                                     sbFields.Append(" " & asColumn(0) & " " & asColumn(1))
@@ -322,17 +322,17 @@ Partial Public NotInheritable Class Connection
             ' On SQLite, primary key columns without auto-numbering are collected for one
             ' table-level key, since the auto-numbered key was already declared inline.
             If Me.ProviderType = ProviderTypeEnum.SQLite AndAlso Not oColumn.AutoIncrement AndAlso oColumn.PrimaryKey Then
-                If sUniqueIndexColumns.Length > 0 Then
-                    sUniqueIndexColumns &= ", "
+                If sPrimaryKeyColumns.Length > 0 Then
+                    sPrimaryKeyColumns &= ", "
                 End If
-                sUniqueIndexColumns &= sColumn
+                sPrimaryKeyColumns &= sColumn
 
             End If
 
         Next
         ' Two collected columns A and B give ", PRIMARY KEY (A, B)" at the end of the column list.
-        If Me.ProviderType = ProviderTypeEnum.SQLite AndAlso sUniqueIndexColumns.Length > 0 Then
-            sbFields.Append(", PRIMARY KEY (" & sUniqueIndexColumns & ")")
+        If Me.ProviderType = ProviderTypeEnum.SQLite AndAlso sPrimaryKeyColumns.Length > 0 Then
+            sbFields.Append(", PRIMARY KEY (" & sPrimaryKeyColumns & ")")
         End If
         ' The index-name and COUNTER statements must run before the table scripts.
         If sIndexName.Length > 0 Then
@@ -340,8 +340,8 @@ Partial Public NotInheritable Class Connection
                 Return False
             End If
         End If
-        If sPrimaryKeys.Length > 0 Then
-            If Not Me.ExecuteSqlCommand(sPrimaryKeys, True) Then
+        If sCounterCommand.Length > 0 Then
+            If Not Me.ExecuteSqlCommand(sCounterCommand, True) Then
                 Return False
             End If
         End If
