@@ -12,7 +12,7 @@ Partial Public NotInheritable Class Connection
     ''' first statement that fails. Statements that already ran are not undone here. An unhandled
     ''' ColumnType throws instead of returning False.
     ''' </summary>
-    Private Function TableFieldAdd2(ByVal TableName As String, ByVal FieldName As String, ByVal ColumnType As NetData.DataTypeEnum, ByVal ColumnSize As Integer, ByVal Non_Nullable As Boolean, ByVal AutoNumerable As Boolean, ByVal DefaultValue As Object) As Boolean
+    Private Function TableFieldAdd2(ByVal TableName As String, ByVal FieldName As String, ByVal ColumnType As NetData.DataTypeEnum, ByVal ColumnSize As Integer, ByVal FieldAllowDBNull As Boolean, ByVal AutoNumerable As Boolean, ByVal DefaultValue As Object) As Boolean
         Dim bResult As Boolean
         Dim sDefaultConstrainName As String = String.Empty
         Dim sNonnullConstrainName As String = String.Empty
@@ -87,7 +87,7 @@ Partial Public NotInheritable Class Connection
                     sSQL.Append(StringTable.ReadPackedString(87661) & sShortParts(0))
                     ' The nullability and default clause is appended only on the non-auto-numbered
                     ' path. Auto-numbered columns never get DefaultValue.
-                    sSQL.Append(FormatSqlValue(ColumnType, Non_Nullable, DefaultValue))
+                    sSQL.Append(FormatSqlValue(ColumnType, FieldAllowDBNull, DefaultValue))
                 End If
             Case NetData.DataTypeEnum.dtInteger
                 sTemp = _driver.CurrentTimeFunction.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
@@ -128,7 +128,7 @@ Partial Public NotInheritable Class Connection
                     Dim sIntegerParts() As String
                     sIntegerParts = Split(sTemp, StringTable.ReadPackedString(79))
                     sSQL.Append(StringTable.ReadPackedString(87661) & sIntegerParts(0))
-                    sSQL.Append(FormatSqlValue(ColumnType, Non_Nullable, DefaultValue))
+                    sSQL.Append(FormatSqlValue(ColumnType, FieldAllowDBNull, DefaultValue))
                 End If
             Case NetData.DataTypeEnum.dtLong
                 sTemp = _driver.CurrentTimestampFunction.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
@@ -169,32 +169,32 @@ Partial Public NotInheritable Class Connection
                     Dim sLongParts() As String
                     sLongParts = Split(sTemp, StringTable.ReadPackedString(79))
                     sSQL.Append(StringTable.ReadPackedString(87661) & sLongParts(0))
-                    sSQL.Append(FormatSqlValue(ColumnType, Non_Nullable, DefaultValue))
+                    sSQL.Append(FormatSqlValue(ColumnType, FieldAllowDBNull, DefaultValue))
                 End If
             Case NetData.DataTypeEnum.dtSingle
                 sTemp = _driver.LengthFunction.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
                 sSQL.Append(StringTable.ReadPackedString(87661) & sTemp)
-                sSQL.Append(FormatSqlValue(ColumnType, Non_Nullable, DefaultValue))
+                sSQL.Append(FormatSqlValue(ColumnType, FieldAllowDBNull, DefaultValue))
             Case NetData.DataTypeEnum.dtDecimal
                 sTemp = _driver.SubstringFunction.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
                 sSQL.Append(StringTable.ReadPackedString(87661) & sTemp)
-                sSQL.Append(FormatSqlValue(ColumnType, Non_Nullable, DefaultValue))
+                sSQL.Append(FormatSqlValue(ColumnType, FieldAllowDBNull, DefaultValue))
             Case NetData.DataTypeEnum.dtDouble
                 sTemp = _driver.UpperFunction.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
                 sSQL.Append(StringTable.ReadPackedString(87661) & sTemp)
-                sSQL.Append(FormatSqlValue(ColumnType, Non_Nullable, DefaultValue))
+                sSQL.Append(FormatSqlValue(ColumnType, FieldAllowDBNull, DefaultValue))
             Case NetData.DataTypeEnum.dtDate
                 sTemp = _driver.LowerFunction.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
                 sSQL.Append(StringTable.ReadPackedString(87661) & sTemp)
-                sSQL.Append(FormatSqlValue(ColumnType, Non_Nullable, DefaultValue))
+                sSQL.Append(FormatSqlValue(ColumnType, FieldAllowDBNull, DefaultValue))
             Case NetData.DataTypeEnum.dtTime
                 sTemp = _driver.TrimFunction.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
                 sSQL.Append(StringTable.ReadPackedString(87661) & sTemp)
-                sSQL.Append(FormatSqlValue(ColumnType, Non_Nullable, DefaultValue))
+                sSQL.Append(FormatSqlValue(ColumnType, FieldAllowDBNull, DefaultValue))
             Case NetData.DataTypeEnum.dtBoolean
                 sTemp = _driver.NullLiteral.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
                 sSQL.Append(StringTable.ReadPackedString(87661) & sTemp)
-                sSQL.Append(FormatSqlValue(ColumnType, Non_Nullable, DefaultValue))
+                sSQL.Append(FormatSqlValue(ColumnType, FieldAllowDBNull, DefaultValue))
             Case NetData.DataTypeEnum.dtText
                 ' Sizes from 1 through 255 use one template. Zero, negative and larger sizes all
                 ' fall through to the other template, which is the same one dtMemo uses.
@@ -218,7 +218,7 @@ Partial Public NotInheritable Class Connection
                 Else 'sOutSQL.Length <> 2
                     sSQL.Append(StringTable.ReadPackedString(87661) & sOutSQL(0))
                 End If
-                sSQL.Append(FormatSqlValue(ColumnType, Non_Nullable, DefaultValue))
+                sSQL.Append(FormatSqlValue(ColumnType, FieldAllowDBNull, DefaultValue))
             Case NetData.DataTypeEnum.dtMemo
                 sTemp = _driver.AbsFunction.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
                 Dim sTempResult1 As String
@@ -234,16 +234,16 @@ Partial Public NotInheritable Class Connection
                 Else 'sOutSQL1.Length <> 2
                     sSQL.Append(StringTable.ReadPackedString(87661) & sOutSQL1(0))
                 End If
-                sSQL.Append(FormatSqlValue(ColumnType, Non_Nullable, DefaultValue))
+                sSQL.Append(FormatSqlValue(ColumnType, FieldAllowDBNull, DefaultValue))
             Case NetData.DataTypeEnum.dtGuid
                 ' This is the only type whose template does not receive ColumnSize.
                 sTemp = _driver.SumFunction
                 sSQL.Append(StringTable.ReadPackedString(87661) & sTemp)
-                sSQL.Append(FormatSqlValue(ColumnType, Non_Nullable, DefaultValue))
+                sSQL.Append(FormatSqlValue(ColumnType, FieldAllowDBNull, DefaultValue))
             Case NetData.DataTypeEnum.dtBinary
                 sTemp = _driver.CountFunction.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
                 sSQL.Append(StringTable.ReadPackedString(87661) & sTemp)
-                sSQL.Append(FormatSqlValue(ColumnType, Non_Nullable, DefaultValue))
+                sSQL.Append(FormatSqlValue(ColumnType, FieldAllowDBNull, DefaultValue))
             Case Else
                 Throw New Exception(StringTable.ReadPackedString(95451) & FieldName & StringTable.ReadPackedString(1562))
         End Select
