@@ -203,10 +203,8 @@ Partial Public NotInheritable Class Connection
                 Else
                     sTemp = _driver.AbsFunction.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
                 End If
-                Dim sTempResult As String
                 Dim sOutSQL() As String
-                sTempResult = sTemp
-                sOutSQL = Split(sTempResult, StringTable.ReadPackedString(79))
+                sOutSQL = Split(sTemp, StringTable.ReadPackedString(79))
                 ' When the template has two parts, the second one is used if the driver supports
                 ' Unicode and the first one otherwise.
                 If sOutSQL.Length = 2 Then
@@ -221,10 +219,8 @@ Partial Public NotInheritable Class Connection
                 sSQL.Append(FormatSqlValue(ColumnType, FieldAllowDBNull, DefaultValue))
             Case NetData.DataTypeEnum.dtMemo
                 sTemp = _driver.AbsFunction.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
-                Dim sTempResult1 As String
                 Dim sOutSQL1() As String
-                sTempResult1 = sTemp
-                sOutSQL1 = Split(sTempResult1, StringTable.ReadPackedString(79))
+                sOutSQL1 = Split(sTemp, StringTable.ReadPackedString(79))
                 If sOutSQL1.Length = 2 Then
                     If _driver.SupportsUnicode Then
                         sSQL.Append(StringTable.ReadPackedString(87661) & sOutSQL1(1))
