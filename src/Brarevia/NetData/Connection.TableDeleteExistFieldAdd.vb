@@ -20,14 +20,14 @@ Partial Public NotInheritable Class Connection
                 End If
             End If
         End If
-        Dim psh As New Specialized.ListDictionary
-        psh.Add("TABLE NAME", TableName)
-        psh.Add("SERVER NAME", _userName)
+        Dim lstParams As New Specialized.ListDictionary
+        lstParams.Add("TABLE NAME", TableName)
+        lstParams.Add("SERVER NAME", _userName)
 
-        Dim ssArr() As String = _driver.LogFilters
+        Dim asStatements() As String = _driver.LogFilters
         ' The first LogFilters entry is the drop statement, so LogFilters must hold at least one
         ' entry.
-        Dim sSqlString As String = ApplyParameterList(ssArr(0), psh)
+        Dim sSqlString As String = ApplyParameterList(asStatements(0), lstParams)
 
         If ExecuteSqlCommand(sSqlString, True) = False Then
             Return False
@@ -56,8 +56,8 @@ Partial Public NotInheritable Class Connection
 
         ' Entries after the first are follow-up statements run after the drop. The first one that
         ' comes out empty stops the loop, and the method still returns True.
-        For i As Integer = 1 To ssArr.Length - 1
-            sSqlString = ApplyParameterValues(ssArr(i), psh)
+        For i As Integer = 1 To asStatements.Length - 1
+            sSqlString = ApplyParameterValues(asStatements(i), lstParams)
             If sSqlString.Length <= 0 Then
                 Exit For
             End If
@@ -83,39 +83,39 @@ Partial Public NotInheritable Class Connection
         Dim _DataTable As DataTable = Nothing
         Dim _Keys() As String = New String() {}
 
-        Dim sTableName As String = String.Empty
+        Dim sDatabase As String = String.Empty
         Dim sOwnerLike As String = String.Empty
         Dim sNomeTabella As String = String.Empty
         Dim sCommand As String = String.Empty
-        Dim sDatabaseName As String = String.Empty
+        Dim sQuery As String = String.Empty
 
         ' There is no Catch, so query failures propagate as exceptions rather than returning
         ' False.
         TableExist = False
         Try
             'Suddivido il OWNER dal nome della Tabella
-            ParseTwoPartName(SchemaName, sTableName, sOwnerLike)
-            Dim psh As New Specialized.ListDictionary
-            psh.Add("OWNER NAME", sTableName)
-            psh.Add("ESCAPE OWNER NAME", sOwnerLike)
-            sNomeTabella = ApplyParameters(_driver.CommentText, psh)
-            sCommand = ApplyOptionalParameters(_driver.MultiLineCommentStart, psh)
+            ParseTwoPartName(SchemaName, sDatabase, sOwnerLike)
+            Dim lstParams As New Specialized.ListDictionary
+            lstParams.Add("OWNER NAME", sDatabase)
+            lstParams.Add("ESCAPE OWNER NAME", sOwnerLike)
+            sNomeTabella = ApplyParameters(_driver.CommentText, lstParams)
+            sCommand = ApplyOptionalParameters(_driver.MultiLineCommentStart, lstParams)
             'Prendo il nome della Tabella
-            sDatabaseName = _driver.FormattedName(TableName, sOwnerLike)
+            sQuery = _driver.FormattedName(TableName, sOwnerLike)
 
             ' A leading "%" selects a schema-rowset lookup. The rest must hold at least two
             ' ';'-separated parts: the schema to open, then its restrictions with placeholders
-            ' filled from psh.
-            If sDatabaseName.StartsWith("%") = True Then
-                Dim sTableCoupleArr() As String = Split(sDatabaseName.Substring(1), ";"c)
-                Dim pao() As Object = New Object() {}
-                Dim Datatemp As String = ReplaceNamedValues(sTableCoupleArr(1), psh)
-                Dim iRecordCount As Short = ParseRecord(Datatemp, pao)
-                _DataTable = OpenSchemaTable(sTableCoupleArr(0), pao)
+            ' filled from lstParams.
+            If sQuery.StartsWith("%") = True Then
+                Dim sTableCoupleArr() As String = Split(sQuery.Substring(1), ";"c)
+                Dim oValues() As Object = New Object() {}
+                Dim sRestrictions As String = ReplaceNamedValues(sTableCoupleArr(1), lstParams)
+                Dim iRecordCount As Short = ParseRecord(sRestrictions, oValues)
+                _DataTable = OpenSchemaTable(sTableCoupleArr(0), oValues)
                 _Keys = GetColumnValues(_DataTable, sOwnerLike, sNomeTabella, sCommand, Nothing)
             Else
-                sDatabaseName = ApplyParameterList(sDatabaseName, psh)
-                _Cmm = CreateCommand(sDatabaseName, True)
+                sQuery = ApplyParameterList(sQuery, lstParams)
+                _Cmm = CreateCommand(sQuery, True)
                 _DataTable = DataTable(_Cmm)
                 _Keys = GetColumnValues(_DataTable, sOwnerLike, sNomeTabella, sCommand, Nothing)
             End If
