@@ -304,7 +304,7 @@ Partial Public NotInheritable Class Connection
             ' COM objects are released child before parent, from column to catalog, so that none
             ' stay referenced until garbage collection.
             If _ADOXColumn IsNot Nothing Then
-                Dim i As Integer = System.Runtime.InteropServices.Marshal.FinalReleaseComObject(_ADOXColumn)
+                System.Runtime.InteropServices.Marshal.FinalReleaseComObject(_ADOXColumn)
                 _ADOXColumn = Nothing
             End If
             If _ADOXColumns IsNot Nothing Then
@@ -312,15 +312,15 @@ Partial Public NotInheritable Class Connection
                 _ADOXColumns = Nothing
             End If
             If _ADOXTable IsNot Nothing Then
-                Dim i As Integer = System.Runtime.InteropServices.Marshal.FinalReleaseComObject(_ADOXTable)
+                System.Runtime.InteropServices.Marshal.FinalReleaseComObject(_ADOXTable)
                 _ADOXTable = Nothing
             End If
             If _ADOXTables IsNot Nothing Then
-                Dim i As Integer = System.Runtime.InteropServices.Marshal.FinalReleaseComObject(_ADOXTables)
+                System.Runtime.InteropServices.Marshal.FinalReleaseComObject(_ADOXTables)
                 _ADOXTables = Nothing
             End If
             If _ADOXCatalog IsNot Nothing Then
-                Dim i As Integer = System.Runtime.InteropServices.Marshal.FinalReleaseComObject(_ADOXCatalog)
+                System.Runtime.InteropServices.Marshal.FinalReleaseComObject(_ADOXCatalog)
                 _ADOXCatalog = Nothing
             End If
 
