@@ -287,7 +287,7 @@ Partial Public NotInheritable Class Connection
         If (lUserPasword.Length = 0) Then
             lUserPasword = Me._driver.SequenceStart
         End If
-        Dim lPBinaryString As String = Me.BuildDriverConnectionString(Me._dataSource, Me._userId, Me._databasePassword, False)
+        Dim lConnectionString As String = Me.BuildDriverConnectionString(Me._dataSource, Me._userId, Me._databasePassword, False)
         Dim lDiccionario As ListDictionary = New ListDictionary
         If (sGroupName.Length > 0) Then
             lDiccionario.Add(StringTable.ReadPackedString(88864), sGroupName)
@@ -298,7 +298,7 @@ Partial Public NotInheritable Class Connection
         lDiccionario.Add(StringTable.ReadPackedString(84343), Me._extraOptions)
         lDiccionario.Add(StringTable.ReadPackedString(84301), Me._userId)
         lDiccionario.Add(StringTable.ReadPackedString(87093), Me._databasePassword)
-        lDiccionario.Add(StringTable.ReadPackedString(84235), lPBinaryString)
+        lDiccionario.Add(StringTable.ReadPackedString(84235), lConnectionString)
         Dim Result As String = String.Empty
         Dim sCodiSQL As String()
         If (sGroupName.Length > 0) Then
@@ -357,7 +357,7 @@ Partial Public NotInheritable Class Connection
 				Return True
 			End If
 		End If
-		Dim lPBinaryString As String = Me.BuildDriverConnectionString(Me._dataSource, Me._userId, Me._databasePassword, False)
+		Dim lConnectionString As String = Me.BuildDriverConnectionString(Me._dataSource, Me._userId, Me._databasePassword, False)
 		Dim lDiccionario As ListDictionary = New ListDictionary()
 		If (sGroupName.Length > 0) Then
 			lDiccionario.Add(StringTable.ReadPackedString(88864), sGroupName)
@@ -367,7 +367,7 @@ Partial Public NotInheritable Class Connection
 		lDiccionario.Add(StringTable.ReadPackedString(84343), Me._extraOptions)
 		lDiccionario.Add(StringTable.ReadPackedString(84301), Me._userId)
 		lDiccionario.Add(StringTable.ReadPackedString(87093), Me._databasePassword)
-		lDiccionario.Add(StringTable.ReadPackedString(84235), lPBinaryString)
+		lDiccionario.Add(StringTable.ReadPackedString(84235), lConnectionString)
 		Dim Result As String = String.Empty
 		Dim sCodiSQL As String()
 		If (sGroupName.Length > 0) Then
