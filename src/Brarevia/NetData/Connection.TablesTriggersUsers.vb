@@ -103,16 +103,16 @@ Partial Public NotInheritable Class Connection
 		Dim MyCommand As Command = Nothing
 		Dim MyTable As System.Data.DataTable = Nothing
         Dim MySchema As String = String.Empty
-        Dim MyTableName As String = String.Empty
+        Dim MyOwner As String = String.Empty
         Dim MySchemaCode As String = String.Empty
         Dim myFilter As String = String.Empty
         Dim lCodigoSentencaSQL As String = String.Empty
         Dim Excludes As String() = Nothing
         Try
-            Me.ParseTwoPartName(SchemaName, MySchema, MyTableName)
+            Me.ParseTwoPartName(SchemaName, MySchema, MyOwner)
             Dim lDicionario = New ListDictionary()
             lDicionario.Add(StringTable.ReadPackedString(84272), MySchema)
-            lDicionario.Add(StringTable.ReadPackedString(87820), MyTableName)
+            lDicionario.Add(StringTable.ReadPackedString(87820), MyOwner)
             MySchemaCode = Me.ApplyParameters(Me._driver.CommentText, lDicionario)
             myFilter = Me.ApplyOptionalParameters(Me._driver.MultiLineCommentStart, lDicionario)
             If Me.ProviderType = ProviderTypeEnum.SQLite Then
@@ -125,12 +125,12 @@ Partial Public NotInheritable Class Connection
                 Dim lCodigoSentencia As String = Me.ReplaceNamedValues(lCodigoTabla(1), lDicionario)
                 Dim lLibrery As Short = Me.ParseRecord(lCodigoSentencia, lParameters)
                 MyTable = Me.OpenSchemaTable(lCodigoTabla(0), lParameters)
-                lTablesList = Me.GetColumnValues(MyTable, MyTableName, MySchemaCode, myFilter, Excludes)
+                lTablesList = Me.GetColumnValues(MyTable, MyOwner, MySchemaCode, myFilter, Excludes)
             Else
                 lCodigoSentencaSQL = Me.ApplyParameterList(lCodigoSentencaSQL, lDicionario)
                 MyCommand = Me.CreateCommand(lCodigoSentencaSQL, True)
                 MyTable = Me.DataTable(MyCommand)
-                lTablesList = Me.GetColumnValues(MyTable, MyTableName, MySchemaCode, myFilter, Excludes)
+                lTablesList = Me.GetColumnValues(MyTable, MyOwner, MySchemaCode, myFilter, Excludes)
             End If
             Return lTablesList
         Finally
