@@ -123,7 +123,7 @@ Partial Public NotInheritable Class Connection
                 Dim lCodigoTabla As String() = Split(lCodigoSentencaSQL.Substring(1), StringTable.ReadPackedString(86124))
                 Dim lParameters As Object() = New Object(-1) {}
                 Dim lCodigoSentencia As String = Me.ReplaceNamedValues(lCodigoTabla(1), lDicionario)
-                Dim lLibrery As Short = Me.ParseRecord(lCodigoSentencia, lParameters)
+                Me.ParseRecord(lCodigoSentencia, lParameters)
                 MyTable = Me.OpenSchemaTable(lCodigoTabla(0), lParameters)
                 lTablesList = Me.GetColumnValues(MyTable, MyOwner, MySchemaCode, myFilter, Excludes)
             Else
@@ -240,7 +240,7 @@ Partial Public NotInheritable Class Connection
                     Dim lCodigoTabla As String() = Split(lSentencia.Substring(1), StringTable.ReadPackedString(86124))
                     Dim lParameters As Object() = New Object(-1) {}
                     Dim lCodigoSentencia As String = Me.ReplaceNamedValues(lCodigoTabla(1), lDiccionario)
-                    Dim lLibrery As Short = Me.ParseRecord(lCodigoSentencia, lParameters)
+                    Me.ParseRecord(lCodigoSentencia, lParameters)
                     MyTable = Me.OpenSchemaTable(lCodigoTabla(0), lParameters)
                     MyRows = MyTable.Select(MyTable_Trigger & StringTable.ReadPackedString(96673) & lTableName & StringTable.ReadPackedString(78539))
                     lTriggersList = Me.GetColumnValues(MyRows, MyCatalog, MyTable_Catalog, MyTable_Column, Nothing)
