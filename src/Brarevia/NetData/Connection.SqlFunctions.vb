@@ -104,7 +104,7 @@ Namespace Brarevia.NetData
                                 apice = Not apice
                             Else
                                 If apice Then
-                                    Dim flag As Boolean = True
+                                    Dim bConvertCase As Boolean = True
                                     ' This guard keeps the look-ahead Substring(i + 1, 1) inside
                                     ' the string on the last character.
                                     If i < iEnd Then
@@ -118,11 +118,11 @@ Namespace Brarevia.NetData
                                                 ' A prefix character directly before an opening APEX
                                                 ' keeps its case, so it reaches the engine as
                                                 ' written.
-                                                If SQL.Substring(i + 1, 1) = APEX Then flag = False
+                                                If SQL.Substring(i + 1, 1) = APEX Then bConvertCase = False
                                             End If
                                         End If
                                     End If
-                                    If flag Then If _driver.NameCasing = ConvertCaseEnum.Upper Then sChar = sChar.ToUpper Else sChar = sChar.ToLower
+                                    If bConvertCase Then If _driver.NameCasing = ConvertCaseEnum.Upper Then sChar = sChar.ToUpper Else sChar = sChar.ToLower
                                 End If
                             End If
                             sResult = sResult & sChar
@@ -241,17 +241,17 @@ Namespace Brarevia.NetData
                     ' Only a NULL text is cleared, so both NULL and empty produce an empty quoted
                     ' literal, never SQL NULL.
                     If sret.ToUpper = NULLS Then sret = String.Empty
-                    Dim flag As Boolean = False
+                    Dim bDoubled As Boolean = False
                     ' Line breaks are dropped, not replaced by spaces: "a" & vbCrLf & "b" becomes
                     ' "ab". Each APEX becomes two apostrophes.
                     sret = sret.Replace(vbCrLf, String.Empty).Replace(APEX, New String(Chr(39), 2))
                     If _driver.GroupExpression.Length > 0 Then
                         ' Every character listed in GroupExpression that occurs in the value is
-                        ' doubled, and flag records that at least one was.
+                        ' doubled, and bDoubled records that at least one was.
                         For i As Integer = 0 To _driver.GroupExpression.Length - 1
                             Dim value As String = _driver.GroupExpression.Substring(i, 1)
                             If sret.Contains(value) Then
-                                flag = True
+                                bDoubled = True
                                 sret = sret.Replace(value, New String(CChar(value), 2))
                             End If
                         Next
@@ -266,7 +266,7 @@ Namespace Brarevia.NetData
                     End If
                     ' AggregateName is prefixed only when a GroupExpression character was actually
                     ' doubled.
-                    If flag Then
+                    If bDoubled Then
                         If _driver.AggregateName.Length > 0 Then
                             sret = _driver.AggregateName & APEX & sret & APEX
                             Exit Select
