@@ -125,8 +125,8 @@ Namespace Brarevia.NetData
       Dim cOwner As String = String.Empty
       Dim aReturn As String() = {}
 
-      Dim cCatalogName As String = String.Empty
-      Dim cSOwner As String = String.Empty
+      Dim cNameColumn As String = String.Empty
+      Dim cOwnerColumn As String = String.Empty
       Dim cSQL As String = String.Empty
 
       Try
@@ -148,8 +148,8 @@ Namespace Brarevia.NetData
 
           ' TraceFooter and LogPrefix are read only after the template check. They go with cOwner
           ' to GetColumnValues on both paths.
-          cCatalogName = _driver.TraceFooter
-          cSOwner = _driver.LogPrefix
+          cNameColumn = _driver.TraceFooter
+          cOwnerColumn = _driver.LogPrefix
 
           ' A template starting with "#" is not run as a SQL command. It is read through
           ' OpenSchemaTable with parsed values instead. Both paths pass the resulting table to
@@ -175,7 +175,7 @@ Namespace Brarevia.NetData
 
             dbProcedures = OpenSchemaTable(arSplitSQL(0), oValues)
 
-            aReturn = GetColumnValues(dbProcedures, cOwner, cCatalogName, cSOwner, Nothing)
+            aReturn = GetColumnValues(dbProcedures, cOwner, cNameColumn, cOwnerColumn, Nothing)
           Else
             'build statement
             cSQL = ApplyParameterList(cSQL, lstFields)
@@ -187,7 +187,7 @@ Namespace Brarevia.NetData
             'fill table
             dbProcedures = Me.DataTable(cmdProcedures)
 
-            aReturn = GetColumnValues(dbProcedures, cOwner, cCatalogName, cSOwner, Nothing)
+            aReturn = GetColumnValues(dbProcedures, cOwner, cNameColumn, cOwnerColumn, Nothing)
           End If
 
           'return values
