@@ -86,7 +86,7 @@ Partial Public NotInheritable Class Connection
         Dim sDatabase As String = String.Empty
         Dim sOwnerLike As String = String.Empty
         Dim sNomeTabella As String = String.Empty
-        Dim sCommand As String = String.Empty
+        Dim sOwnerColumn As String = String.Empty
         Dim sQuery As String = String.Empty
 
         ' There is no Catch, so query failures propagate as exceptions rather than returning
@@ -99,7 +99,7 @@ Partial Public NotInheritable Class Connection
             lstParams.Add("OWNER NAME", sDatabase)
             lstParams.Add("ESCAPE OWNER NAME", sOwnerLike)
             sNomeTabella = ApplyParameters(_driver.CommentText, lstParams)
-            sCommand = ApplyOptionalParameters(_driver.MultiLineCommentStart, lstParams)
+            sOwnerColumn = ApplyOptionalParameters(_driver.MultiLineCommentStart, lstParams)
             'Prendo il nome della Tabella
             sQuery = _driver.FormattedName(TableName, sOwnerLike)
 
@@ -112,12 +112,12 @@ Partial Public NotInheritable Class Connection
                 Dim sRestrictions As String = ReplaceNamedValues(sTableCoupleArr(1), lstParams)
                 Dim iRecordCount As Short = ParseRecord(sRestrictions, oValues)
                 _DataTable = OpenSchemaTable(sTableCoupleArr(0), oValues)
-                _Keys = GetColumnValues(_DataTable, sOwnerLike, sNomeTabella, sCommand, Nothing)
+                _Keys = GetColumnValues(_DataTable, sOwnerLike, sNomeTabella, sOwnerColumn, Nothing)
             Else
                 sQuery = ApplyParameterList(sQuery, lstParams)
                 _Cmm = CreateCommand(sQuery, True)
                 _DataTable = DataTable(_Cmm)
-                _Keys = GetColumnValues(_DataTable, sOwnerLike, sNomeTabella, sCommand, Nothing)
+                _Keys = GetColumnValues(_DataTable, sOwnerLike, sNomeTabella, sOwnerColumn, Nothing)
             End If
 
             ' Matching ignores case and uses TableName as passed, unsplit.
