@@ -4,11 +4,6 @@ Namespace Brarevia.NetData
     Partial Public NotInheritable Class Connection
         Implements IDisposable
 
-#Region "i.Class level declarations"
-#End Region 'i.End class level declarations
-
-#Region "PARTIAL - options"
-
         Public Function SqlIif(ByVal sExpression As String, ByVal sExpressionTrue As String, ByVal sExpressionFalse As String) As String
             ' Placeholders are replaced in order $exp0, $exp1, $exp2, so any "$exp1" or "$exp2"
             ' text inside an earlier inserted argument would be replaced as well.
@@ -295,8 +290,6 @@ Namespace Brarevia.NetData
             'prepara la condizione where di una query
             Return SqlWhere(sExpression, FieldType, FieldValue, OperatorType, CheckNull, False)
         End Function
-
-#End Region 'END PARTIAL OPTIONS
 
     End Class
 End Namespace
