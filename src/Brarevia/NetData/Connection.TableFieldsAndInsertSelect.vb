@@ -901,11 +901,11 @@ Partial Public NotInheritable Class Connection
                 sSQL = sSQL & StringTable.ReadPackedString(83577) & sWHERE
             End If
 
-            Dim bCreate As Boolean
-            bCreate = ExecuteSqlCommand(sSQL, True)
+            Dim bCopied As Boolean
+            bCopied = ExecuteSqlCommand(sSQL, True)
 
             ' A failed copy returns False, and Finally still issues the closing statement.
-            If Not (bCreate) Then
+            If Not (bCopied) Then
                 Exit Try
             End If
 
