@@ -218,7 +218,7 @@ Partial Public NotInheritable Class Connection
         Dim MyTable As System.Data.DataTable = Nothing
         Dim MyRows As DataRow() = New DataRow(-1) {}
         Dim MySchema As String = String.Empty
-        Dim MyCatalog As String = String.Empty
+        Dim MyOwner As String = String.Empty
         Dim lTableName As String = String.Empty
         Dim lTriggersList As String() = New String(-1) {}
         Dim MyTable_Catalog As String = String.Empty
@@ -228,11 +228,11 @@ Partial Public NotInheritable Class Connection
         Try
             lSentencia = Me._driver.StarText
             If (lSentencia.Length > 0) Then
-                Me.ParseThreePartName(TableName, MySchema, MyCatalog, lTableName)
+                Me.ParseThreePartName(TableName, MySchema, MyOwner, lTableName)
                 Dim lDiccionario = New ListDictionary()
                 lDiccionario.Add(StringTable.ReadPackedString(84272), MySchema)
                 lDiccionario.Add(StringTable.ReadPackedString(84212), lTableName)
-                lDiccionario.Add(StringTable.ReadPackedString(87820), MyCatalog)
+                lDiccionario.Add(StringTable.ReadPackedString(87820), MyOwner)
                 MyTable_Catalog = Me._driver.PlusText
                 MyTable_Trigger = Me._driver.EqualsText
                 MyTable_Column = Me._driver.MinusText
@@ -243,13 +243,13 @@ Partial Public NotInheritable Class Connection
                     Me.ParseRecord(lCodigoSentencia, lParameters)
                     MyTable = Me.OpenSchemaTable(lCodigoTabla(0), lParameters)
                     MyRows = MyTable.Select(MyTable_Trigger & StringTable.ReadPackedString(96673) & lTableName & StringTable.ReadPackedString(78539))
-                    lTriggersList = Me.GetColumnValues(MyRows, MyCatalog, MyTable_Catalog, MyTable_Column, Nothing)
+                    lTriggersList = Me.GetColumnValues(MyRows, MyOwner, MyTable_Catalog, MyTable_Column, Nothing)
                 Else
                     lSentencia = Me.ApplyParameterList(lSentencia, lDiccionario)
                     MyCommand = Me.CreateCommand(lSentencia, True)
                     MyTable = Me.DataTable(MyCommand)
                     MyRows = MyTable.Select(MyTable_Trigger & StringTable.ReadPackedString(96673) & lTableName & StringTable.ReadPackedString(78539))
-                    lTriggersList = Me.GetColumnValues(MyRows, MyCatalog, MyTable_Catalog, MyTable_Column, Nothing)
+                    lTriggersList = Me.GetColumnValues(MyRows, MyOwner, MyTable_Catalog, MyTable_Column, Nothing)
                 End If
                 Return lTriggersList
             End If
