@@ -221,9 +221,9 @@ Partial Public NotInheritable Class Connection
         Dim MyOwner As String = String.Empty
         Dim lTableName As String = String.Empty
         Dim lTriggersList As String() = New String(-1) {}
-        Dim MyTable_Catalog As String = String.Empty
-        Dim MyTable_Trigger As String = String.Empty
-        Dim MyTable_Column As String = String.Empty
+        Dim MyNameColumn As String = String.Empty
+        Dim MyTableColumn As String = String.Empty
+        Dim MyOwnerColumn As String = String.Empty
         Dim lSentencia As String = String.Empty
         Try
             lSentencia = Me._driver.StarText
@@ -233,23 +233,23 @@ Partial Public NotInheritable Class Connection
                 lDiccionario.Add(StringTable.ReadPackedString(84272), MySchema)
                 lDiccionario.Add(StringTable.ReadPackedString(84212), lTableName)
                 lDiccionario.Add(StringTable.ReadPackedString(87820), MyOwner)
-                MyTable_Catalog = Me._driver.PlusText
-                MyTable_Trigger = Me._driver.EqualsText
-                MyTable_Column = Me._driver.MinusText
+                MyNameColumn = Me._driver.PlusText
+                MyTableColumn = Me._driver.EqualsText
+                MyOwnerColumn = Me._driver.MinusText
                 If (lSentencia.StartsWith(StringTable.ReadPackedString(83876))) Then
                     Dim lCodigoTabla As String() = Split(lSentencia.Substring(1), StringTable.ReadPackedString(86124))
                     Dim lParameters As Object() = New Object(-1) {}
                     Dim lCodigoSentencia As String = Me.ReplaceNamedValues(lCodigoTabla(1), lDiccionario)
                     Me.ParseRecord(lCodigoSentencia, lParameters)
                     MyTable = Me.OpenSchemaTable(lCodigoTabla(0), lParameters)
-                    MyRows = MyTable.Select(MyTable_Trigger & StringTable.ReadPackedString(96673) & lTableName & StringTable.ReadPackedString(78539))
-                    lTriggersList = Me.GetColumnValues(MyRows, MyOwner, MyTable_Catalog, MyTable_Column, Nothing)
+                    MyRows = MyTable.Select(MyTableColumn & StringTable.ReadPackedString(96673) & lTableName & StringTable.ReadPackedString(78539))
+                    lTriggersList = Me.GetColumnValues(MyRows, MyOwner, MyNameColumn, MyOwnerColumn, Nothing)
                 Else
                     lSentencia = Me.ApplyParameterList(lSentencia, lDiccionario)
                     MyCommand = Me.CreateCommand(lSentencia, True)
                     MyTable = Me.DataTable(MyCommand)
-                    MyRows = MyTable.Select(MyTable_Trigger & StringTable.ReadPackedString(96673) & lTableName & StringTable.ReadPackedString(78539))
-                    lTriggersList = Me.GetColumnValues(MyRows, MyOwner, MyTable_Catalog, MyTable_Column, Nothing)
+                    MyRows = MyTable.Select(MyTableColumn & StringTable.ReadPackedString(96673) & lTableName & StringTable.ReadPackedString(78539))
+                    lTriggersList = Me.GetColumnValues(MyRows, MyOwner, MyNameColumn, MyOwnerColumn, Nothing)
                 End If
                 Return lTriggersList
             End If
