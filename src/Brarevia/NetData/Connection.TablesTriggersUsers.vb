@@ -104,8 +104,8 @@ Partial Public NotInheritable Class Connection
 		Dim MyTable As System.Data.DataTable = Nothing
         Dim MySchema As String = String.Empty
         Dim MyOwner As String = String.Empty
-        Dim MySchemaCode As String = String.Empty
-        Dim myFilter As String = String.Empty
+        Dim MyNameColumn As String = String.Empty
+        Dim MyOwnerColumn As String = String.Empty
         Dim lCodigoSentencaSQL As String = String.Empty
         Dim Excludes As String() = Nothing
         Try
@@ -113,8 +113,8 @@ Partial Public NotInheritable Class Connection
             Dim lDicionario = New ListDictionary()
             lDicionario.Add(StringTable.ReadPackedString(84272), MySchema)
             lDicionario.Add(StringTable.ReadPackedString(87820), MyOwner)
-            MySchemaCode = Me.ApplyParameters(Me._driver.CommentText, lDicionario)
-            myFilter = Me.ApplyOptionalParameters(Me._driver.MultiLineCommentStart, lDicionario)
+            MyNameColumn = Me.ApplyParameters(Me._driver.CommentText, lDicionario)
+            MyOwnerColumn = Me.ApplyOptionalParameters(Me._driver.MultiLineCommentStart, lDicionario)
             If Me.ProviderType = ProviderTypeEnum.SQLite Then
                 Excludes = New String() {StringTable.ReadPackedString(96322)}
             End If
@@ -125,12 +125,12 @@ Partial Public NotInheritable Class Connection
                 Dim lCodigoSentencia As String = Me.ReplaceNamedValues(lCodigoTabla(1), lDicionario)
                 Me.ParseRecord(lCodigoSentencia, lParameters)
                 MyTable = Me.OpenSchemaTable(lCodigoTabla(0), lParameters)
-                lTablesList = Me.GetColumnValues(MyTable, MyOwner, MySchemaCode, myFilter, Excludes)
+                lTablesList = Me.GetColumnValues(MyTable, MyOwner, MyNameColumn, MyOwnerColumn, Excludes)
             Else
                 lCodigoSentencaSQL = Me.ApplyParameterList(lCodigoSentencaSQL, lDicionario)
                 MyCommand = Me.CreateCommand(lCodigoSentencaSQL, True)
                 MyTable = Me.DataTable(MyCommand)
-                lTablesList = Me.GetColumnValues(MyTable, MyOwner, MySchemaCode, myFilter, Excludes)
+                lTablesList = Me.GetColumnValues(MyTable, MyOwner, MyNameColumn, MyOwnerColumn, Excludes)
             End If
             Return lTablesList
         Finally
