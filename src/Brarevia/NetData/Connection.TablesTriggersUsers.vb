@@ -315,8 +315,7 @@ Partial Public NotInheritable Class Connection
                 If (Result.EndsWith(StringTable.ReadPackedString(32725)) = True) Then
                     Dim lReturn = Me.CompileAndRun(Result, lDiccionario)
                     If (Not (lReturn) Is Nothing) Then
-                        Dim lDone As Boolean = lReturn
-                        Return lDone
+                        Return lReturn
                     End If
                     Return False
                 End If
@@ -384,8 +383,7 @@ Partial Public NotInheritable Class Connection
 				If (Result.EndsWith(StringTable.ReadPackedString(32725)) = True) Then
 					Dim lReturn = Me.CompileAndRun(Result, lDiccionario)
 					If (Not (lReturn) Is Nothing) Then
-						Dim lDone As Boolean = lReturn
-						Return lDone
+						Return lReturn
 					End If
 					Return False
 				End If
