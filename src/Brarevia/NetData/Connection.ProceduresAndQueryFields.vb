@@ -170,7 +170,7 @@ Namespace Brarevia.NetData
             ' ParseRecord sees it. The values reaching OpenSchemaTable therefore already hold the
             ' database and owner split from SchemaName.
             Dim cSQLParams As String = ReplaceNamedValues(arSplitSQL(1), lstFields)
-            Dim nParams As Short = ParseRecord(cSQLParams, oValues)
+            ParseRecord(cSQLParams, oValues)
 
 
             dbProcedures = OpenSchemaTable(arSplitSQL(0), oValues)

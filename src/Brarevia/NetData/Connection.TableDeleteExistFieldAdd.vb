@@ -110,7 +110,7 @@ Partial Public NotInheritable Class Connection
                 Dim sTableCoupleArr() As String = Split(sQuery.Substring(1), ";"c)
                 Dim oValues() As Object = New Object() {}
                 Dim sRestrictions As String = ReplaceNamedValues(sTableCoupleArr(1), lstParams)
-                Dim iRecordCount As Short = ParseRecord(sRestrictions, oValues)
+                ParseRecord(sRestrictions, oValues)
                 _DataTable = OpenSchemaTable(sTableCoupleArr(0), oValues)
                 _Keys = GetColumnValues(_DataTable, sOwnerLike, sNomeTabella, sOwnerColumn, Nothing)
             Else
