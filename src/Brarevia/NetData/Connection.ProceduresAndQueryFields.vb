@@ -125,8 +125,8 @@ Namespace Brarevia.NetData
       Dim cOwner As String = String.Empty
       Dim aReturn As String() = {}
 
-      Dim cCatalogName As String = String.Empty
-      Dim cSOwner As String = String.Empty
+      Dim cNameColumn As String = String.Empty
+      Dim cCatalogColumn As String = String.Empty
       Dim cSQL As String = String.Empty
 
       Try
@@ -148,8 +148,8 @@ Namespace Brarevia.NetData
 
           ' TraceFooter and LogPrefix are read only after the template check. They go with cOwner
           ' to GetColumnValues on both paths.
-          cCatalogName = _driver.TraceFooter
-          cSOwner = _driver.LogPrefix
+          cNameColumn = _driver.TraceFooter
+          cCatalogColumn = _driver.LogPrefix
 
           ' A template starting with "#" is not run as a SQL command. It is read through
           ' OpenSchemaTable with parsed values instead. Both paths pass the resulting table to
@@ -170,12 +170,12 @@ Namespace Brarevia.NetData
             ' ParseRecord sees it. The values reaching OpenSchemaTable therefore already hold the
             ' database and owner split from SchemaName.
             Dim cSQLParams As String = ReplaceNamedValues(arSplitSQL(1), lstFields)
-            Dim nParams As Short = ParseRecord(cSQLParams, oValues)
+            ParseRecord(cSQLParams, oValues)
 
 
             dbProcedures = OpenSchemaTable(arSplitSQL(0), oValues)
 
-            aReturn = GetColumnValues(dbProcedures, cOwner, cCatalogName, cSOwner, Nothing)
+            aReturn = GetColumnValues(dbProcedures, cOwner, cNameColumn, cCatalogColumn, Nothing)
           Else
             'build statement
             cSQL = ApplyParameterList(cSQL, lstFields)
@@ -187,7 +187,7 @@ Namespace Brarevia.NetData
             'fill table
             dbProcedures = Me.DataTable(cmdProcedures)
 
-            aReturn = GetColumnValues(dbProcedures, cOwner, cCatalogName, cSOwner, Nothing)
+            aReturn = GetColumnValues(dbProcedures, cOwner, cNameColumn, cCatalogColumn, Nothing)
           End If
 
           'return values

@@ -103,18 +103,18 @@ Partial Public NotInheritable Class Connection
 		Dim MyCommand As Command = Nothing
 		Dim MyTable As System.Data.DataTable = Nothing
         Dim MySchema As String = String.Empty
-        Dim MyTableName As String = String.Empty
-        Dim MySchemaCode As String = String.Empty
-        Dim myFilter As String = String.Empty
+        Dim MyOwner As String = String.Empty
+        Dim MyNameColumn As String = String.Empty
+        Dim MyCatalogColumn As String = String.Empty
         Dim lCodigoSentencaSQL As String = String.Empty
         Dim Excludes As String() = Nothing
         Try
-            Me.ParseTwoPartName(SchemaName, MySchema, MyTableName)
+            Me.ParseTwoPartName(SchemaName, MySchema, MyOwner)
             Dim lDicionario = New ListDictionary()
             lDicionario.Add(StringTable.ReadPackedString(84272), MySchema)
-            lDicionario.Add(StringTable.ReadPackedString(87820), MyTableName)
-            MySchemaCode = Me.ApplyParameters(Me._driver.TablesNameColumn, lDicionario)
-            myFilter = Me.ApplyOptionalParameters(Me._driver.TablesCatalogColumn, lDicionario)
+            lDicionario.Add(StringTable.ReadPackedString(87820), MyOwner)
+            MyNameColumn = Me.ApplyParameters(Me._driver.TablesNameColumn, lDicionario)
+            MyCatalogColumn = Me.ApplyOptionalParameters(Me._driver.TablesCatalogColumn, lDicionario)
             If Me.ProviderType = ProviderTypeEnum.SQLite Then
                 Excludes = New String() {StringTable.ReadPackedString(96322)}
             End If
@@ -123,14 +123,14 @@ Partial Public NotInheritable Class Connection
                 Dim lCodigoTabla As String() = Split(lCodigoSentencaSQL.Substring(1), StringTable.ReadPackedString(86124))
                 Dim lParameters As Object() = New Object(-1) {}
                 Dim lCodigoSentencia As String = Me.ReplaceNamedValues(lCodigoTabla(1), lDicionario)
-                Dim lLibrery As Short = Me.ParseRecord(lCodigoSentencia, lParameters)
+                Me.ParseRecord(lCodigoSentencia, lParameters)
                 MyTable = Me.OpenSchemaTable(lCodigoTabla(0), lParameters)
-                lTablesList = Me.GetColumnValues(MyTable, MyTableName, MySchemaCode, myFilter, Excludes)
+                lTablesList = Me.GetColumnValues(MyTable, MyOwner, MyNameColumn, MyCatalogColumn, Excludes)
             Else
                 lCodigoSentencaSQL = Me.ApplyParameterList(lCodigoSentencaSQL, lDicionario)
                 MyCommand = Me.CreateCommand(lCodigoSentencaSQL, True)
                 MyTable = Me.DataTable(MyCommand)
-                lTablesList = Me.GetColumnValues(MyTable, MyTableName, MySchemaCode, myFilter, Excludes)
+                lTablesList = Me.GetColumnValues(MyTable, MyOwner, MyNameColumn, MyCatalogColumn, Excludes)
             End If
             Return lTablesList
         Finally
@@ -218,38 +218,38 @@ Partial Public NotInheritable Class Connection
         Dim MyTable As System.Data.DataTable = Nothing
         Dim MyRows As DataRow() = New DataRow(-1) {}
         Dim MySchema As String = String.Empty
-        Dim MyCatalog As String = String.Empty
+        Dim MyOwner As String = String.Empty
         Dim lTableName As String = String.Empty
         Dim lTriggersList As String() = New String(-1) {}
-        Dim MyTable_Catalog As String = String.Empty
-        Dim MyTable_Trigger As String = String.Empty
-        Dim MyTable_Column As String = String.Empty
+        Dim MyNameColumn As String = String.Empty
+        Dim MyTableColumn As String = String.Empty
+        Dim MyCatalogColumn As String = String.Empty
         Dim lSentencia As String = String.Empty
         Try
             lSentencia = Me._driver.TriggersListQuery
             If (lSentencia.Length > 0) Then
-                Me.ParseThreePartName(TableName, MySchema, MyCatalog, lTableName)
+                Me.ParseThreePartName(TableName, MySchema, MyOwner, lTableName)
                 Dim lDiccionario = New ListDictionary()
                 lDiccionario.Add(StringTable.ReadPackedString(84272), MySchema)
                 lDiccionario.Add(StringTable.ReadPackedString(84212), lTableName)
-                lDiccionario.Add(StringTable.ReadPackedString(87820), MyCatalog)
-                MyTable_Catalog = Me._driver.TriggersNameColumn
-                MyTable_Trigger = Me._driver.TriggersTableColumn
-                MyTable_Column = Me._driver.TriggersCatalogColumn
+                lDiccionario.Add(StringTable.ReadPackedString(87820), MyOwner)
+                MyNameColumn = Me._driver.TriggersNameColumn
+                MyTableColumn = Me._driver.TriggersTableColumn
+                MyCatalogColumn = Me._driver.TriggersCatalogColumn
                 If (lSentencia.StartsWith(StringTable.ReadPackedString(83876))) Then
                     Dim lCodigoTabla As String() = Split(lSentencia.Substring(1), StringTable.ReadPackedString(86124))
                     Dim lParameters As Object() = New Object(-1) {}
                     Dim lCodigoSentencia As String = Me.ReplaceNamedValues(lCodigoTabla(1), lDiccionario)
-                    Dim lLibrery As Short = Me.ParseRecord(lCodigoSentencia, lParameters)
+                    Me.ParseRecord(lCodigoSentencia, lParameters)
                     MyTable = Me.OpenSchemaTable(lCodigoTabla(0), lParameters)
-                    MyRows = MyTable.Select(MyTable_Trigger & StringTable.ReadPackedString(96673) & lTableName & StringTable.ReadPackedString(78539))
-                    lTriggersList = Me.GetColumnValues(MyRows, MyCatalog, MyTable_Catalog, MyTable_Column, Nothing)
+                    MyRows = MyTable.Select(MyTableColumn & StringTable.ReadPackedString(96673) & lTableName & StringTable.ReadPackedString(78539))
+                    lTriggersList = Me.GetColumnValues(MyRows, MyOwner, MyNameColumn, MyCatalogColumn, Nothing)
                 Else
                     lSentencia = Me.ApplyParameterList(lSentencia, lDiccionario)
                     MyCommand = Me.CreateCommand(lSentencia, True)
                     MyTable = Me.DataTable(MyCommand)
-                    MyRows = MyTable.Select(MyTable_Trigger & StringTable.ReadPackedString(96673) & lTableName & StringTable.ReadPackedString(78539))
-                    lTriggersList = Me.GetColumnValues(MyRows, MyCatalog, MyTable_Catalog, MyTable_Column, Nothing)
+                    MyRows = MyTable.Select(MyTableColumn & StringTable.ReadPackedString(96673) & lTableName & StringTable.ReadPackedString(78539))
+                    lTriggersList = Me.GetColumnValues(MyRows, MyOwner, MyNameColumn, MyCatalogColumn, Nothing)
                 End If
                 Return lTriggersList
             End If
@@ -287,7 +287,7 @@ Partial Public NotInheritable Class Connection
         If (lUserPasword.Length = 0) Then
             lUserPasword = Me._driver.DefaultUserPassword
         End If
-        Dim lPBinaryString As String = Me.BuildDriverConnectionString(Me._databaseName, Me._systemDatabaseName, Me._databasePassword, False)
+        Dim lConnectionString As String = Me.BuildDriverConnectionString(Me._databaseName, Me._systemDatabaseName, Me._databasePassword, False)
         Dim lDiccionario As ListDictionary = New ListDictionary
         If (sGroupName.Length > 0) Then
             lDiccionario.Add(StringTable.ReadPackedString(88864), sGroupName)
@@ -298,7 +298,7 @@ Partial Public NotInheritable Class Connection
         lDiccionario.Add(StringTable.ReadPackedString(84343), Me._userPassword)
         lDiccionario.Add(StringTable.ReadPackedString(84301), Me._systemDatabaseName)
         lDiccionario.Add(StringTable.ReadPackedString(87093), Me._databasePassword)
-        lDiccionario.Add(StringTable.ReadPackedString(84235), lPBinaryString)
+        lDiccionario.Add(StringTable.ReadPackedString(84235), lConnectionString)
         Dim Result As String = String.Empty
         Dim sCodiSQL As String()
         If (sGroupName.Length > 0) Then
@@ -315,8 +315,7 @@ Partial Public NotInheritable Class Connection
                 If (Result.EndsWith(StringTable.ReadPackedString(32725)) = True) Then
                     Dim lReturn = Me.CompileAndRun(Result, lDiccionario)
                     If (Not (lReturn) Is Nothing) Then
-                        Dim lDone As Boolean = lReturn
-                        Return lDone
+                        Return lReturn
                     End If
                     Return False
                 End If
@@ -357,7 +356,7 @@ Partial Public NotInheritable Class Connection
 				Return True
 			End If
 		End If
-		Dim lPBinaryString As String = Me.BuildDriverConnectionString(Me._databaseName, Me._systemDatabaseName, Me._databasePassword, False)
+		Dim lConnectionString As String = Me.BuildDriverConnectionString(Me._databaseName, Me._systemDatabaseName, Me._databasePassword, False)
 		Dim lDiccionario As ListDictionary = New ListDictionary()
 		If (sGroupName.Length > 0) Then
 			lDiccionario.Add(StringTable.ReadPackedString(88864), sGroupName)
@@ -367,7 +366,7 @@ Partial Public NotInheritable Class Connection
 		lDiccionario.Add(StringTable.ReadPackedString(84343), Me._userPassword)
 		lDiccionario.Add(StringTable.ReadPackedString(84301), Me._systemDatabaseName)
 		lDiccionario.Add(StringTable.ReadPackedString(87093), Me._databasePassword)
-		lDiccionario.Add(StringTable.ReadPackedString(84235), lPBinaryString)
+		lDiccionario.Add(StringTable.ReadPackedString(84235), lConnectionString)
 		Dim Result As String = String.Empty
 		Dim sCodiSQL As String()
 		If (sGroupName.Length > 0) Then
@@ -384,8 +383,7 @@ Partial Public NotInheritable Class Connection
 				If (Result.EndsWith(StringTable.ReadPackedString(32725)) = True) Then
 					Dim lReturn = Me.CompileAndRun(Result, lDiccionario)
 					If (Not (lReturn) Is Nothing) Then
-						Dim lDone As Boolean = lReturn
-						Return lDone
+						Return lReturn
 					End If
 					Return False
 				End If
