@@ -197,13 +197,13 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property SupportsBatchUpdates() As Boolean Implements IConnectionSettings.SupportsBatchUpdates
+    Public ReadOnly Property BackupPerTable() As Boolean Implements IConnectionSettings.BackupPerTable
         Get
             Return False
         End Get
     End Property
 
-    Public ReadOnly Property SupportsOuterJoin() As Boolean Implements IConnectionSettings.SupportsOuterJoin
+    Public ReadOnly Property BackupPipePaths() As Boolean Implements IConnectionSettings.BackupPipePaths
         Get
             Return False
         End Get
@@ -221,13 +221,13 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property BeginTransactionText() As String Implements IConnectionSettings.BeginTransactionText
+    Public ReadOnly Property DatabaseCreateQuery() As String Implements IConnectionSettings.DatabaseCreateQuery
         Get
             Return "Firebird Server Database"
         End Get
     End Property
 
-    Public ReadOnly Property CommitText() As String Implements IConnectionSettings.CommitText
+    Public ReadOnly Property DatabaseDeleteQuery() As String Implements IConnectionSettings.DatabaseDeleteQuery
         Get
             Return "http://www.firebirdsql.org/"
         End Get
@@ -239,31 +239,31 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property SupportsDescribe() As Boolean Implements IConnectionSettings.SupportsDescribe
+    Public ReadOnly Property RestorePerTable() As Boolean Implements IConnectionSettings.RestorePerTable
         Get
             Return False
         End Get
     End Property
 
-    Public ReadOnly Property SupportsExplain() As Boolean Implements IConnectionSettings.SupportsExplain
+    Public ReadOnly Property RestoreFromDirectory() As Boolean Implements IConnectionSettings.RestoreFromDirectory
         Get
             Return False
         End Get
     End Property
 
-    Public ReadOnly Property RollbackText() As String Implements IConnectionSettings.RollbackText
+    Public ReadOnly Property DatabasesListQuery() As String Implements IConnectionSettings.DatabasesListQuery
         Get
             Return String.Empty
         End Get
     End Property
 
-    Public ReadOnly Property CreateDatabaseText() As String Implements IConnectionSettings.CreateDatabaseText
+    Public ReadOnly Property DatabasesNameColumn() As String Implements IConnectionSettings.DatabasesNameColumn
         Get
             Return String.Empty
         End Get
     End Property
 
-    Public ReadOnly Property DropDatabaseText() As String Implements IConnectionSettings.DropDatabaseText
+    Public ReadOnly Property DatabasesListExcludes() As String Implements IConnectionSettings.DatabasesListExcludes
         Get
             Return String.Empty
         End Get
@@ -1223,7 +1223,7 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property IsConnected() As Boolean Implements IConnectionSettings.IsConnected
+    Public ReadOnly Property SupportsSchemas() As Boolean Implements IConnectionSettings.SupportsSchemas
         Get
             Return False
         End Get

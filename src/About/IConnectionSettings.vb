@@ -62,7 +62,7 @@ Namespace About
   ReadOnly Property SupportsAsyncFetch As Boolean
   ReadOnly Property SupportsOSAuthentication As Boolean
   ReadOnly Property SupportsAuthentication As Boolean
-  ReadOnly Property IsConnected As Boolean
+  ReadOnly Property SupportsSchemas As Boolean
   ReadOnly Property IsPooled As Boolean
   ReadOnly Property TableNames As String()
   ReadOnly Property ViewNames As String()
@@ -126,18 +126,18 @@ Namespace About
   ReadOnly Property SumFunction As String
   ReadOnly Property AvgFunction As String
   ReadOnly Property MinFunction As String
-  ReadOnly Property SupportsBatchUpdates As Boolean
-  ReadOnly Property SupportsOuterJoin As Boolean
+  ReadOnly Property BackupPerTable As Boolean
+  ReadOnly Property BackupPipePaths As Boolean
   ReadOnly Property BackupQueries As String()
   ReadOnly Property SupportsSubqueries As Boolean
   ReadOnly Property CompactQueries As String()
-  ReadOnly Property BeginTransactionText As String
-  ReadOnly Property CommitText As String
-  ReadOnly Property RollbackText As String
-  ReadOnly Property CreateDatabaseText As String
-  ReadOnly Property DropDatabaseText As String
-  ReadOnly Property SupportsDescribe As Boolean
-  ReadOnly Property SupportsExplain As Boolean
+  ReadOnly Property DatabaseCreateQuery As String
+  ReadOnly Property DatabaseDeleteQuery As String
+  ReadOnly Property DatabasesListQuery As String
+  ReadOnly Property DatabasesNameColumn As String
+  ReadOnly Property DatabasesListExcludes As String
+  ReadOnly Property RestorePerTable As Boolean
+  ReadOnly Property RestoreFromDirectory As Boolean
   ReadOnly Property RestoreQueries As String()
   ReadOnly Property ShowTablesText As String
   ReadOnly Property ShowColumnsText As String

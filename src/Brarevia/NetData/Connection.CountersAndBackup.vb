@@ -278,13 +278,13 @@ Namespace Brarevia.NetData
                     End If
                 Else
                     ' The backup statement templates come from _driver.BackupQueries.
-                    ' _driver.SupportsBatchUpdates selects one export per table.
-                    ' _driver.SupportsOuterJoin selects replacing backslashes with pipes in the
+                    ' _driver.BackupPerTable selects one export per table.
+                    ' _driver.BackupPipePaths selects replacing backslashes with pipes in the
                     ' target path.
                     Dim aBackupSql() As String = _driver.BackupQueries
                     If aBackupSql IsNot Nothing AndAlso aBackupSql.Length > 0 Then
-                        Dim bPerTable As Boolean = _driver.SupportsBatchUpdates
-                        zipFiles = _driver.SupportsOuterJoin
+                        Dim bPerTable As Boolean = _driver.BackupPerTable
+                        zipFiles = _driver.BackupPipePaths
                         'vamos a analizar las tablas disponibles a guardar
                         DBPath = Me.BuildDriverConnectionString(DBName,
                                                           _systemDatabaseName,

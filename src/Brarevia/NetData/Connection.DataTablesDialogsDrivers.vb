@@ -50,8 +50,8 @@ Namespace Brarevia.NetData
             ' splits tables.
             iRestoreQueries = _driver.RestoreQueries
             If iRestoreQueries IsNot Nothing AndAlso iRestoreQueries.Length > 0 Then
-                bSplitTables = _driver.SupportsDescribe
-                bRestoreFromDirectory = _driver.SupportsExplain
+                bSplitTables = _driver.RestorePerTable
+                bRestoreFromDirectory = _driver.RestoreFromDirectory
 
                 sDBPath = BuildDriverConnectionString(DBName, _systemDatabaseName, String.Empty, False)
 
@@ -229,10 +229,10 @@ Namespace Brarevia.NetData
             DatabasesList = sElements
             Try
 
-                ' DropDatabaseText is read as a semicolon-separated list of names to leave out of
+                ' DatabasesListExcludes is read as a semicolon-separated list of names to leave out of
                 ' the result.
-                If Not String.IsNullOrEmpty(_driver.DropDatabaseText) Then
-                    sHideList = Split(_driver.DropDatabaseText, ";")
+                If Not String.IsNullOrEmpty(_driver.DatabasesListExcludes) Then
+                    sHideList = Split(_driver.DatabasesListExcludes, ";")
                 End If
 
                 If ProviderType = ProviderTypeEnum.ACCESS OrElse ProviderType = ProviderTypeEnum.SQLite Then 'ACCESS Database to copy
@@ -272,14 +272,14 @@ Namespace Brarevia.NetData
                     Return sElements
                 End If
 
-                ' RollbackText holds the listing command, and CreateDatabaseText names the column
-                ' read from each row. An empty RollbackText throws below instead of returning an
+                ' DatabasesListQuery holds the listing command, and DatabasesNameColumn names the column
+                ' read from each row. An empty DatabasesListQuery throws below instead of returning an
                 ' empty list.
-                sSQL = _driver.RollbackText
+                sSQL = _driver.DatabasesListQuery
                 If sSQL.Length > 0 Then
 
                     'prende quale colonna estrarre dall' oggetto recordset
-                    sFilterColumnName = _driver.CreateDatabaseText
+                    sFilterColumnName = _driver.DatabasesNameColumn
 
                     Dim diParams As New ListDictionary
                     diParams.Add("DBPATH", ConnectionStringDriver(False))

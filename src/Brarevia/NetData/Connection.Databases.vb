@@ -442,7 +442,7 @@ Namespace Brarevia.NetData
 
                 '
                 'Obtém o SQL de criação do banco de dados para o driver
-                Dim tSql As String = _driver.BeginTransactionText
+                Dim tSql As String = _driver.DatabaseCreateQuery
 
                 ' Errors are stored in pEx instead of being thrown here, so the connection fields
                 ' are restored before the rethrow at the end.
@@ -614,8 +614,8 @@ Namespace Brarevia.NetData
 
             Else
 
-                ' CommitText holds this driver's drop statement. An empty value throws below.
-                Dim tSql As String = _driver.CommitText
+                ' DatabaseDeleteQuery holds this driver's drop statement. An empty value throws below.
+                Dim tSql As String = _driver.DatabaseDeleteQuery
 
                 '
                 'Verifica se existe implementação de SQL para deletar o banco de dados

@@ -27,9 +27,9 @@ Partial Public NotInheritable Class Connection
 		Dim sTableName As String = String.Empty
 		Dim sKeyColumn As String = String.Empty
 
-		' The catalog column is read only when _driver.IsConnected is true. Otherwise every row
+		' The catalog column is read only when _driver.SupportsSchemas is true. Otherwise every row
 		' gets an empty catalog and passes the catalog filter below.
-		Dim bUseCatalog As Boolean = _driver.IsConnected
+		Dim bUseCatalog As Boolean = _driver.SupportsSchemas
 		Dim sCatalogName As String = _driver.DefaultSchemaName
 
 		Dim cmdSchema As Command = Nothing

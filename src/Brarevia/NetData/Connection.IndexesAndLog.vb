@@ -25,7 +25,7 @@ Partial Public NotInheritable Class Connection
     Dim TableData As System.Data.DataTable = Nothing
     ' Schema filtering applies only while the driver reports a connection; otherwise every row
     ' passes the owner check.
-    Dim bUseTableSchema As Boolean = _driver.IsConnected
+    Dim bUseTableSchema As Boolean = _driver.SupportsSchemas
     Dim sCatalog As String = String.Empty
     Dim sShortName As String = String.Empty
     Dim sOwner As String = String.Empty
@@ -225,7 +225,7 @@ Partial Public NotInheritable Class Connection
   Public Function IndexFieldsList(ByVal TableName As String, ByVal IndexName As String) As String()
     Dim Tablecmd As Command = Nothing
     Dim TableData As System.Data.DataTable = Nothing
-    Dim bUseTableSchema As Boolean = _driver.IsConnected
+    Dim bUseTableSchema As Boolean = _driver.SupportsSchemas
     Dim sCatalog As String = String.Empty
     Dim sShortName As String = String.Empty
     Dim sOwner As String = String.Empty

@@ -40,19 +40,19 @@ Partial Public NotInheritable Class Connection : Implements IDisposable
 			Case SupportsEnum.AsyncFetch : Return _driver.SupportsAsyncFetch
 			Case SupportsEnum.DatabaseBackup : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite OrElse _driver.BackupQueries.Length > 0
 			Case SupportsEnum.DatabaseCompact : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.CompactQueries.Length > 0
-			Case SupportsEnum.DatabaseCreate : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite OrElse _driver.BeginTransactionText.Length > 0
-			Case SupportsEnum.DatabaseDelete : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite OrElse _driver.CommitText.Length > 0
-			Case SupportsEnum.DatabaseExist : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite OrElse _driver.RollbackText.Length > 0
+			Case SupportsEnum.DatabaseCreate : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite OrElse _driver.DatabaseCreateQuery.Length > 0
+			Case SupportsEnum.DatabaseDelete : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite OrElse _driver.DatabaseDeleteQuery.Length > 0
+			Case SupportsEnum.DatabaseExist : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite OrElse _driver.DatabasesListQuery.Length > 0
 			Case SupportsEnum.DatabasePassword : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite
 			Case SupportsEnum.DatabaseRestore : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite OrElse _driver.RestoreQueries.Length > 0
-			Case SupportsEnum.DatabasesList : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite OrElse _driver.RollbackText.Length > 0
+			Case SupportsEnum.DatabasesList : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite OrElse _driver.DatabasesListQuery.Length > 0
 			Case SupportsEnum.ForeignKeys : Return _driver.ShowTablesText.Length > 0
 			Case SupportsEnum.Groups : Return _driver.DropTriggerText.Length > 0 OrElse _driver.ProviderType = ProviderTypeEnum.Access
 			Case SupportsEnum.GroupUsers : Return _driver.UserAddToGroupQueries.Length > 0 OrElse _driver.ProviderType = ProviderTypeEnum.Access
 			Case SupportsEnum.OpenMode : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite
 			Case SupportsEnum.OSAuthentication : Return _driver.SupportsOSAuthentication
 			Case SupportsEnum.Procedures : Return _driver.WarningPrefix.Length > 0
-			Case SupportsEnum.Schemas : Return _driver.IsConnected
+			Case SupportsEnum.Schemas : Return _driver.SupportsSchemas
 			Case SupportsEnum.Triggers : Return _driver.TriggerCreateQuery.Length > 0
 			Case SupportsEnum.Users : Return _driver.UserAddQueries.Length > 0 OrElse _driver.ProviderType = ProviderTypeEnum.Access
 			' A Nothing or empty column list counts as unsupported.
