@@ -410,67 +410,67 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property DropTriggerText() As String Implements IConnectionSettings.DropTriggerText
+    Public ReadOnly Property GroupAddQuery() As String Implements IConnectionSettings.GroupAddQuery
         Get
             Return "JET OLEDB:System database="
         End Get
     End Property
 
-    Public ReadOnly Property CreateSequenceText() As String Implements IConnectionSettings.CreateSequenceText
+    Public ReadOnly Property GroupDeleteQuery() As String Implements IConnectionSettings.GroupDeleteQuery
         Get
             Return "JET OLEDB:Database Password="
         End Get
     End Property
 
-    Public ReadOnly Property DropSequenceText() As String Implements IConnectionSettings.DropSequenceText
+    Public ReadOnly Property GroupsListQuery() As String Implements IConnectionSettings.GroupsListQuery
         Get
             Return "JET OLEDB:Engine Type="
         End Get
     End Property
 
-    Public ReadOnly Property RevokeText() As String Implements IConnectionSettings.RevokeText
+    Public ReadOnly Property GroupsListExcludes() As String Implements IConnectionSettings.GroupsListExcludes
         Get
             Return String.Empty
         End Get
     End Property
 
-    Public ReadOnly Property GrantText() As String Implements IConnectionSettings.GrantText
+    Public ReadOnly Property GroupsNameColumn() As String Implements IConnectionSettings.GroupsNameColumn
         Get
             Return "Data Source="
         End Get
     End Property
 
-    Public ReadOnly Property SelectLastIdText() As String Implements IConnectionSettings.SelectLastIdText
+    Public ReadOnly Property IndexCreateQuery() As String Implements IConnectionSettings.IndexCreateQuery
         Get
             Return "Initial Catalog="
         End Get
     End Property
 
-    Public ReadOnly Property LockTableText() As String Implements IConnectionSettings.LockTableText
+    Public ReadOnly Property IndexCreatePrimaryQuery() As String Implements IConnectionSettings.IndexCreatePrimaryQuery
         Get
             Return "Persist Security Info=True;User="
         End Get
     End Property
 
-    Public ReadOnly Property UnlockTableText() As String Implements IConnectionSettings.UnlockTableText
+    Public ReadOnly Property IndexCreateUniqueQuery() As String Implements IConnectionSettings.IndexCreateUniqueQuery
         Get
             Return "OLE DB Services=-1;Password="
         End Get
     End Property
 
-    Public ReadOnly Property ReadOnlyText() As String Implements IConnectionSettings.ReadOnlyText
+    Public ReadOnly Property IndexDeleteQuery() As String Implements IConnectionSettings.IndexDeleteQuery
         Get
             Return ""
         End Get
     End Property
 
-    Public ReadOnly Property InsertIdText() As String Implements IConnectionSettings.InsertIdText
+    Public ReadOnly Property IndexDeletePrimaryQuery() As String Implements IConnectionSettings.IndexDeletePrimaryQuery
         Get
             Return "database="
         End Get
     End Property
 
-    Public ReadOnly Property CursorLocationText() As String Implements IConnectionSettings.CursorLocationText
+    Public ReadOnly Property IndexDeleteUniqueQuery() As String Implements IConnectionSettings.IndexDeleteUniqueQuery
         Get
             Return "database="
         End Get

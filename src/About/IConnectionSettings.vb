@@ -153,17 +153,17 @@ Namespace About
   ReadOnly Property CreateProcedureText As String
   ReadOnly Property DropProcedureText As String
   ReadOnly Property CreateTriggerText As String
-  ReadOnly Property DropTriggerText As String
-  ReadOnly Property CreateSequenceText As String
-  ReadOnly Property DropSequenceText As String
-  ReadOnly Property GrantText As String
-  ReadOnly Property RevokeText As String
-  ReadOnly Property LockTableText As String
-  ReadOnly Property UnlockTableText As String
-  ReadOnly Property SelectLastIdText As String
-  ReadOnly Property InsertIdText As String
-  ReadOnly Property CursorLocationText As String
-  ReadOnly Property ReadOnlyText As String
+  ReadOnly Property GroupAddQuery As String
+  ReadOnly Property GroupDeleteQuery As String
+  ReadOnly Property GroupsListQuery As String
+  ReadOnly Property GroupsNameColumn As String
+  ReadOnly Property GroupsListExcludes As String
+  ReadOnly Property IndexCreatePrimaryQuery As String
+  ReadOnly Property IndexCreateUniqueQuery As String
+  ReadOnly Property IndexCreateQuery As String
+  ReadOnly Property IndexDeletePrimaryQuery As String
+  ReadOnly Property IndexDeleteUniqueQuery As String
+  ReadOnly Property IndexDeleteQuery As String
   ReadOnly Property ExclusiveModeText As String
   ReadOnly Property VacuumText As String
   ReadOnly Property AnalyzeText As String

@@ -148,7 +148,7 @@ Partial Public NotInheritable Class Connection
     If Not Supports(SupportsEnum.Groups) Then Throw New Exception(StringTable.ReadPackedString(88777))
     Dim sP As ListDictionary = New ListDictionary
     sP.Add(StringTable.ReadPackedString(88864), GName)
-    Dim sSQL As String = ApplyParameterList(_driver.DropTriggerText, sP)
+    Dim sSQL As String = ApplyParameterList(_driver.GroupAddQuery, sP)
     iRit = ExecuteSqlCommand(sSQL, True)
     Return iRit
   End Function
@@ -162,7 +162,7 @@ Partial Public NotInheritable Class Connection
     Else
       Dim sP As ListDictionary = New ListDictionary
       sP.Add(StringTable.ReadPackedString(88864), GName)
-      Dim sSQL As String = ApplyParameterList(_driver.CreateSequenceText, sP)
+      Dim sSQL As String = ApplyParameterList(_driver.GroupDeleteQuery, sP)
       iRit = ExecuteSqlCommand(sSQL, True)
     End If
     Return iRit
@@ -190,7 +190,7 @@ Partial Public NotInheritable Class Connection
 
     Try
       ' Groups named in this list are left out of the result.
-      hiddenGroups = Split(_driver.RevokeText, StringTable.ReadPackedString(2381))
+      hiddenGroups = Split(_driver.GroupsListExcludes, StringTable.ReadPackedString(2381))
 
       If ProviderType = ProviderTypeEnum.Access Then
         iCatalog = New ADOX.Catalog
@@ -230,9 +230,9 @@ Partial Public NotInheritable Class Connection
         Array.Sort(Rit)
         Return Rit
       Else
-        sSQL = _driver.DropSequenceText
+        sSQL = _driver.GroupsListQuery
         If sSQL.Length > 0 Then
-          NameCol = _driver.GrantText
+          NameCol = _driver.GroupsNameColumn
           cmd = CreateCommand(sSQL, True)
           tb = DataTable(cmd)
 
@@ -421,11 +421,11 @@ Partial Public NotInheritable Class Connection
 
     ' Primary takes precedence over unique when both are set.
     If (IndexPrimary) Then
-      sSQL = ApplyParameterList(_driver.LockTableText, sP)
+      sSQL = ApplyParameterList(_driver.IndexCreatePrimaryQuery, sP)
     ElseIf IndexUnique Then
-      sSQL = ApplyParameterList(_driver.UnlockTableText, sP)
+      sSQL = ApplyParameterList(_driver.IndexCreateUniqueQuery, sP)
     Else
-      sSQL = ApplyParameterList(_driver.SelectLastIdText, sP)
+      sSQL = ApplyParameterList(_driver.IndexCreateQuery, sP)
     End If
 
     iRit = ExecuteSqlCommand(sSQL, True)
@@ -451,16 +451,16 @@ Partial Public NotInheritable Class Connection
       sP.Add(StringTable.ReadPackedString(89347), IndexName)
 
       If iInfo.Primaty = True Then
-        sSQL = ApplyParameterList(_driver.InsertIdText, sP)
+        sSQL = ApplyParameterList(_driver.IndexDeletePrimaryQuery, sP)
       ElseIf iInfo.Unique Then
         ' A unique index tries its own template first and falls back to the plain index template
         ' when that yields an empty string.
-        sSQL = ApplyParameterValues(_driver.CursorLocationText, sP)
+        sSQL = ApplyParameterValues(_driver.IndexDeleteUniqueQuery, sP)
         If sSQL.Length = 0 Then
-          sSQL = ApplyParameterList(_driver.ReadOnlyText, sP)
+          sSQL = ApplyParameterList(_driver.IndexDeleteQuery, sP)
         End If
       Else
-        sSQL = ApplyParameterList(_driver.ReadOnlyText, sP)
+        sSQL = ApplyParameterList(_driver.IndexDeleteQuery, sP)
       End If
       iRit = ExecuteSqlCommand(sSQL, True)
 
