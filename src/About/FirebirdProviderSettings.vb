@@ -476,73 +476,73 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property ExclusiveModeText() As String Implements IConnectionSettings.ExclusiveModeText
+    Public ReadOnly Property IndexesListQuery() As String Implements IConnectionSettings.IndexesListQuery
         Get
             Return "g_server="
         End Get
     End Property
 
-    Public ReadOnly Property ReindexText() As String Implements IConnectionSettings.ReindexText
+    Public ReadOnly Property IndexesNameColumn() As String Implements IConnectionSettings.IndexesNameColumn
         Get
             Return "Location="
         End Get
     End Property
 
-    Public ReadOnly Property TruncateText() As String Implements IConnectionSettings.TruncateText
+    Public ReadOnly Property IndexesUniqueColumn() As String Implements IConnectionSettings.IndexesUniqueColumn
         Get
             Return "Password="
         End Get
     End Property
 
-    Public ReadOnly Property AnalyzeText() As String Implements IConnectionSettings.AnalyzeText
+    Public ReadOnly Property IndexesSchemaColumn() As String Implements IConnectionSettings.IndexesSchemaColumn
         Get
             Return "User="
         End Get
     End Property
 
-    Public ReadOnly Property VacuumText() As String Implements IConnectionSettings.VacuumText
+    Public ReadOnly Property IndexesTableColumn() As String Implements IConnectionSettings.IndexesTableColumn
         Get
             Return "Password="
         End Get
     End Property
 
-    Public ReadOnly Property CheckpointText() As String Implements IConnectionSettings.CheckpointText
+    Public ReadOnly Property IndexesPrimaryKeyColumn() As String Implements IConnectionSettings.IndexesPrimaryKeyColumn
         Get
             Return "JET OLEDB:Database Password="
         End Get
     End Property
 
-    Public ReadOnly Property BackupText() As String Implements IConnectionSettings.BackupText
+    Public ReadOnly Property IndexFieldsListQuery() As String Implements IConnectionSettings.IndexFieldsListQuery
         Get
             Return "User Id="
         End Get
     End Property
 
-    Public ReadOnly Property OptimizeText() As String Implements IConnectionSettings.OptimizeText
+    Public ReadOnly Property IndexFieldsNameColumn() As String Implements IConnectionSettings.IndexFieldsNameColumn
         Get
             Return "ServerType="
         End Get
     End Property
 
-    Public ReadOnly Property RepairText() As String Implements IConnectionSettings.RepairText
+    Public ReadOnly Property IndexFieldsIndexColumn() As String Implements IConnectionSettings.IndexFieldsIndexColumn
         Get
             Return "Location="
         End Get
     End Property
 
-    Public ReadOnly Property IntegrityCheckText() As String Implements IConnectionSettings.IntegrityCheckText
+    Public ReadOnly Property IndexFieldsOrderColumn() As String Implements IConnectionSettings.IndexFieldsOrderColumn
         Get
             Return "Server Type="
         End Get
     End Property
 
-    Public ReadOnly Property RestoreText() As String Implements IConnectionSettings.RestoreText
+    Public ReadOnly Property IndexFieldsSchemaColumn() As String Implements IConnectionSettings.IndexFieldsSchemaColumn
         Get
             Return "User="
         End Get
     End Property
 
-    Public ReadOnly Property CompactText() As String Implements IConnectionSettings.CompactText
+    Public ReadOnly Property IndexFieldsTableColumn() As String Implements IConnectionSettings.IndexFieldsTableColumn
         Get
             Return "Password="
         End Get

@@ -164,18 +164,18 @@ Namespace About
   ReadOnly Property IndexDeletePrimaryQuery As String
   ReadOnly Property IndexDeleteUniqueQuery As String
   ReadOnly Property IndexDeleteQuery As String
-  ReadOnly Property ExclusiveModeText As String
-  ReadOnly Property VacuumText As String
-  ReadOnly Property AnalyzeText As String
-  ReadOnly Property ReindexText As String
-  ReadOnly Property TruncateText As String
-  ReadOnly Property CheckpointText As String
-  ReadOnly Property BackupText As String
-  ReadOnly Property RestoreText As String
-  ReadOnly Property CompactText As String
-  ReadOnly Property RepairText As String
-  ReadOnly Property IntegrityCheckText As String
-  ReadOnly Property OptimizeText As String
+  ReadOnly Property IndexesListQuery As String
+  ReadOnly Property IndexesTableColumn As String
+  ReadOnly Property IndexesSchemaColumn As String
+  ReadOnly Property IndexesNameColumn As String
+  ReadOnly Property IndexesUniqueColumn As String
+  ReadOnly Property IndexesPrimaryKeyColumn As String
+  ReadOnly Property IndexFieldsListQuery As String
+  ReadOnly Property IndexFieldsSchemaColumn As String
+  ReadOnly Property IndexFieldsTableColumn As String
+  ReadOnly Property IndexFieldsIndexColumn As String
+  ReadOnly Property IndexFieldsOrderColumn As String
+  ReadOnly Property IndexFieldsNameColumn As String
   ReadOnly Property SupportsCompact As Boolean
   ReadOnly Property ExtensionList As String()
   ReadOnly Property SchemaRestrictions As String()

@@ -54,10 +54,10 @@ Partial Public NotInheritable Class Connection
       dSchema.Add(StringTable.ReadPackedString(84272), sCatalog)
       dSchema.Add(StringTable.ReadPackedString(87820), sOwner)
       dSchema.Add(StringTable.ReadPackedString(84212), sShortName)
-      sTableName = _driver.VacuumText
-      sTableSchema = _driver.AnalyzeText
-      sIndexName = _driver.ReindexText
-      sIndexUnique = _driver.TruncateText
+      sTableName = _driver.IndexesTableColumn
+      sTableSchema = _driver.IndexesSchemaColumn
+      sIndexName = _driver.IndexesNameColumn
+      sIndexUnique = _driver.IndexesUniqueColumn
       ' A value with two parts means the unique flag is stored as a negated column: the second
       ' part must match the expected marker in upper case or an exception is thrown, and only the
       ' first part is used as the column name.
@@ -69,7 +69,7 @@ Partial Public NotInheritable Class Connection
         bUniqueNegate = True
         sIndexUnique = aUnique(0)
       End If
-      sPrimaryKey = _driver.CheckpointText
+      sPrimaryKey = _driver.IndexesPrimaryKeyColumn
       ' Same two-part rule as the unique column; a mismatched second part throws.
       Dim aPrimaryKey() As String = Split(sPrimaryKey, StringTable.ReadPackedString(2381))
       If (aPrimaryKey.Length = 2) Then
@@ -79,7 +79,7 @@ Partial Public NotInheritable Class Connection
         bPrimaryKeyNegate = True
         sPrimaryKey = aPrimaryKey(0)
       End If
-      sTableIndexes = _driver.ExclusiveModeText
+      sTableIndexes = _driver.IndexesListQuery
       ' Text starting with the marker is a schema-collection request: the rest splits into the
       ' collection name and restriction text, whose values become the arguments to
       ' OpenSchemaTable. Any other text is run as SQL after the named values are applied.
@@ -246,11 +246,11 @@ Partial Public NotInheritable Class Connection
       dSchema.Add(StringTable.ReadPackedString(87820), sOwner)
       dSchema.Add(StringTable.ReadPackedString(84212), sShortName)
       dSchema.Add(StringTable.ReadPackedString(89347), IndexName)
-      sTableName = _driver.CompactText
-      sTableSchema = _driver.RestoreText
-      sIndexName = _driver.RepairText
-      sFieldOrder = _driver.IntegrityCheckText
-      sFieldName = _driver.OptimizeText
+      sTableName = _driver.IndexFieldsTableColumn
+      sTableSchema = _driver.IndexFieldsSchemaColumn
+      sIndexName = _driver.IndexFieldsIndexColumn
+      sFieldOrder = _driver.IndexFieldsOrderColumn
+      sFieldName = _driver.IndexFieldsNameColumn
       '
       ' SQLite specific
       '
@@ -271,7 +271,7 @@ Partial Public NotInheritable Class Connection
           Exit Function
         End If
       End If
-      Dim sTableIndexes As String = _driver.BackupText
+      Dim sTableIndexes As String = _driver.IndexFieldsListQuery
       If (sTableIndexes.StartsWith(StringTable.ReadPackedString(83876))) Then
         Dim Temp() As String = Split(sTableIndexes.Substring(1), StringTable.ReadPackedString(86124))
         Dim args() As Object = New Object() {}
