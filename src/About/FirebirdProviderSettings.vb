@@ -326,55 +326,55 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property ShowTablesText() As String Implements IConnectionSettings.ShowTablesText
+    Public ReadOnly Property ForeignKeyCreateQuery() As String Implements IConnectionSettings.ForeignKeyCreateQuery
         Get
             Return ""
         End Get
     End Property
 
-    Public ReadOnly Property ShowColumnsText() As String Implements IConnectionSettings.ShowColumnsText
+    Public ReadOnly Property ForeignKeyCreateColumns() As String Implements IConnectionSettings.ForeignKeyCreateColumns
         Get
             Return "_##################################_"
         End Get
     End Property
 
-    Public ReadOnly Property DropTableText() As String Implements IConnectionSettings.DropTableText
+    Public ReadOnly Property ForeignKeyOnDeleteCascade() As String Implements IConnectionSettings.ForeignKeyOnDeleteCascade
         Get
             Return "                                    "
         End Get
     End Property
 
-    Public ReadOnly Property CreateIndexText() As String Implements IConnectionSettings.CreateIndexText
+    Public ReadOnly Property ForeignKeyOnDeleteSetNull() As String Implements IConnectionSettings.ForeignKeyOnDeleteSetNull
         Get
             Return ""
         End Get
     End Property
 
-    Public ReadOnly Property CreateTableText() As String Implements IConnectionSettings.CreateTableText
+    Public ReadOnly Property ForeignKeyOnUpdateCascade() As String Implements IConnectionSettings.ForeignKeyOnUpdateCascade
         Get
             Return ""
         End Get
     End Property
 
-    Public ReadOnly Property AlterTableText() As String Implements IConnectionSettings.AlterTableText
+    Public ReadOnly Property ForeignKeyOnUpdateSetNull() As String Implements IConnectionSettings.ForeignKeyOnUpdateSetNull
         Get
             Return ""
         End Get
     End Property
 
-    Public ReadOnly Property DescribeTableText() As String Implements IConnectionSettings.DescribeTableText
+    Public ReadOnly Property ForeignKeyCreateReferenceColumns() As String Implements IConnectionSettings.ForeignKeyCreateReferenceColumns
         Get
             Return ""
         End Get
     End Property
 
-    Public ReadOnly Property ShowIndexesText() As String Implements IConnectionSettings.ShowIndexesText
+    Public ReadOnly Property ForeignKeyCreateReference() As String Implements IConnectionSettings.ForeignKeyCreateReference
         Get
             Return ""
         End Get
     End Property
 
-    Public ReadOnly Property DropIndexText() As String Implements IConnectionSettings.DropIndexText
+    Public ReadOnly Property ForeignKeyDeleteQuery() As String Implements IConnectionSettings.ForeignKeyDeleteQuery
         Get
             Return ""
         End Get

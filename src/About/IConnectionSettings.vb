@@ -139,15 +139,15 @@ Namespace About
   ReadOnly Property RestorePerTable As Boolean
   ReadOnly Property RestoreFromDirectory As Boolean
   ReadOnly Property RestoreQueries As String()
-  ReadOnly Property ShowTablesText As String
-  ReadOnly Property ShowColumnsText As String
-  ReadOnly Property ShowIndexesText As String
-  ReadOnly Property DescribeTableText As String
-  ReadOnly Property CreateTableText As String
-  ReadOnly Property AlterTableText As String
-  ReadOnly Property DropTableText As String
-  ReadOnly Property CreateIndexText As String
-  ReadOnly Property DropIndexText As String
+  ReadOnly Property ForeignKeyCreateQuery As String
+  ReadOnly Property ForeignKeyCreateColumns As String
+  ReadOnly Property ForeignKeyCreateReference As String
+  ReadOnly Property ForeignKeyCreateReferenceColumns As String
+  ReadOnly Property ForeignKeyOnUpdateCascade As String
+  ReadOnly Property ForeignKeyOnUpdateSetNull As String
+  ReadOnly Property ForeignKeyOnDeleteCascade As String
+  ReadOnly Property ForeignKeyOnDeleteSetNull As String
+  ReadOnly Property ForeignKeyDeleteQuery As String
   ReadOnly Property CreateViewText As String
   ReadOnly Property DropViewText As String
   ReadOnly Property CreateProcedureText As String

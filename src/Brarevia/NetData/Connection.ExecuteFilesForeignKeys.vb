@@ -437,27 +437,27 @@ Partial Public NotInheritable Class Connection
 			.Add(About.StringTable.ReadPackedString(87624), ForeignKeyFields)
 		End With
 
-		Dim sqlText As String = ApplyParameterList(_driver.ShowTablesText, parameters)
+		Dim sqlText As String = ApplyParameterList(_driver.ForeignKeyCreateQuery, parameters)
 		' The column part is added only for a non-empty ForeignKeyFields. Nothing is not allowed
 		' here.
 		If ForeignKeyFields.Length > 0 Then
-			sqlText = sqlText & About.StringTable.ReadPackedString(87661) & ApplyParameterList(_driver.ShowColumnsText, parameters)
+			sqlText = sqlText & About.StringTable.ReadPackedString(87661) & ApplyParameterList(_driver.ForeignKeyCreateColumns, parameters)
 		End If
 
-		sqlText = sqlText & About.StringTable.ReadPackedString(87661) & ApplyParameterList(_driver.ShowIndexesText, parameters)
+		sqlText = sqlText & About.StringTable.ReadPackedString(87661) & ApplyParameterList(_driver.ForeignKeyCreateReference, parameters)
 		If ReferenceFields.Length > 0 Then
-			sqlText = sqlText & About.StringTable.ReadPackedString(87661) & ApplyParameterList(_driver.DescribeTableText, parameters)
+			sqlText = sqlText & About.StringTable.ReadPackedString(87661) & ApplyParameterList(_driver.ForeignKeyCreateReferenceColumns, parameters)
 
 		End If
 
 		' NoAction appends nothing, so the provider's default applies.
 		Select Case OnUpdateAction
-			Case ForeignKeyActionEnum.Cascade : sqlText += About.StringTable.ReadPackedString(87661) & _driver.CreateTableText
-			Case ForeignKeyActionEnum.SetNull : sqlText += About.StringTable.ReadPackedString(87661) & _driver.AlterTableText
+			Case ForeignKeyActionEnum.Cascade : sqlText += About.StringTable.ReadPackedString(87661) & _driver.ForeignKeyOnUpdateCascade
+			Case ForeignKeyActionEnum.SetNull : sqlText += About.StringTable.ReadPackedString(87661) & _driver.ForeignKeyOnUpdateSetNull
 		End Select
 		Select Case OnDeleteAction
-			Case ForeignKeyActionEnum.Cascade : sqlText += About.StringTable.ReadPackedString(87661) & _driver.DropTableText
-			Case ForeignKeyActionEnum.SetNull : sqlText += About.StringTable.ReadPackedString(87661) & _driver.CreateIndexText
+			Case ForeignKeyActionEnum.Cascade : sqlText += About.StringTable.ReadPackedString(87661) & _driver.ForeignKeyOnDeleteCascade
+			Case ForeignKeyActionEnum.SetNull : sqlText += About.StringTable.ReadPackedString(87661) & _driver.ForeignKeyOnDeleteSetNull
 		End Select
 
 		Return Me.ExecuteSqlCommand(sqlText, True)
@@ -488,7 +488,7 @@ Partial Public NotInheritable Class Connection
 			.Add(About.StringTable.ReadPackedString(87779), referencedTable)
 		End With
 
-		Dim sqlText As String = ApplyParameterList(_driver.DropIndexText, parameters)
+		Dim sqlText As String = ApplyParameterList(_driver.ForeignKeyDeleteQuery, parameters)
 
 		Return Me.ExecuteSqlCommand(sqlText, True)
 

@@ -46,7 +46,7 @@ Partial Public NotInheritable Class Connection : Implements IDisposable
 			Case SupportsEnum.DatabasePassword : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite
 			Case SupportsEnum.DatabaseRestore : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite OrElse _driver.RestoreQueries.Length > 0
 			Case SupportsEnum.DatabasesList : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite OrElse _driver.DatabasesListQuery.Length > 0
-			Case SupportsEnum.ForeignKeys : Return _driver.ShowTablesText.Length > 0
+			Case SupportsEnum.ForeignKeys : Return _driver.ForeignKeyCreateQuery.Length > 0
 			Case SupportsEnum.Groups : Return _driver.GroupAddQuery.Length > 0 OrElse _driver.ProviderType = ProviderTypeEnum.Access
 			Case SupportsEnum.GroupUsers : Return _driver.UserAddToGroupQueries.Length > 0 OrElse _driver.ProviderType = ProviderTypeEnum.Access
 			Case SupportsEnum.OpenMode : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite
