@@ -380,31 +380,31 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property CreateViewText() As String Implements IConnectionSettings.CreateViewText
+    Public ReadOnly Property ForeignKeysListQuery() As String Implements IConnectionSettings.ForeignKeysListQuery
         Get
             Return ""
         End Get
     End Property
 
-    Public ReadOnly Property DropProcedureText() As String Implements IConnectionSettings.DropProcedureText
+    Public ReadOnly Property ForeignKeysNameColumn() As String Implements IConnectionSettings.ForeignKeysNameColumn
         Get
             Return "Location="
         End Get
     End Property
 
-    Public ReadOnly Property CreateProcedureText() As String Implements IConnectionSettings.CreateProcedureText
+    Public ReadOnly Property ForeignKeysReferenceColumn() As String Implements IConnectionSettings.ForeignKeysReferenceColumn
         Get
             Return "User="
         End Get
     End Property
 
-    Public ReadOnly Property CreateTriggerText() As String Implements IConnectionSettings.CreateTriggerText
+    Public ReadOnly Property ForeignKeysCatalogColumn() As String Implements IConnectionSettings.ForeignKeysCatalogColumn
         Get
             Return String.Empty
         End Get
     End Property
 
-    Public ReadOnly Property DropViewText() As String Implements IConnectionSettings.DropViewText
+    Public ReadOnly Property ForeignKeysTableColumn() As String Implements IConnectionSettings.ForeignKeysTableColumn
         Get
             Return "Password="
         End Get

@@ -148,11 +148,11 @@ Namespace About
   ReadOnly Property ForeignKeyOnDeleteCascade As String
   ReadOnly Property ForeignKeyOnDeleteSetNull As String
   ReadOnly Property ForeignKeyDeleteQuery As String
-  ReadOnly Property CreateViewText As String
-  ReadOnly Property DropViewText As String
-  ReadOnly Property CreateProcedureText As String
-  ReadOnly Property DropProcedureText As String
-  ReadOnly Property CreateTriggerText As String
+  ReadOnly Property ForeignKeysListQuery As String
+  ReadOnly Property ForeignKeysTableColumn As String
+  ReadOnly Property ForeignKeysReferenceColumn As String
+  ReadOnly Property ForeignKeysNameColumn As String
+  ReadOnly Property ForeignKeysCatalogColumn As String
   ReadOnly Property GroupAddQuery As String
   ReadOnly Property GroupDeleteQuery As String
   ReadOnly Property GroupsListQuery As String

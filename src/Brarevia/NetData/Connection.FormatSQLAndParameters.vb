@@ -44,7 +44,7 @@ Partial Public NotInheritable Class Connection
 		Dim bFound As Boolean = False
 
 		Try
-			sSQL = _driver.CreateViewText
+			sSQL = _driver.ForeignKeysListQuery
 
 			If sSQL.Length > 0 Then
 
@@ -55,10 +55,10 @@ Partial Public NotInheritable Class Connection
 				params.Add(StringTable.ReadPackedString(87820), Catalog)
 				params.Add(StringTable.ReadPackedString(84212), TableSimpleName)
 
-				sMainColumn = _driver.DropViewText
-				sTableName = _driver.CreateProcedureText
-				sKeyColumn = _driver.DropProcedureText
-				sTableCatalogColumn = _driver.CreateTriggerText
+				sMainColumn = _driver.ForeignKeysTableColumn
+				sTableName = _driver.ForeignKeysReferenceColumn
+				sKeyColumn = _driver.ForeignKeysNameColumn
+				sTableCatalogColumn = _driver.ForeignKeysCatalogColumn
 
 				If sSQL.StartsWith(StringTable.ReadPackedString(83876)) Then
 					' Text after the leading marker must hold a method name and a parameter list
