@@ -683,43 +683,43 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property WarningPrefix() As String Implements IConnectionSettings.WarningPrefix
+    Public ReadOnly Property ProcedureCreateQuery() As String Implements IConnectionSettings.ProcedureCreateQuery
         Get
             Return " = "
         End Get
     End Property
 
-    Public ReadOnly Property WarningSuffix() As String Implements IConnectionSettings.WarningSuffix
+    Public ReadOnly Property ProcedureCreateParameters() As String Implements IConnectionSettings.ProcedureCreateParameters
         Get
             Return " LIKE "
         End Get
     End Property
 
-    Public ReadOnly Property InfoPrefix() As String Implements IConnectionSettings.InfoPrefix
+    Public ReadOnly Property ProcedureCreateBody() As String Implements IConnectionSettings.ProcedureCreateBody
         Get
             Return " IS NULL"
         End Get
     End Property
 
-    Public ReadOnly Property InfoSuffix() As String Implements IConnectionSettings.InfoSuffix
+    Public ReadOnly Property ProcedureDeleteQuery() As String Implements IConnectionSettings.ProcedureDeleteQuery
         Get
             Return " IS NOT NULL"
         End Get
     End Property
 
-    Public ReadOnly Property TraceHeader() As String Implements IConnectionSettings.TraceHeader
+    Public ReadOnly Property ProceduresListQuery() As String Implements IConnectionSettings.ProceduresListQuery
         Get
             Return "                                    PROCEDURE "
         End Get
     End Property
 
-    Public ReadOnly Property TraceFooter() As String Implements IConnectionSettings.TraceFooter
+    Public ReadOnly Property ProceduresNameColumn() As String Implements IConnectionSettings.ProceduresNameColumn
         Get
             Return "                                    /*RESULT TABLE NAME*/"
         End Get
     End Property
 
-    Public ReadOnly Property LogPrefix() As String Implements IConnectionSettings.LogPrefix
+    Public ReadOnly Property ProceduresCatalogColumn() As String Implements IConnectionSettings.ProceduresCatalogColumn
         Get
             Return "User="
         End Get

@@ -192,13 +192,13 @@ Namespace About
   ReadOnly Property KeywordNames As String()
   ReadOnly Property ErrorPrefix As String
   ReadOnly Property ErrorSuffix As String
-  ReadOnly Property WarningPrefix As String
-  ReadOnly Property WarningSuffix As String
-  ReadOnly Property InfoPrefix As String
-  ReadOnly Property InfoSuffix As String
-  ReadOnly Property TraceHeader As String
-  ReadOnly Property TraceFooter As String
-  ReadOnly Property LogPrefix As String
+  ReadOnly Property ProcedureCreateQuery As String
+  ReadOnly Property ProcedureCreateParameters As String
+  ReadOnly Property ProcedureCreateBody As String
+  ReadOnly Property ProcedureDeleteQuery As String
+  ReadOnly Property ProceduresListQuery As String
+  ReadOnly Property ProceduresNameColumn As String
+  ReadOnly Property ProceduresCatalogColumn As String
   ReadOnly Property LogKeywords As String()
   ReadOnly Property LogFilters As String()
   ''' <summary>

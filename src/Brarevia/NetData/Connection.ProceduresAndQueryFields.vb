@@ -25,9 +25,9 @@ Namespace Brarevia.NetData
         lstFields.Add("PROCEDUREPARAMS", ProcParameters)
 
         'build statement
-        Dim cSQL As String = ApplyParameterList(_driver.WarningPrefix, lstFields)
+        Dim cSQL As String = ApplyParameterList(_driver.ProcedureCreateQuery, lstFields)
 
-        Dim cSchema As String = ApplyOptionalParameters(_driver.WarningSuffix, lstFields)
+        Dim cSchema As String = ApplyOptionalParameters(_driver.ProcedureCreateParameters, lstFields)
 
         ' An empty result from ApplyOptionalParameters adds nothing. The statement is then only
         ' the name and parameter part followed by the procedure text.
@@ -55,12 +55,12 @@ Namespace Brarevia.NetData
         cTempSQL = cTempSQL.Replace(ControlChars.Lf, " "c)
         cTempSQL = cTempSQL.Replace(ControlChars.Cr, " "c)
 
-        ' PAS_SQLTEXT is added only after the WarningPrefix and WarningSuffix templates have been
-        ' applied, so only the InfoPrefix template receives the procedure body. Moving this Add
+        ' PAS_SQLTEXT is added only after the ProcedureCreateQuery and ProcedureCreateParameters templates have been
+        ' applied, so only the ProcedureCreateBody template receives the procedure body. Moving this Add
         ' above those calls would hand the body to the earlier templates as well.
         lstFields.Add("PAS_SQLTEXT", cTempSQL)
 
-        cSQL &= " " & ApplyParameters(_driver.InfoPrefix, lstFields)
+        cSQL &= " " & ApplyParameters(_driver.ProcedureCreateBody, lstFields)
 
         'execute statement
         Return ExecuteSqlCommand(cSQL, True)
@@ -73,7 +73,7 @@ Namespace Brarevia.NetData
     End Function
 
     ''' <summary>
-    ''' Drops ProcName through the InfoSuffix template. Only PROCEDURENAME is available to that
+    ''' Drops ProcName through the ProcedureDeleteQuery template. Only PROCEDURENAME is available to that
     ''' template.
     ''' </summary>
     Public Function ProcedureDelete(ByVal ProcName As String) As Boolean
@@ -85,7 +85,7 @@ Namespace Brarevia.NetData
         lstFields.Add("PROCEDURENAME", ProcName)
 
         'build statement
-        Dim cSQL As String = ApplyParameterList(_driver.InfoSuffix, lstFields)
+        Dim cSQL As String = ApplyParameterList(_driver.ProcedureDeleteQuery, lstFields)
 
         'execute statement
         Return ExecuteSqlCommand(cSQL, True)
@@ -114,7 +114,7 @@ Namespace Brarevia.NetData
     End Function
 
     ''' <summary>
-    ''' Lists procedure names through the TraceHeader template. An empty template means listing is
+    ''' Lists procedure names through the ProceduresListQuery template. An empty template means listing is
     ''' unsupported, and the method throws instead of returning an empty array.
     ''' </summary>
     Public Function ProceduresList(ByVal SchemaName As String) As String()
@@ -130,7 +130,7 @@ Namespace Brarevia.NetData
       Dim cSQL As String = String.Empty
 
       Try
-        cSQL = _driver.TraceHeader
+        cSQL = _driver.ProceduresListQuery
 
         If cSQL.Length > 0 Then
 
@@ -146,10 +146,10 @@ Namespace Brarevia.NetData
           lstFields.Add("PROCEDUREDATABASE", cDatabase)
           lstFields.Add("PROCEDUREOWNER", cOwner)
 
-          ' TraceFooter and LogPrefix are read only after the template check. They go with cOwner
+          ' ProceduresNameColumn and ProceduresCatalogColumn are read only after the template check. They go with cOwner
           ' to GetColumnValues on both paths.
-          cNameColumn = _driver.TraceFooter
-          cCatalogColumn = _driver.LogPrefix
+          cNameColumn = _driver.ProceduresNameColumn
+          cCatalogColumn = _driver.ProceduresCatalogColumn
 
           ' A template starting with "#" is not run as a SQL command. It is read through
           ' OpenSchemaTable with parsed values instead. Both paths pass the resulting table to

@@ -51,7 +51,7 @@ Partial Public NotInheritable Class Connection : Implements IDisposable
 			Case SupportsEnum.GroupUsers : Return _driver.UserAddToGroupQueries.Length > 0 OrElse _driver.ProviderType = ProviderTypeEnum.Access
 			Case SupportsEnum.OpenMode : Return _driver.ProviderType = ProviderTypeEnum.Access OrElse _driver.ProviderType = ProviderTypeEnum.SQLite
 			Case SupportsEnum.OSAuthentication : Return _driver.SupportsOSAuthentication
-			Case SupportsEnum.Procedures : Return _driver.WarningPrefix.Length > 0
+			Case SupportsEnum.Procedures : Return _driver.ProcedureCreateQuery.Length > 0
 			Case SupportsEnum.Schemas : Return _driver.SupportsSchemas
 			Case SupportsEnum.Triggers : Return _driver.TriggerCreateQuery.Length > 0
 			Case SupportsEnum.Users : Return _driver.UserAddQueries.Length > 0 OrElse _driver.ProviderType = ProviderTypeEnum.Access
