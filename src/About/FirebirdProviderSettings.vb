@@ -1072,91 +1072,91 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property CountFunction() As String Implements IConnectionSettings.CountFunction
+    Public ReadOnly Property FieldAddBinaryType() As String Implements IConnectionSettings.FieldAddBinaryType
         Get
             Return " NOT "
         End Get
     End Property
 
-    Public ReadOnly Property NullLiteral() As String Implements IConnectionSettings.NullLiteral
+    Public ReadOnly Property FieldAddBooleanType() As String Implements IConnectionSettings.FieldAddBooleanType
         Get
             Return " LIKE "
         End Get
     End Property
 
-    Public ReadOnly Property LowerFunction() As String Implements IConnectionSettings.LowerFunction
+    Public ReadOnly Property FieldAddDateType() As String Implements IConnectionSettings.FieldAddDateType
         Get
             Return "DROP TABLE "
         End Get
     End Property
 
-    Public ReadOnly Property SubstringFunction() As String Implements IConnectionSettings.SubstringFunction
+    Public ReadOnly Property FieldAddDecimalType() As String Implements IConnectionSettings.FieldAddDecimalType
         Get
             Return "ALTER TABLE "
         End Get
     End Property
 
-    Public ReadOnly Property UpperFunction() As String Implements IConnectionSettings.UpperFunction
+    Public ReadOnly Property FieldAddDoubleType() As String Implements IConnectionSettings.FieldAddDoubleType
         Get
             Return "RECORDS_AFFECTED"
         End Get
     End Property
 
-    Public ReadOnly Property SumFunction() As String Implements IConnectionSettings.SumFunction
+    Public ReadOnly Property FieldAddGuidType() As String Implements IConnectionSettings.FieldAddGuidType
         Get
             Return " ADD "
         End Get
     End Property
 
-    Public ReadOnly Property CurrentTimeFunction() As String Implements IConnectionSettings.CurrentTimeFunction
+    Public ReadOnly Property FieldAddIntegerType() As String Implements IConnectionSettings.FieldAddIntegerType
         Get
             Return " ADD "
         End Get
     End Property
 
-    Public ReadOnly Property CurrentTimestampFunction() As String Implements IConnectionSettings.CurrentTimestampFunction
+    Public ReadOnly Property FieldAddLongType() As String Implements IConnectionSettings.FieldAddLongType
         Get
             Return " MODIFY "
         End Get
     End Property
 
-    Public ReadOnly Property AbsFunction() As String Implements IConnectionSettings.AbsFunction
+    Public ReadOnly Property FieldAddMemoType() As String Implements IConnectionSettings.FieldAddMemoType
         Get
             Return " ALTER COLUMN"
         End Get
     End Property
 
-    Public ReadOnly Property AvgFunction() As String Implements IConnectionSettings.AvgFunction
+    Public ReadOnly Property FieldAddAfterQuery() As String Implements IConnectionSettings.FieldAddAfterQuery
         Get
             Return " ALTER "
         End Get
     End Property
 
-    Public ReadOnly Property MinFunction() As String Implements IConnectionSettings.MinFunction
+    Public ReadOnly Property FieldAddBeforeQuery() As String Implements IConnectionSettings.FieldAddBeforeQuery
         Get
             Return String.Empty
         End Get
     End Property
 
-    Public ReadOnly Property CurrentDateFunction() As String Implements IConnectionSettings.CurrentDateFunction
+    Public ReadOnly Property FieldAddShortType() As String Implements IConnectionSettings.FieldAddShortType
         Get
             Return " AS SELECT * FROM "
         End Get
     End Property
 
-    Public ReadOnly Property LengthFunction() As String Implements IConnectionSettings.LengthFunction
+    Public ReadOnly Property FieldAddSingleType() As String Implements IConnectionSettings.FieldAddSingleType
         Get
             Return ", "
         End Get
     End Property
 
-    Public ReadOnly Property RoundFunction() As String Implements IConnectionSettings.RoundFunction
+    Public ReadOnly Property FieldAddTextType() As String Implements IConnectionSettings.FieldAddTextType
         Get
             Return " =  "
         End Get
     End Property
 
-    Public ReadOnly Property TrimFunction() As String Implements IConnectionSettings.TrimFunction
+    Public ReadOnly Property FieldAddTimeType() As String Implements IConnectionSettings.FieldAddTimeType
         Get
             Return " = "
         End Get
@@ -1271,13 +1271,13 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property AllowedValues() As String() Implements IConnectionSettings.AllowedValues
+    Public ReadOnly Property FieldAddQueries() As String() Implements IConnectionSettings.FieldAddQueries
         Get
             Return New String() {"SHOW PROCEDURES"}
         End Get
     End Property
 
-    Public ReadOnly Property DefaultValues() As String() Implements IConnectionSettings.DefaultValues
+    Public ReadOnly Property FieldDeleteQueries() As String() Implements IConnectionSettings.FieldDeleteQueries
         Get
             Return New String() {"Table_Type = 'TABLE' OR Table_Type = 'VIEW'"}
         End Get

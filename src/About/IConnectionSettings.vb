@@ -111,21 +111,21 @@ Namespace About
   ReadOnly Property SqlTrimLeft As String
   ReadOnly Property SqlTrimRight As String
   ReadOnly Property FalseLiteral As String
-  ReadOnly Property NullLiteral As String
-  ReadOnly Property CurrentDateFunction As String
-  ReadOnly Property CurrentTimeFunction As String
-  ReadOnly Property CurrentTimestampFunction As String
-  ReadOnly Property LengthFunction As String
-  ReadOnly Property SubstringFunction As String
-  ReadOnly Property UpperFunction As String
-  ReadOnly Property LowerFunction As String
-  ReadOnly Property TrimFunction As String
-  ReadOnly Property RoundFunction As String
-  ReadOnly Property AbsFunction As String
-  ReadOnly Property CountFunction As String
-  ReadOnly Property SumFunction As String
-  ReadOnly Property AvgFunction As String
-  ReadOnly Property MinFunction As String
+  ReadOnly Property FieldAddBooleanType As String
+  ReadOnly Property FieldAddShortType As String
+  ReadOnly Property FieldAddIntegerType As String
+  ReadOnly Property FieldAddLongType As String
+  ReadOnly Property FieldAddSingleType As String
+  ReadOnly Property FieldAddDecimalType As String
+  ReadOnly Property FieldAddDoubleType As String
+  ReadOnly Property FieldAddDateType As String
+  ReadOnly Property FieldAddTimeType As String
+  ReadOnly Property FieldAddTextType As String
+  ReadOnly Property FieldAddMemoType As String
+  ReadOnly Property FieldAddBinaryType As String
+  ReadOnly Property FieldAddGuidType As String
+  ReadOnly Property FieldAddAfterQuery As String
+  ReadOnly Property FieldAddBeforeQuery As String
   ReadOnly Property BackupPerTable As Boolean
   ReadOnly Property BackupPipePaths As Boolean
   ReadOnly Property BackupQueries As String()
@@ -208,8 +208,8 @@ Namespace About
   ReadOnly Property FormattedValue(ByVal procedureName As String, ByVal databasePath As String) As String
   ReadOnly Property RowLimitText As String
   ReadOnly Property RowOffsetText As String
-  ReadOnly Property AllowedValues As String()
-  ReadOnly Property DefaultValues As String()
+  ReadOnly Property FieldAddQueries As String()
+  ReadOnly Property FieldDeleteQueries As String()
   ReadOnly Property TablesListQuery As String
   ReadOnly Property TablesNameColumn As String
   ReadOnly Property TablesCatalogColumn As String

@@ -34,7 +34,7 @@ Partial Public NotInheritable Class Connection
                 ' Each type template can hold a size placeholder that is replaced by ColumnSize. A
                 ' leading marker on the template sets bIsForeignKey and is stripped before the
                 ' template is used.
-                sTemp = _driver.CurrentDateFunction.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
+                sTemp = _driver.FieldAddShortType.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
                 If sTemp.StartsWith(StringTable.ReadPackedString(83876)) Then
                     sTemp = sTemp.Substring(1)
                     bIsForeignKey = True
@@ -57,8 +57,8 @@ Partial Public NotInheritable Class Connection
                         ' These two statements are only built here. sNonnullConstrainName runs
                         ' before the column is added and sForeignKeyConstrainName runs after the
                         ' driver's statement list.
-                        sNonnullConstrainName = ApplyParameterValues(_driver.MinFunction, ListDictionary)
-                        sForeignKeyConstrainName = ApplyParameterValues(_driver.AvgFunction, ListDictionary)
+                        sNonnullConstrainName = ApplyParameterValues(_driver.FieldAddBeforeQuery, ListDictionary)
+                        sForeignKeyConstrainName = ApplyParameterValues(_driver.FieldAddAfterQuery, ListDictionary)
                     End If
                     Dim sShortAutoParts() As String
                     sShortAutoParts = Split(sTemp, StringTable.ReadPackedString(79))
@@ -90,7 +90,7 @@ Partial Public NotInheritable Class Connection
                     sSQL.Append(FormatSqlValue(ColumnType, FieldAllowDBNull, DefaultValue))
                 End If
             Case NetData.DataTypeEnum.dtInteger
-                sTemp = _driver.CurrentTimeFunction.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
+                sTemp = _driver.FieldAddIntegerType.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
                 If sTemp.StartsWith(StringTable.ReadPackedString(83876)) Then
                     sTemp = sTemp.Substring(1)
                     bIsForeignKey = True
@@ -107,8 +107,8 @@ Partial Public NotInheritable Class Connection
                         End If
                     End If
                     If bIsForeignKey Then
-                        sNonnullConstrainName = ApplyParameterValues(_driver.MinFunction, ListDictionary)
-                        sForeignKeyConstrainName = ApplyParameterValues(_driver.AvgFunction, ListDictionary)
+                        sNonnullConstrainName = ApplyParameterValues(_driver.FieldAddBeforeQuery, ListDictionary)
+                        sForeignKeyConstrainName = ApplyParameterValues(_driver.FieldAddAfterQuery, ListDictionary)
                     End If
                     Dim sIntegerAutoParts() As String
                     sIntegerAutoParts = Split(sTemp, StringTable.ReadPackedString(79))
@@ -131,7 +131,7 @@ Partial Public NotInheritable Class Connection
                     sSQL.Append(FormatSqlValue(ColumnType, FieldAllowDBNull, DefaultValue))
                 End If
             Case NetData.DataTypeEnum.dtLong
-                sTemp = _driver.CurrentTimestampFunction.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
+                sTemp = _driver.FieldAddLongType.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
                 If sTemp.StartsWith(StringTable.ReadPackedString(83876)) Then
                     sTemp = sTemp.Substring(1)
                     bIsForeignKey = True
@@ -148,8 +148,8 @@ Partial Public NotInheritable Class Connection
                         End If
                     End If
                     If bIsForeignKey Then
-                        sNonnullConstrainName = ApplyParameterValues(_driver.MinFunction, ListDictionary)
-                        sForeignKeyConstrainName = ApplyParameterValues(_driver.AvgFunction, ListDictionary)
+                        sNonnullConstrainName = ApplyParameterValues(_driver.FieldAddBeforeQuery, ListDictionary)
+                        sForeignKeyConstrainName = ApplyParameterValues(_driver.FieldAddAfterQuery, ListDictionary)
                     End If
                     Dim sLongAutoParts() As String
                     sLongAutoParts = Split(sTemp, StringTable.ReadPackedString(79))
@@ -172,36 +172,36 @@ Partial Public NotInheritable Class Connection
                     sSQL.Append(FormatSqlValue(ColumnType, FieldAllowDBNull, DefaultValue))
                 End If
             Case NetData.DataTypeEnum.dtSingle
-                sTemp = _driver.LengthFunction.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
+                sTemp = _driver.FieldAddSingleType.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
                 sSQL.Append(StringTable.ReadPackedString(87661) & sTemp)
                 sSQL.Append(FormatSqlValue(ColumnType, FieldAllowDBNull, DefaultValue))
             Case NetData.DataTypeEnum.dtDecimal
-                sTemp = _driver.SubstringFunction.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
+                sTemp = _driver.FieldAddDecimalType.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
                 sSQL.Append(StringTable.ReadPackedString(87661) & sTemp)
                 sSQL.Append(FormatSqlValue(ColumnType, FieldAllowDBNull, DefaultValue))
             Case NetData.DataTypeEnum.dtDouble
-                sTemp = _driver.UpperFunction.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
+                sTemp = _driver.FieldAddDoubleType.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
                 sSQL.Append(StringTable.ReadPackedString(87661) & sTemp)
                 sSQL.Append(FormatSqlValue(ColumnType, FieldAllowDBNull, DefaultValue))
             Case NetData.DataTypeEnum.dtDate
-                sTemp = _driver.LowerFunction.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
+                sTemp = _driver.FieldAddDateType.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
                 sSQL.Append(StringTable.ReadPackedString(87661) & sTemp)
                 sSQL.Append(FormatSqlValue(ColumnType, FieldAllowDBNull, DefaultValue))
             Case NetData.DataTypeEnum.dtTime
-                sTemp = _driver.TrimFunction.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
+                sTemp = _driver.FieldAddTimeType.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
                 sSQL.Append(StringTable.ReadPackedString(87661) & sTemp)
                 sSQL.Append(FormatSqlValue(ColumnType, FieldAllowDBNull, DefaultValue))
             Case NetData.DataTypeEnum.dtBoolean
-                sTemp = _driver.NullLiteral.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
+                sTemp = _driver.FieldAddBooleanType.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
                 sSQL.Append(StringTable.ReadPackedString(87661) & sTemp)
                 sSQL.Append(FormatSqlValue(ColumnType, FieldAllowDBNull, DefaultValue))
             Case NetData.DataTypeEnum.dtText
                 ' Sizes from 1 through 255 use one template. Zero, negative and larger sizes all
                 ' fall through to the other template, which is the same one dtMemo uses.
                 If ColumnSize >= 1 AndAlso ColumnSize <= 255 Then
-                    sTemp = _driver.RoundFunction.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
+                    sTemp = _driver.FieldAddTextType.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
                 Else
-                    sTemp = _driver.AbsFunction.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
+                    sTemp = _driver.FieldAddMemoType.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
                 End If
                 Dim sOutSQL() As String
                 sOutSQL = Split(sTemp, StringTable.ReadPackedString(79))
@@ -218,7 +218,7 @@ Partial Public NotInheritable Class Connection
                 End If
                 sSQL.Append(FormatSqlValue(ColumnType, FieldAllowDBNull, DefaultValue))
             Case NetData.DataTypeEnum.dtMemo
-                sTemp = _driver.AbsFunction.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
+                sTemp = _driver.FieldAddMemoType.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
                 Dim sOutSQL1() As String
                 sOutSQL1 = Split(sTemp, StringTable.ReadPackedString(79))
                 If sOutSQL1.Length = 2 Then
@@ -233,24 +233,24 @@ Partial Public NotInheritable Class Connection
                 sSQL.Append(FormatSqlValue(ColumnType, FieldAllowDBNull, DefaultValue))
             Case NetData.DataTypeEnum.dtGuid
                 ' This is the only type whose template does not receive ColumnSize.
-                sTemp = _driver.SumFunction
+                sTemp = _driver.FieldAddGuidType
                 sSQL.Append(StringTable.ReadPackedString(87661) & sTemp)
                 sSQL.Append(FormatSqlValue(ColumnType, FieldAllowDBNull, DefaultValue))
             Case NetData.DataTypeEnum.dtBinary
-                sTemp = _driver.CountFunction.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
+                sTemp = _driver.FieldAddBinaryType.Replace(StringTable.ReadPackedString(95317), ColumnSize.ToString)
                 sSQL.Append(StringTable.ReadPackedString(87661) & sTemp)
                 sSQL.Append(FormatSqlValue(ColumnType, FieldAllowDBNull, DefaultValue))
             Case Else
                 Throw New Exception(StringTable.ReadPackedString(95451) & FieldName & StringTable.ReadPackedString(1562))
         End Select
         ' The field entry is replaced by the field name followed by the column definition, so the
-        ' templates in AllowedValues receive the complete column clause.
+        ' templates in FieldAddQueries receive the complete column clause.
         ListDictionary.Clear()
         ListDictionary.Add(StringTable.ReadPackedString(84212), sTableName)
         ListDictionary.Add(StringTable.ReadPackedString(89075), sFieldName & sSQL.ToString)
 
         ' Execution order: the non-null statement, then the default statement, then each
-        ' AllowedValues template, then the foreign key statement. A failure at any step stops
+        ' FieldAddQueries template, then the foreign key statement. A failure at any step stops
         ' everything after it.
         If sNonnullConstrainName.Length > 0 Then
             If Not ExecuteSqlCommand(sNonnullConstrainName, True) Then
@@ -262,7 +262,7 @@ Partial Public NotInheritable Class Connection
         ' is never added.
         If sDefaultConstrainName.Length <= 0 OrElse ExecuteSqlCommand(sDefaultConstrainName, True) Then
             sSQL.Length = 0
-            sTempSQL = _driver.AllowedValues
+            sTempSQL = _driver.FieldAddQueries
             For i As Integer = 0 To sTempSQL.Length - 1
                 sSQL.Length = 0
                 sSQL.Append(ApplyParameters(sTempSQL(i), ListDictionary))
@@ -287,7 +287,7 @@ Partial Public NotInheritable Class Connection
 
     ''' <summary>
     ''' Drops FieldName from TableName by running each statement template in the driver's
-    ''' DefaultValues in order. The names are put into the templates as passed, without FormatSQL.
+    ''' FieldDeleteQueries in order. The names are put into the templates as passed, without FormatSQL.
     ''' </summary>
     Public Function TableFieldDelete(ByVal TableName As String, ByVal FieldName As String) As Boolean
         Dim bReturn As Boolean = False
@@ -298,7 +298,7 @@ Partial Public NotInheritable Class Connection
         ListDictionary.Add(StringTable.ReadPackedString(84212), TableName)
         ListDictionary.Add(StringTable.ReadPackedString(89075), FieldName)
         Dim sTempSQL() As String
-        sTempSQL = _driver.DefaultValues
+        sTempSQL = _driver.FieldDeleteQueries
         For i As Integer = 0 To sTempSQL.Length - 1
             Dim sResult As String
             sResult = ApplyParameterList(sTempSQL(i), ListDictionary)
