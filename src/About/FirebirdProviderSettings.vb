@@ -976,13 +976,13 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property ProcedureParameter() As String Implements IConnectionSettings.ProcedureParameter
+    Public ReadOnly Property AutoIncrementExistQuery() As String Implements IConnectionSettings.AutoIncrementExistQuery
         Get
             Return "NUMERIC"
         End Get
     End Property
 
-    Public ReadOnly Property ParameterDirection() As String Implements IConnectionSettings.ParameterDirection
+    Public ReadOnly Property AutoIncrementDropQuery() As String Implements IConnectionSettings.AutoIncrementDropQuery
         Get
             Return "COUNTER GENERATED ALWAYS AS IDENTITY"
         End Get
@@ -1241,7 +1241,7 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property LogFilters() As String() Implements IConnectionSettings.LogFilters
+    Public ReadOnly Property TableDeleteQueries() As String() Implements IConnectionSettings.TableDeleteQueries
         Get
             Return New String() {"CREATE OR ALTER PROCEDURE", "CREATE PROCEDURE"}
         End Get

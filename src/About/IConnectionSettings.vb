@@ -87,8 +87,8 @@ Namespace About
   ReadOnly Property SqlConcatenate3 As String
   ReadOnly Property GroupExpression As String
   ReadOnly Property AggregateName As String
-  ReadOnly Property ProcedureParameter As String
-  ReadOnly Property ParameterDirection As String
+  ReadOnly Property AutoIncrementExistQuery As String
+  ReadOnly Property AutoIncrementDropQuery As String
   ReadOnly Property SqlDay As String
   ReadOnly Property SqlWeek As String
   ReadOnly Property SqlMonth As String
@@ -200,7 +200,7 @@ Namespace About
   ReadOnly Property ProceduresNameColumn As String
   ReadOnly Property ProceduresCatalogColumn As String
   ReadOnly Property LogKeywords As String()
-  ReadOnly Property LogFilters As String()
+  ReadOnly Property TableDeleteQueries As String()
   ''' <summary>
   ''' Takes a procedure name and a database path and returns text; the path format is not fixed by
   ''' this contract.

@@ -328,7 +328,7 @@ Partial Public NotInheritable Class Connection
     'funzione che verifica l'esistenza di un indice sulla propria tabella
     Dim iRit As Boolean = False
 
-    Dim sSQL As String = _driver.ProcedureParameter
+    Dim sSQL As String = _driver.AutoIncrementExistQuery
 
     ' An empty template means no query is run and the result is False.
     If sSQL.Length > 0 Then
@@ -362,10 +362,10 @@ Partial Public NotInheritable Class Connection
     ' When RecordExists finds nothing, nothing runs and the result is True. When it finds
     ' something but the template is empty, the result is False.
     If RecordExists(TableName, IndexName) Then
-      If _driver.ParameterDirection.Length > 0 Then
+      If _driver.AutoIncrementDropQuery.Length > 0 Then
         ' Each piece is run as a separate statement. Pieces starting with the marker run without
         ' it and their result is ignored; any other failure stops at once with False.
-        Dim iFlds() As String = Split(_driver.ParameterDirection, StringTable.ReadPackedString(79))
+        Dim iFlds() As String = Split(_driver.AutoIncrementDropQuery, StringTable.ReadPackedString(79))
         For I As Integer = 0 To iFlds.Length - 1
           Dim FDDL As String = iFlds(I)
           FDDL = FDDL.Replace(StringTable.ReadPackedString(84212), FormatSQL(TableName, True))

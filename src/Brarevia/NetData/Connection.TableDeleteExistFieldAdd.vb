@@ -9,8 +9,8 @@ Partial Public NotInheritable Class Connection
 
         Dim _Fields As New Fields
 
-        If _driver.ProcedureParameter.Length > 0 Then
-            If _driver.ParameterDirection.Length > 0 Then
+        If _driver.AutoIncrementExistQuery.Length > 0 Then
+            If _driver.AutoIncrementDropQuery.Length > 0 Then
                 ' The field list is read before the drop because the table's fields cannot be read
                 ' once it is gone, and the auto-increment cleanup below needs them. If no list
                 ' comes back, Exit Function returns False and nothing is dropped.
@@ -24,8 +24,8 @@ Partial Public NotInheritable Class Connection
         lstParams.Add("TABLE NAME", TableName)
         lstParams.Add("SERVER NAME", _userName)
 
-        Dim asStatements() As String = _driver.LogFilters
-        ' The first LogFilters entry is the drop statement, so LogFilters must hold at least one
+        Dim asStatements() As String = _driver.TableDeleteQueries
+        ' The first TableDeleteQueries entry is the drop statement, so TableDeleteQueries must hold at least one
         ' entry.
         Dim sSqlString As String = ApplyParameterList(asStatements(0), lstParams)
 
@@ -33,8 +33,8 @@ Partial Public NotInheritable Class Connection
             Return False
         End If
 
-        If _driver.ProcedureParameter.Length > 0 Then
-            If _driver.ParameterDirection.Length > 0 Then
+        If _driver.AutoIncrementExistQuery.Length > 0 Then
+            If _driver.AutoIncrementDropQuery.Length > 0 Then
                 For Each _Field As Field In _Fields
                     If _Field.AutoIncrement Then
                         Dim sFieldName As String = String.Empty

@@ -45,8 +45,8 @@ Partial Public NotInheritable Class Connection
                     ' Conditional statements run only when both of these driver settings are
                     ' non-empty. If they fail, the method returns False before any column SQL is
                     ' built.
-                    If _driver.ProcedureParameter.Length > 0 Then
-                        If _driver.ParameterDirection.Length > 0 Then
+                    If _driver.AutoIncrementExistQuery.Length > 0 Then
+                        If _driver.AutoIncrementDropQuery.Length > 0 Then
                             If Not ExecuteConditionalStatements(TableName, FieldName) Then
                                 bResult = False
                                 Return bResult
@@ -98,8 +98,8 @@ Partial Public NotInheritable Class Connection
                     bIsForeignKey = False
                 End If
                 If AutoNumerable Then
-                    If _driver.ProcedureParameter.Length > 0 Then
-                        If _driver.ParameterDirection.Length > 0 Then
+                    If _driver.AutoIncrementExistQuery.Length > 0 Then
+                        If _driver.AutoIncrementDropQuery.Length > 0 Then
                             If Not ExecuteConditionalStatements(TableName, FieldName) Then
                                 bResult = False
                                 Return bResult
@@ -139,8 +139,8 @@ Partial Public NotInheritable Class Connection
                     bIsForeignKey = False
                 End If
                 If AutoNumerable Then
-                    If _driver.ProcedureParameter.Length > 0 Then
-                        If _driver.ParameterDirection.Length > 0 Then
+                    If _driver.AutoIncrementExistQuery.Length > 0 Then
+                        If _driver.AutoIncrementDropQuery.Length > 0 Then
                             If Not ExecuteConditionalStatements(TableName, FieldName) Then
                                 bResult = False
                                 Return bResult
@@ -310,8 +310,8 @@ Partial Public NotInheritable Class Connection
                 ' with this prefix trigger the conditional statements, and only when both driver
                 ' settings are non-empty.
                 If sResult.ToUpper.StartsWith(StringTable.ReadPackedString(95556)) Then
-                    If _driver.ProcedureParameter.Length > 0 Then
-                        If _driver.ParameterDirection.Length > 0 Then
+                    If _driver.AutoIncrementExistQuery.Length > 0 Then
+                        If _driver.AutoIncrementDropQuery.Length > 0 Then
                             If Not ExecuteConditionalStatements(TableName, FieldName) Then
                                 bReturn = False
                                 Return bReturn

@@ -19,7 +19,7 @@ Partial Public NotInheritable Class Connection
 		If (Me._driver.TableRenameQuery.Length > 0) Then
 			Dim lSentenciaSQL As String = Me._driver.TableRenameSequenceQuery
 			If (lSentenciaSQL.Length > 0) Then
-				If (Me._driver.ProcedureParameter.Length > 0) Then
+				If (Me._driver.AutoIncrementExistQuery.Length > 0) Then
 					Dim lFields As Fields = Me.TableFieldsList(OldTableName, True, True)
 					If (lFields Is Nothing) Then
 						Return False
