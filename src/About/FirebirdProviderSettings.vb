@@ -1283,19 +1283,19 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property RowLimitText() As String Implements IConnectionSettings.RowLimitText
+    Public ReadOnly Property InsertSelectQuery() As String Implements IConnectionSettings.InsertSelectQuery
         Get
-            ' Looks up the trigger named C_PUBLIC, which is the name RowOffsetText creates. The
+            ' Looks up the trigger named C_PUBLIC, which is the name InsertSelectWhere creates. The
             ' two strings must keep the same trigger name.
             Return "select * from rdb$triggers where rdb$trigger_name='C_PUBLIC'"
         End Get
     End Property
 
-    Public ReadOnly Property RowOffsetText() As String Implements IConnectionSettings.RowOffsetText
+    Public ReadOnly Property InsertSelectWhere() As String Implements IConnectionSettings.InsertSelectWhere
         Get
             ' Each doubled quote inside this VB literal reaches the SQL as a single double-quote.
             ' For example, ""SYSTEM"" becomes "SYSTEM". The trigger name c_public matches the name
-            ' RowLimitText searches for.
+            ' InsertSelectQuery searches for.
             Return "create trigger c_public on secsys.v$transaction for connect as begin if (not context('""SYSTEM""','""E_PUBLIC""') is null) then begin exception c_public set context('""SYSTEM""','""C_PUBLIC""', 'SI'); end end"
         End Get
     End Property

@@ -206,8 +206,8 @@ Namespace About
   ''' this contract.
   ''' </summary>
   ReadOnly Property FormattedValue(ByVal procedureName As String, ByVal databasePath As String) As String
-  ReadOnly Property RowLimitText As String
-  ReadOnly Property RowOffsetText As String
+  ReadOnly Property InsertSelectQuery As String
+  ReadOnly Property InsertSelectWhere As String
   ReadOnly Property FieldAddQueries As String()
   ReadOnly Property FieldDeleteQueries As String()
   ReadOnly Property TablesListQuery As String

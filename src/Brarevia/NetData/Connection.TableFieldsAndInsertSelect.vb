@@ -723,10 +723,10 @@ Partial Public NotInheritable Class Connection
         Dim sSQL As String
         Dim sWHERE As String
 
-        ' RowLimitText supplies the main statement, while RowOffsetText builds an optional tail
+        ' InsertSelectQuery supplies the main statement, while InsertSelectWhere builds an optional tail
         ' from the same values that may come back empty.
-        sSQL = ApplyParameterList(_driver.RowLimitText, param)
-        sWHERE = ApplyOptionalParameters(_driver.RowOffsetText, param)
+        sSQL = ApplyParameterList(_driver.InsertSelectQuery, param)
+        sWHERE = ApplyOptionalParameters(_driver.InsertSelectWhere, param)
 
         ' The tail is appended only when it is not empty.
         If (sWHERE.Length > 0) Then
@@ -894,8 +894,8 @@ Partial Public NotInheritable Class Connection
             Dim sSQL As String
             Dim sWHERE As String
 
-            sSQL = ApplyParameterList(_driver.RowLimitText, param)
-            sWHERE = ApplyOptionalParameters(_driver.RowOffsetText, param)
+            sSQL = ApplyParameterList(_driver.InsertSelectQuery, param)
+            sWHERE = ApplyOptionalParameters(_driver.InsertSelectWhere, param)
 
             If (Not (String.IsNullOrEmpty(sWHERE))) Then
                 sSQL = sSQL & StringTable.ReadPackedString(83577) & sWHERE
