@@ -958,13 +958,13 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property GroupExpression() As String Implements IConnectionSettings.GroupExpression
+    Public ReadOnly Property TextEscapeChars() As String Implements IConnectionSettings.TextEscapeChars
         Get
             Return String.Empty
         End Get
     End Property
 
-    Public ReadOnly Property AggregateName() As String Implements IConnectionSettings.AggregateName
+    Public ReadOnly Property EscapedTextPrefix() As String Implements IConnectionSettings.EscapedTextPrefix
         Get
             Return String.Empty
         End Get
@@ -1406,7 +1406,7 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property ServerVersion() As String Implements IConnectionSettings.ServerVersion
+    Public ReadOnly Property UnicodeTextPrefix() As String Implements IConnectionSettings.UnicodeTextPrefix
         Get
             Return String.Empty
         End Get

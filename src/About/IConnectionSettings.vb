@@ -50,7 +50,7 @@ Namespace About
   ReadOnly Property RequiresSystemDatabase As Boolean
   ReadOnly Property TableAliasPrefix As String
   ReadOnly Property SupportsUnicode As Boolean
-  ReadOnly Property ServerVersion As String
+  ReadOnly Property UnicodeTextPrefix As String
   ReadOnly Property ClientVersion As String
   Property ExtraOptions As String
   ''' <summary>
@@ -85,8 +85,8 @@ Namespace About
   ReadOnly Property SqlAbs As String
   ReadOnly Property SqlConcatenate2 As String
   ReadOnly Property SqlConcatenate3 As String
-  ReadOnly Property GroupExpression As String
-  ReadOnly Property AggregateName As String
+  ReadOnly Property TextEscapeChars As String
+  ReadOnly Property EscapedTextPrefix As String
   ReadOnly Property AutoIncrementExistQuery As String
   ReadOnly Property AutoIncrementDropQuery As String
   ReadOnly Property SqlDay As String

@@ -104,9 +104,9 @@ Namespace Brarevia.NetData
                                     ' the string on the last character.
                                     If i < iEnd Then
                                         ' Each comparison is against a single character, so only a
-                                        ' one-character ServerVersion or AggregateName can match
+                                        ' one-character UnicodeTextPrefix or EscapedTextPrefix can match
                                         ' here.
-                                        If _driver.SupportsUnicode AndAlso (_driver.ServerVersion.Length > 0 AndAlso _driver.ServerVersion.Equals(sChar)) OrElse (_driver.AggregateName.Length > 0 AndAlso _driver.AggregateName.Equals(sChar)) Then
+                                        If _driver.SupportsUnicode AndAlso (_driver.UnicodeTextPrefix.Length > 0 AndAlso _driver.UnicodeTextPrefix.Equals(sChar)) OrElse (_driver.EscapedTextPrefix.Length > 0 AndAlso _driver.EscapedTextPrefix.Equals(sChar)) Then
                                             ' sPrec starts empty, so a candidate character at
                                             ' position 0 is never exempted.
                                             If (sPrec.Equals(" ") OrElse (sPrec.Equals(",") OrElse (sPrec.Equals("(") OrElse (sPrec.Equals("?") OrElse (sPrec.Equals("=") OrElse (sPrec.Equals("<") OrElse sPrec.Equals(">"))))))) Then
@@ -240,30 +240,30 @@ Namespace Brarevia.NetData
                     ' Line breaks are dropped, not replaced by spaces: "a" & vbCrLf & "b" becomes
                     ' "ab". Each APEX becomes two apostrophes.
                     sret = sret.Replace(vbCrLf, String.Empty).Replace(APEX, New String(Chr(39), 2))
-                    If _driver.GroupExpression.Length > 0 Then
-                        ' Every character listed in GroupExpression that occurs in the value is
+                    If _driver.TextEscapeChars.Length > 0 Then
+                        ' Every character listed in TextEscapeChars that occurs in the value is
                         ' doubled, and bDoubled records that at least one was.
-                        For i As Integer = 0 To _driver.GroupExpression.Length - 1
-                            Dim value As String = _driver.GroupExpression.Substring(i, 1)
+                        For i As Integer = 0 To _driver.TextEscapeChars.Length - 1
+                            Dim value As String = _driver.TextEscapeChars.Substring(i, 1)
                             If sret.Contains(value) Then
                                 bDoubled = True
                                 sret = sret.Replace(value, New String(CChar(value), 2))
                             End If
                         Next
                     End If
-                    ' A ServerVersion prefix takes precedence, and Exit Select skips the plain
-                    ' quoting at the end, so AggregateName is never applied as well.
+                    ' A UnicodeTextPrefix prefix takes precedence, and Exit Select skips the plain
+                    ' quoting at the end, so EscapedTextPrefix is never applied as well.
                     If _driver.SupportsUnicode Then
-                        If _driver.ServerVersion.Length > 0 Then
-                            sret = _driver.ServerVersion & APEX & sret & APEX
+                        If _driver.UnicodeTextPrefix.Length > 0 Then
+                            sret = _driver.UnicodeTextPrefix & APEX & sret & APEX
                             Exit Select
                         End If
                     End If
-                    ' AggregateName is prefixed only when a GroupExpression character was actually
+                    ' EscapedTextPrefix is prefixed only when a TextEscapeChars character was actually
                     ' doubled.
                     If bDoubled Then
-                        If _driver.AggregateName.Length > 0 Then
-                            sret = _driver.AggregateName & APEX & sret & APEX
+                        If _driver.EscapedTextPrefix.Length > 0 Then
+                            sret = _driver.EscapedTextPrefix & APEX & sret & APEX
                             Exit Select
                         End If
                     End If
