@@ -142,7 +142,7 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property TableNames() As String() Implements IConnectionSettings.TableNames
+    Public ReadOnly Property ConnectionStringProperties() As String() Implements IConnectionSettings.ConnectionStringProperties
         Get
             ' Dim tokens(17) allocates 18 slots, indexes 0 to 17, because VB gives the upper
             ' bound, not the length. Adding a token means raising the bound; otherwise the new
@@ -179,7 +179,7 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property ProcedureNames() As String Implements IConnectionSettings.ProcedureNames
+    Public ReadOnly Property UnicodeOptionValues() As String Implements IConnectionSettings.UnicodeOptionValues
         Get
             Return "Firebird IB / FireBird"
         End Get
@@ -1066,7 +1066,7 @@ Friend Class FirebirdProviderSettings
         End Get
     End Property
 
-    Public ReadOnly Property FalseLiteral() As String Implements IConnectionSettings.FalseLiteral
+    Public ReadOnly Property ServerDateTimeExpression() As String Implements IConnectionSettings.ServerDateTimeExpression
         Get
             Return "logged out"
         End Get

@@ -64,12 +64,12 @@ Namespace About
   ReadOnly Property SupportsAuthentication As Boolean
   ReadOnly Property SupportsSchemas As Boolean
   ReadOnly Property IsPooled As Boolean
-  ReadOnly Property TableNames As String()
+  ReadOnly Property ConnectionStringProperties As String()
   ReadOnly Property ViewNames As String()
   ''' <summary>
-  ''' Returns one String, unlike the String() of TableNames and ViewNames.
+  ''' Returns one String, unlike the String() of ConnectionStringProperties and ViewNames.
   ''' </summary>
-  ReadOnly Property ProcedureNames As String
+  ReadOnly Property UnicodeOptionValues As String
   ReadOnly Property SqlCastBoolean As String
   ReadOnly Property SqlCastShort As String
   ReadOnly Property SqlCastInteger As String
@@ -110,7 +110,7 @@ Namespace About
   ReadOnly Property SqlTrim As String
   ReadOnly Property SqlTrimLeft As String
   ReadOnly Property SqlTrimRight As String
-  ReadOnly Property FalseLiteral As String
+  ReadOnly Property ServerDateTimeExpression As String
   ReadOnly Property FieldAddBooleanType As String
   ReadOnly Property FieldAddShortType As String
   ReadOnly Property FieldAddIntegerType As String

@@ -492,7 +492,7 @@ Partial Public NotInheritable Class Connection
 
 	Public Function GetServerDateTime() As Date
 
-		Dim result As Object = ExecuteScalarInternal(StringTable.ReadPackedString(83549) & _driver.FalseLiteral, True, True)
+		Dim result As Object = ExecuteScalarInternal(StringTable.ReadPackedString(83549) & _driver.ServerDateTimeExpression, True, True)
 
 		' If the scalar is not a date, the local clock is returned instead of server time.
 		If IsDate(result) Then

@@ -366,7 +366,7 @@ Public NotInheritable Class ConnectionStringBuild
             Me.bUnicode = bUnicode
             ' Clearing first stops a reload from duplicating properties.
             listProperties.Clear()
-            For Each sDriverProperty As String In oDriver.TableNames
+            For Each sDriverProperty As String In oDriver.ConnectionStringProperties
                 Dim sStrings As String() = Strings.Split(sDriverProperty, StringTable.ReadPackedString(2381), -1, CompareMethod.Binary)
                 ' Each entry must have at least three parts: key, value and type code, or it
                 ' throws IndexOutOfRangeException. The enum cast is unchecked, so an unknown code
@@ -471,20 +471,20 @@ Public NotInheritable Class ConnectionStringBuild
                             sValue = StringTable.ReadPackedString(890)
                         End If
                     End If
-                ' ProcedureNames holds two parts. Part 1 is used when Unicode is on and part 0
+                ' UnicodeOptionValues holds two parts. Part 1 is used when Unicode is on and part 0
                 ' when it is off. If the text has no separator, Unicode mode throws
                 ' IndexOutOfRangeException.
                 Case StringTable.ReadPackedString(2167)
                     If (bUnicode) Then
-                        If (Me.oDriver.ProcedureNames.Length = 0) Then
+                        If (Me.oDriver.UnicodeOptionValues.Length = 0) Then
                             sValue = StringTable.ReadPackedString(2378)
                         Else
-                            sValue = Strings.Split(Me.oDriver.ProcedureNames, StringTable.ReadPackedString(2381), -1, CompareMethod.Binary)(1)
+                            sValue = Strings.Split(Me.oDriver.UnicodeOptionValues, StringTable.ReadPackedString(2381), -1, CompareMethod.Binary)(1)
                         End If
-                    ElseIf (Me.oDriver.ProcedureNames.Length = 0) Then
+                    ElseIf (Me.oDriver.UnicodeOptionValues.Length = 0) Then
                         sValue = StringTable.ReadPackedString(2384)
                     Else
-                        sValue = Strings.Split(Me.oDriver.ProcedureNames, StringTable.ReadPackedString(2381), -1, CompareMethod.Binary)(0)
+                        sValue = Strings.Split(Me.oDriver.UnicodeOptionValues, StringTable.ReadPackedString(2381), -1, CompareMethod.Binary)(0)
                     End If
                 Case Else
                     sValue = oCsp.Value
