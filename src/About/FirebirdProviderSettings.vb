@@ -19,11 +19,11 @@ Friend Class FirebirdProviderSettings
     Private defaultSchemaNameValue As String = String.Empty
     ''' <summary>
     ''' Holds only drivers added by the constructor. Its order decides which entry wins when several
-    ''' share a name in SetConnectionOption.
+    ''' share a name in SelectDriver.
     ''' </summary>
     Private drivers As New List(Of DataDriver)
     ''' <summary>
-    ''' -1 means no driver is selected. Members that index the list throw until SetConnectionOption
+    ''' -1 means no driver is selected. Members that index the list throw until SelectDriver
     ''' succeeds.
     ''' </summary>
     Private driverIndex As Integer = -1
@@ -33,7 +33,7 @@ Friend Class FirebirdProviderSettings
     Private transactionIsolationValue As System.Data.IsolationLevel = System.Data.IsolationLevel.Unspecified
     Private osAuthenticationValue As Boolean = False
     ''' <summary>
-    ''' Only SetConnectionOption assigns this, and only after a matching driver has been found.
+    ''' Only SelectDriver assigns this, and only after a matching driver has been found.
     ''' </summary>
     Private unicodeEnabled As Boolean = False
     Private extraOptionsValue As String = String.Empty
@@ -41,7 +41,7 @@ Friend Class FirebirdProviderSettings
     Sub New()
 
         ' This is the only place in this class that fills the driver list. If this call adds
-        ' nothing, the list stays empty and every SetConnectionOption call throws.
+        ' nothing, the list stays empty and every SelectDriver call throws.
         DataShared.AddDriverIfRegistered(drivers, New DataDriver("Firebird", "FirebirdSql.Data.FirebirdClient", ProviderTypeEnum.Firebird))
 
     End Sub
@@ -52,7 +52,7 @@ Friend Class FirebirdProviderSettings
     ''' so a failed call leaves no driver selected rather than the previous one. Passing Nothing for
     ''' requestedDriver throws NullReferenceException at ToUpper.
     ''' </summary>
-    Public Sub SetConnectionOption(ByVal requestedDriver As String, ByVal useUnicode As Boolean) Implements IConnectionSettings.SetConnectionOption
+    Public Sub SelectDriver(ByVal requestedDriver As String, ByVal useUnicode As Boolean) Implements IConnectionSettings.SelectDriver
 
         driverIndex = -1
 
@@ -304,7 +304,7 @@ Friend Class FirebirdProviderSettings
 
     Public ReadOnly Property DriverName() As String Implements IConnectionSettings.DriverName
         Get
-            ' Same precondition as ProviderName. Until a successful SetConnectionOption call,
+            ' Same precondition as ProviderName. Until a successful SelectDriver call,
             ' driverIndex is -1 and this indexer throws.
             Return drivers(driverIndex).DriverName()
         End Get
@@ -727,7 +727,7 @@ Friend Class FirebirdProviderSettings
 
     Public ReadOnly Property ProviderName() As String Implements IConnectionSettings.ProviderName
         Get
-            ' Indexes the list with driverIndex as it stands, so SetConnectionOption must have
+            ' Indexes the list with driverIndex as it stands, so SelectDriver must have
             ' succeeded first. With driverIndex at -1 the List indexer throws
             ' ArgumentOutOfRangeException. ParameterChar, IsPooled, UserAddQueries, UserDeleteQueries,
             ' UserPasswordChangeQueries, UsersListQuery and ClientVersion all read this property, so the same
@@ -1397,7 +1397,7 @@ Friend Class FirebirdProviderSettings
     End Property
 
     ''' <summary>
-    ''' Reflects the flag from the last successful SetConnectionOption call. It is False until such
+    ''' Reflects the flag from the last successful SelectDriver call. It is False until such
     ''' a call is made.
     ''' </summary>
     Public ReadOnly Property SupportsUnicode() As Boolean Implements IConnectionSettings.SupportsUnicode

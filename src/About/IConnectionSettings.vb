@@ -6,14 +6,14 @@ Namespace About
  ''' <summary>
  ''' Friend, so only this assembly can implement or call it, and members can change without
  ''' affecting outside callers. Most members are read-only; only DefaultSchemaName,
- ''' TransactionIsolation, OSAuthentication and ExtraOptions can be set, besides SetConnectionOption.
+ ''' TransactionIsolation, OSAuthentication and ExtraOptions can be set, besides SelectDriver.
  ''' </summary>
  Friend Interface IConnectionSettings
 
   ''' <summary>
   ''' Switches a named option on or off; the interface fixes no list of valid names.
   ''' </summary>
-  Sub SetConnectionOption(ByVal optionName As String, ByVal enabled As Boolean)
+  Sub SelectDriver(ByVal driverName As String, ByVal useUnicode As Boolean)
   ReadOnly Property DriverName As String
   ReadOnly Property ProviderCommandClassName As String
   ReadOnly Property CommandBuilderClassName As String

@@ -30,7 +30,7 @@ Partial Public NotInheritable Class Connection
         End If
 
         oDataDriver = Reflection.Assembly.GetExecutingAssembly().CreateInstance(sClassName)
-        oDataDriver.SetConnectionOption(sDriverName, False)
+        oDataDriver.SelectDriver(sDriverName, False)
 
         ' Non-pooled providers always end at the final Throw.
         If oDataDriver.IsPooled Then

@@ -652,7 +652,7 @@ Namespace Brarevia.NetData
             'crea una nuova istanza della classe
             _driver = CType(System.Reflection.Assembly.GetExecutingAssembly.CreateInstance(sClassName), IConnectionSettings)
             'Assign the selected Driver Name
-            _driver.SetConnectionOption(sDriverName, bUnicode)
+            _driver.SelectDriver(sDriverName, bUnicode)
             'Create and store a reference to the Driver routines
             _providerAssembly = _driver(_driver.ProviderName)
             If _providerAssembly Is Nothing Then

@@ -29,7 +29,7 @@ Partial Public NotInheritable Class Connection : Implements IDisposable
 
 		' The provider class must be defined in this assembly and implement IConnectionSettings.
 		oProvider = CType(Reflection.Assembly.GetExecutingAssembly.CreateInstance(sProviderName), About.IConnectionSettings)
-		oProvider.SetConnectionOption(sDriverName, False)
+		oProvider.SelectDriver(sDriverName, False)
 
 		Return oProvider.IsPooled
 	End Function

@@ -469,7 +469,7 @@ Partial Public NotInheritable Class Connection
         ' The settings class is created from this assembly by its full name.
         Dim settings As IConnectionSettings = CType(System.Reflection.Assembly.GetExecutingAssembly().CreateInstance(className), IConnectionSettings)
         ' This loads the driver's settings so IsPooled and the type names below can be read.
-        settings.SetConnectionOption(sDriverName, False)
+        settings.SelectDriver(sDriverName, False)
         ' A driver without pooling throws instead of returning quietly.
         If settings.IsPooled Then
             Dim providerAssembly As System.Reflection.Assembly = settings(settings.ProviderName)

@@ -361,7 +361,7 @@ Public NotInheritable Class ConnectionStringBuild
             ' CreateInstance returns Nothing when the class is not in the executing assembly, and
             ' the next call then throws.
             oDriver = CType(System.Reflection.Assembly.GetExecutingAssembly.CreateInstance(sClassName), IConnectionSettings)
-            oDriver.SetConnectionOption(sDriverName, bUnicode)
+            oDriver.SelectDriver(sDriverName, bUnicode)
             Me.sDriverName = sDriverName
             Me.bUnicode = bUnicode
             ' Clearing first stops a reload from duplicating properties.
