@@ -64,7 +64,7 @@ Friend Class FirebirdProviderSettings
         Next
 
         ' An unmatched name throws here, before unicodeEnabled is touched. A failed call therefore
-        ' leaves SupportsUnicode at its previous value while no driver is selected.
+        ' leaves UseUnicode at its previous value while no driver is selected.
         If driverIndex = -1 Then
             Throw New Exception("Unknown database driver " & requestedDriver)
         End If
@@ -1400,7 +1400,7 @@ Friend Class FirebirdProviderSettings
     ''' Reflects the flag from the last successful SelectDriver call. It is False until such
     ''' a call is made.
     ''' </summary>
-    Public ReadOnly Property SupportsUnicode() As Boolean Implements IConnectionSettings.SupportsUnicode
+    Public ReadOnly Property UseUnicode() As Boolean Implements IConnectionSettings.UseUnicode
         Get
             Return unicodeEnabled
         End Get

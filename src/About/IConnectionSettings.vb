@@ -49,7 +49,7 @@ Namespace About
   ReadOnly Property SupportsStoredProcedures As Boolean
   ReadOnly Property RequiresSystemDatabase As Boolean
   ReadOnly Property TableAliasPrefix As String
-  ReadOnly Property SupportsUnicode As Boolean
+  ReadOnly Property UseUnicode As Boolean
   ReadOnly Property UnicodeTextPrefix As String
   ReadOnly Property ClientVersion As String
   Property ExtraOptions As String

@@ -608,7 +608,7 @@ Namespace Brarevia.NetData
 
         Public ReadOnly Property Unicode() As Boolean  'bc
             Get
-                Return _driver.SupportsUnicode
+                Return _driver.UseUnicode
             End Get
         End Property
 

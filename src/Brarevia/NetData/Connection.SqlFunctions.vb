@@ -106,7 +106,7 @@ Namespace Brarevia.NetData
                                         ' Each comparison is against a single character, so only a
                                         ' one-character UnicodeTextPrefix or EscapedTextPrefix can match
                                         ' here.
-                                        If _driver.SupportsUnicode AndAlso (_driver.UnicodeTextPrefix.Length > 0 AndAlso _driver.UnicodeTextPrefix.Equals(sChar)) OrElse (_driver.EscapedTextPrefix.Length > 0 AndAlso _driver.EscapedTextPrefix.Equals(sChar)) Then
+                                        If _driver.UseUnicode AndAlso (_driver.UnicodeTextPrefix.Length > 0 AndAlso _driver.UnicodeTextPrefix.Equals(sChar)) OrElse (_driver.EscapedTextPrefix.Length > 0 AndAlso _driver.EscapedTextPrefix.Equals(sChar)) Then
                                             ' sPrec starts empty, so a candidate character at
                                             ' position 0 is never exempted.
                                             If (sPrec.Equals(" ") OrElse (sPrec.Equals(",") OrElse (sPrec.Equals("(") OrElse (sPrec.Equals("?") OrElse (sPrec.Equals("=") OrElse (sPrec.Equals("<") OrElse sPrec.Equals(">"))))))) Then
@@ -253,7 +253,7 @@ Namespace Brarevia.NetData
                     End If
                     ' A UnicodeTextPrefix prefix takes precedence, and Exit Select skips the plain
                     ' quoting at the end, so EscapedTextPrefix is never applied as well.
-                    If _driver.SupportsUnicode Then
+                    If _driver.UseUnicode Then
                         If _driver.UnicodeTextPrefix.Length > 0 Then
                             sret = _driver.UnicodeTextPrefix & APEX & sret & APEX
                             Exit Select

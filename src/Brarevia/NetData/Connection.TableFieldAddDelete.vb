@@ -208,7 +208,7 @@ Partial Public NotInheritable Class Connection
                 ' When the template has two parts, the second one is used if the driver supports
                 ' Unicode and the first one otherwise.
                 If sOutSQL.Length = 2 Then
-                    If _driver.SupportsUnicode Then
+                    If _driver.UseUnicode Then
                         sSQL.Append(StringTable.ReadPackedString(87661) & sOutSQL(1))
                     Else
                         sSQL.Append(StringTable.ReadPackedString(87661) & sOutSQL(0))
@@ -222,7 +222,7 @@ Partial Public NotInheritable Class Connection
                 Dim sOutSQL1() As String
                 sOutSQL1 = Split(sTemp, StringTable.ReadPackedString(79))
                 If sOutSQL1.Length = 2 Then
-                    If _driver.SupportsUnicode Then
+                    If _driver.UseUnicode Then
                         sSQL.Append(StringTable.ReadPackedString(87661) & sOutSQL1(1))
                     Else
                         sSQL.Append(StringTable.ReadPackedString(87661) & sOutSQL1(0))

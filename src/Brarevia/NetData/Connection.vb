@@ -210,7 +210,7 @@ Namespace Brarevia.NetData
 
             'Provider.
             cs += StringTable.ReadPackedString(56) + _driver.DriverName + StringTable.ReadPackedString(79)
-            cs += StringTable.ReadPackedString(83739) + _driver.SupportsUnicode.ToString() + StringTable.ReadPackedString(79)
+            cs += StringTable.ReadPackedString(83739) + _driver.UseUnicode.ToString() + StringTable.ReadPackedString(79)
 
             cs += StringTable.ReadPackedString(82) + Me._dataSource + StringTable.ReadPackedString(79)
 
@@ -302,7 +302,7 @@ Namespace Brarevia.NetData
                                           ByVal sSysDatabase As String, _
                                           ByVal sDatabasePassword As String, _
                                           ByVal bPersistSecurityInfo As Boolean) As String
-            Dim cBuilder As New ConnectionStringBuild(_driver.DriverName, _driver.SupportsUnicode)
+            Dim cBuilder As New ConnectionStringBuild(_driver.DriverName, _driver.UseUnicode)
             With cBuilder
                 .CommandTimeout = Me._commandTimeoutSeconds
                 .ConnectionTimeout = Me._connectionTimeout

@@ -41,7 +41,7 @@ Partial Public Class DataShared
     Select Case Type.Name
       Case "Boolean" : Return DataTypeEnum.dtBoolean
       Case "String", "VarChar", "NVarChar"
-        If TypeContainer.SupportsUnicode Then
+        If TypeContainer.UseUnicode Then
           ' With Unicode support the text limit triples: Size 300 stays dtText here but becomes
           ' dtMemo without it.
           If Size >= 1 And Size <= 765 Then Return DataTypeEnum.dtText

@@ -409,7 +409,7 @@ Partial Public Class DataShared
         ' A Unicode store allows text up to 765 characters before falling back to dtMemo, and
         ' others allow 255. For example, size 300 gives dtText with Unicode and dtMemo without it.
         ' Size zero or negative always gives dtMemo.
-        If settings.SupportsUnicode Then
+        If settings.UseUnicode Then
             If size >= 1 AndAlso size <= 765 Then
                 Return DataTypeEnum.dtText
             Else
