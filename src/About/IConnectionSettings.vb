@@ -11,7 +11,7 @@ Namespace About
  Friend Interface IConnectionSettings
 
   ''' <summary>
-  ''' Switches a named option on or off; the interface fixes no list of valid names.
+  ''' Selects the driver by name and stores the Unicode choice.
   ''' </summary>
   Sub SelectDriver(ByVal driverName As String, ByVal useUnicode As Boolean)
   ReadOnly Property DriverName As String

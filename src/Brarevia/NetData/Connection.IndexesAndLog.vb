@@ -23,7 +23,7 @@ Partial Public NotInheritable Class Connection
   Public Function IndexesList(ByVal TableName As String) As DataIndex()
     Dim Tablecmd As Command = Nothing
     Dim TableData As System.Data.DataTable = Nothing
-    ' Schema filtering applies only while the driver reports a connection; otherwise every row
+    ' Schema filtering applies only when the driver supports schemas; otherwise every row
     ' passes the owner check.
     Dim bUseTableSchema As Boolean = _driver.SupportsSchemas
     Dim sCatalog As String = String.Empty
