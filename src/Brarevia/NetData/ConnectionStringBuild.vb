@@ -157,7 +157,7 @@ Public NotInheritable Class ConnectionStringBuild
 
     ''' <summary>
     ''' Builds the provider-specific string from the driver's property list and throws when no
-    ''' driver is loaded. A non-empty driver SystemDatabaseName is used as a type name to create a
+    ''' driver is loaded. A non-empty driver ConnectionStringBuilderClassName is used as a type name to create a
     ''' DbConnectionStringBuilder. Without one, the pairs are joined by hand using the same
     ''' conversion rules.
     ''' </summary>
