@@ -31,8 +31,8 @@ Namespace Brarevia.NetData
         ''' <summary>
         ''' Verifica se gli indici previsti sono attivi sulla tabella
         ''' </summary>
-        ''' <param name="tableName">Query da eseguire. (Una 'Select' che da luogo ad una dataset vuoto)</param>
-        ''' <param name="indexName">Indici da verificare (elenco di campi separati da ';')</param>
+        ''' <param name="tableName">Nome della tabella da verificare</param>
+        ''' <param name="indexName">Nome dell'indice da verificare</param>
         Private Function AreIndexFieldsUnique(ByVal tableName As String, _
                                               ByVal indexName As String) As Boolean
             Dim bSuccess As Boolean
